@@ -1,0 +1,23 @@
+Public Class frmNewVersionNotice
+
+    Private Sub btnHomePage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnHomePage.Click
+        ' Starting a URL opens it in the default browser. Any failure is swallowed and the dialog
+        ' stays open.
+        Try
+            Dim cp As New Process()
+            cp.StartInfo.FileName = "http://www.vendor.example/"
+            cp.Start()
+        Catch
+        End Try
+    End Sub
+
+    Private Sub PicIcon_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles PicIcon.Paint
+        Dim g As Graphics
+        g = e.Graphics
+        cAlbum1.DrawExclamationIcon(g)
+    End Sub
+
+    Private Sub btnLater_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLater.Click
+        Me.Close()
+    End Sub
+End Class
