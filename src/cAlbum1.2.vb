@@ -511,7 +511,6 @@ Partial Module cAlbum1
 
     End Function
 
-    Private Declare Function GetParent Lib "user32" (ByVal hwnd As Integer) As Integer
     Public Function GetTopLevelParent(ByVal hwnd As Integer) As Integer
         Dim currHwnd As Integer
         Dim hwndParent As Integer

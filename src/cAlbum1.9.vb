@@ -12,7 +12,6 @@ Imports System
 
 Partial Module cAlbum1
 	
-	Private Const WM_SETREDRAW As Integer = 11
 	
 	''' <summary>
 	''' Maps a Win32 colour value to album colour numbers 1 to 40. RGB packs red + green*256 +

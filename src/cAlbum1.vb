@@ -9,11 +9,6 @@ Partial Module cAlbum1
 
     Public m_FlagText As Boolean
     Public FlagPageInfoAdd As PageInfoAddOption
-    Public Enum PageInfoAddOption
-        NotAdded
-        AddedWithFilePath
-        AddedWithPageNum
-    End Enum
 
     Private Const WM_SETREDRAW As Integer = &HB  '// 描画の可否を示す真偽値
 

@@ -6,7 +6,7 @@ Imports VB = Microsoft.VisualBasic
 ''' These are saved copies per album tab. SetObject copies one tab's set into the two live layers of
 ''' cAlbumObjectDraw and cAlbumObjectArray.
 ''' </summary>
-Module cAlbumMultiShow
+Partial Module cAlbumMultiShow
 	'カスタムタブコントロールインデックス番号
 	Public m_AlbumTabIndex As Integer
 	
@@ -49,27 +49,6 @@ Module cAlbumMultiShow
 	''' </summary>
 	Public tempAlbumStyles(,,,) As cPublicVar.StyleInfo
 	
-	''' <summary>
-	''' The indices are tab index, then layer (0 or 1). Keys follow the row × 1000 scheme read in
-	''' SetObject.
-	''' </summary>
-	Public tempAlbumcolYokoTextBox()() As Hashtable
-	Public tempAlbumcolTateTextBox()() As Hashtable
-	Public tempAlbumcolArrow()() As Hashtable
-	Public tempAlbumcolEllipse()() As Hashtable
-	Public tempAlbumcolRect()() As Hashtable
-	Public tempAlbumcolLine()() As Hashtable
-	Public tempAlbumcolBrackets()() As Hashtable
-	Public tempAlbumcolCurlyBrace()() As Hashtable
-	Public tempAlbumcolLeftBracket()() As Hashtable
-	Public tempAlbumcolClipPic()() As Hashtable
-	Public tempAlbumcolLineBalloon()() As Hashtable
-	Public tempAlbumcolPolygon()() As Hashtable
-	Public tempAlbumcolPole()() As Hashtable
-	Public tempAlbumcolGroup()() As Hashtable
-	Public tempAlbumcolMeasure()() As Hashtable
-	Public tempAlbumcolLead()() As Hashtable
-	Public tempAlbumcolAddLine()() As Hashtable
 	
 	'mobj_AlubmTab.selectedIndexが示す参照オブジェクトを変更する
 	'変更するAlbumTabIndexを引数に与える

@@ -1,6 +1,5 @@
 Partial Module cAlbumMultiShow
 
-    Public tempAlbumPageInfo()() As PageInfo
 
     ''' <summary>
     ''' Style values are looked up by the page's layout style, picture sheet, paper flag and group

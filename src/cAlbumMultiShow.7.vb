@@ -2,9 +2,6 @@ Option Strict Off
 Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Partial Module cAlbumMultiShow
-    Public tempAlbumPageInfo()() As PageInfo
-    Public tempAlbumPicInfo()() As AlbumPicInfo
-    Public tempAlbumThumbBitmap()() As AlbumThumbBitmap
     ''' <summary>
     ''' Copies the live album settings and data into the storage slot of the album shown in the
     ''' given tab, then calls RestoreObject with that same slot index.

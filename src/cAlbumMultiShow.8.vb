@@ -1,10 +1,7 @@
 Partial Module cAlbumMultiShow
     '全てのフォーム用変数
 
-    Public tempAlbumPageInfo()() As PageInfo
-    Public tempAlbumPicInfo()() As AlbumPicInfo
 
-    Public tempAlbumThumbBitmap()() As AlbumThumbBitmap
 
 
     '表示タブを設定　frmAlbumMultiShowに適切なデータをコピー

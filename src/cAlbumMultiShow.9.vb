@@ -11,24 +11,6 @@ Partial Module cAlbumMultiShow
 
     '描画物の配列のデータ
 
-    '描画物のコレクションのデータ
-    Public tempAlbumcolYokoTextBox()() As System.Collections.Hashtable
-    Public tempAlbumcolTateTextBox()() As System.Collections.Hashtable
-    Public tempAlbumcolArrow()() As System.Collections.Hashtable
-    Public tempAlbumcolEllipse()() As System.Collections.Hashtable
-    Public tempAlbumcolRect()() As System.Collections.Hashtable
-    Public tempAlbumcolLine()() As System.Collections.Hashtable
-    Public tempAlbumcolBrackets()() As System.Collections.Hashtable
-    Public tempAlbumcolCurlyBrace()() As System.Collections.Hashtable
-    Public tempAlbumcolLeftBracket()() As System.Collections.Hashtable
-    Public tempAlbumcolClipPic()() As System.Collections.Hashtable
-    Public tempAlbumcolLineBalloon()() As System.Collections.Hashtable
-    Public tempAlbumcolPolygon()() As System.Collections.Hashtable
-    Public tempAlbumcolPole()() As System.Collections.Hashtable
-    Public tempAlbumcolGroup()() As System.Collections.Hashtable
-    Public tempAlbumcolMeasure()() As System.Collections.Hashtable
-    Public tempAlbumcolLead()() As System.Collections.Hashtable  'Bug1175
-    Public tempAlbumcolAddLine()() As System.Collections.Hashtable    'Bug1937
 
     '----------------------------------------
     'アルバム用描画物オブジェクト（オブジェクトのワークコレクション）復旧処理

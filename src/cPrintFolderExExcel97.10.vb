@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.ControlChars
-Module cPrintFolderExExcel97
+Partial Module cPrintFolderExExcel97
 #Region "袋とじレイアウト３"
     ''' <summary>
     ''' Draws one spread of up to two pages across (tmYoko) and two down (tmTate) onto the report's

@@ -2,21 +2,8 @@ Option Strict Off
 Option Explicit On
 Imports CustomTabControl
 
-Module cPrintPreviewEx
+Partial Module cPrintPreviewEx
 
-    Public Const RowPoint As Double = 0.325
-    Public ColPoint As Single
-    Public ColFactor As Single
-    Public RowFactor As Single
-    Public paperW As Single
-    Public paperH As Single
-    Public emPicW, emPicH As Single
-    Public tmU As Integer, tmL As Integer, tmR As Integer, tmD As Integer
-    Public PreviewPicWidth As Single
-    Public PreviewPicHeight As Single
-    Public PreviewPicWidthPoint As Single
-    Public PreviewMamezuWidth As Single
-    Public PreviewMamezuWidthPoint As Single
     '第０項　PreviewHeader関連
     '１．共通設定
     '２．Start・Move、Open時イベント設定

@@ -4,7 +4,7 @@ Option Explicit On
 ''' <summary>
 ''' Lays out album pages on the report. Page metrics are kept in module fields for the preview.
 ''' </summary>
-Module cPrintPreviewEx
+Partial Module cPrintPreviewEx
 
     '---------------------------------
     ' レイアウトファイル対応用

@@ -12,11 +12,7 @@ Partial Module cPrintPreviewEx
     Public FooterLogoPicture As stdole.IPictureDisp
     Private emExcelSavePasteErrorPicNum As Integer
 
-    Public Const A As Double = -14.158165 / 10 ^ 3
     Public Const B As Double = 1.53285724
-    Public Const Adash As Double = -3.785141 / 10.0 ^ 3
-    Public Const Bdash As Double = 70.303366 / 10.0 ^ 3
-    Public Const C As Double = -8.069336 / 10 ^ 3
     Public Const D As Double = 124.4709985 / 10 ^ 2
 
     'EXCEL出力用パラメータ
@@ -39,7 +35,6 @@ Partial Module cPrintPreviewEx
         ByVal fPictureOwnsHandle As Integer, _
         ByRef iPic As stdole.IPictureDisp) As Integer
 
-    Public Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As Integer
     Public emtmpRows()() As Integer
     Public emTotalCol()() As Integer
     Public emTotalRow()() As Integer
