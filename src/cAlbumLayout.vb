@@ -17,6 +17,13 @@ Partial Module cAlbumLayout
 
     Private Const D3 As Single = 1.0#
     Private Const D4 As Single = 2.0#
+    'GetLayoutStyle の値。このモジュールの中では cPublicVar.LayoutStyle より優先される
+    Private Enum LayoutStyle
+        TypeA = 1
+        TypeB = 2
+        TypeC = 3
+        TypeD = 4
+    End Enum
 
     Public ScrollBT As Integer
     Public hPagePictBitmap As Integer

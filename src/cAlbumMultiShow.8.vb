@@ -309,4 +309,14 @@ Partial Module cAlbumMultiShow
 
     End Sub
 
+    ''' <summary>
+    ''' 自動リサイズの幅 bW・高さ bH：品質レベル QualityIndex（m_PicQualityIndex）の画素数
+    ''' （0=0.1 1=0.5 2=1.0 3=2.0 4=3.0 百万画素）になる 4:3 の大きさ。
+    ''' </summary>
+    Public Sub CalcAutoResizedPicSize(ByVal AlbumIndex As Integer, ByVal PicNum As Integer, ByVal QualityIndex As Integer, ByRef bW As Integer, ByRef bH As Integer)
+        Dim MegaPixels() As Single = {0.1, 0.5, 1.0, 2.0, 3.0}
+        bW = CInt(Math.Sqrt(MegaPixels(QualityIndex) * 1000000 * 4 / 3))
+        bH = CInt(bW * 3 / 4)
+    End Sub
+
 End Module

@@ -1,5 +1,7 @@
 Partial Module cAlbumObjectArray
 
+    Public New_pic_num As Integer     '新しい写真番号（このソースでは設定されない）
+
     '***************************************
     'アルバムを１ページ分ずらした時
     'NStart-NKosuでオブジェクトを削除

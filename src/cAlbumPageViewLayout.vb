@@ -182,7 +182,7 @@ Module cAlbumPageViewLayout
     ''' Fills WholeRect with slot rectangles in pixels of the page bitmap, with the origin at its
     ''' top-left, by layout style 1 to 4. Any other style leaves WholeRect untouched.
     ''' </summary>
-    Private Sub GetPageViewPicRect(ByVal tmpPageNum As Integer, ByRef WholeRect() As cAPIFunctions.RECTEx)
+    Friend Sub GetPageViewPicRect(ByVal tmpPageNum As Integer, ByRef WholeRect() As cAPIFunctions.RECTEx)
         Select Case cPageAttribute.GetLayoutStyle(tmpPageNum)
             Case 1
                 GetTemplateDraw1PicRect(tmpPageNum, WholeRect)
@@ -419,7 +419,7 @@ Module cAlbumPageViewLayout
     ''' are sized from PicPageView(0), so they are taken to share its size. Returns an empty rect
     ''' when that box is Nothing.
     ''' </summary>
-    Private Function SetPageViewRect(ByVal tmpPageNum As Integer) As cAPIFunctions.RECTEx
+    Friend Function SetPageViewRect(ByVal tmpPageNum As Integer) As cAPIFunctions.RECTEx
         Dim ScaleH As Single, h As Integer, w As Integer
         Dim tmpRect As cAPIFunctions.RECTEx
         If Not frmAlbum.PicPageView(0) Is Nothing Then

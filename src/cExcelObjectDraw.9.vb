@@ -390,4 +390,22 @@ Partial Module cExcelObjectDraw
         rtb = Nothing
 
     End Sub
+
+    ''' <summary>
+    ''' 1文字分の選択RTF（SelectedRtf）の文字色を、Excel の Font.Color に渡す RGB 値で返す。
+    ''' 色の指定（\cf）がない、または色表にない場合は黒(0)。
+    ''' </summary>
+    Private Function GetFontColor(ByVal strSelectedRTF As String) As Integer
+        Dim ColorTable, ColorNo, c As System.Text.RegularExpressions.Match
+        Dim Entries() As String
+        ColorTable = System.Text.RegularExpressions.Regex.Match(strSelectedRTF, "\{\\colortbl([^}]*)\}")
+        If Not ColorTable.Success Then Return 0
+        ColorNo = System.Text.RegularExpressions.Regex.Match(strSelectedRTF.Substring(ColorTable.Index + ColorTable.Length), "\\cf(\d+)")
+        If Not ColorNo.Success Then Return 0
+        Entries = ColorTable.Groups(1).Value.Split(";"c)
+        If CInt(ColorNo.Groups(1).Value) >= Entries.Length Then Return 0
+        c = System.Text.RegularExpressions.Regex.Match(Entries(CInt(ColorNo.Groups(1).Value)), "\\red(\d+)\\green(\d+)\\blue(\d+)")
+        If Not c.Success Then Return 0
+        Return RGB(CInt(c.Groups(1).Value), CInt(c.Groups(2).Value), CInt(c.Groups(3).Value))
+    End Function
 End Module

@@ -64,7 +64,7 @@ Partial Module cExcelObjectDraw
         For ObjectNum = 1 To GroupNum
             ' Key is (PicNum - 1) * 1000 + object number, e.g. PicNum 2 and group 5 give "1005".
             ' Group numbers are 1-based and use slot ObjectNum - 1 of the 1000-slot arrays.
-            tmpGroup = cAlbumObjectDraw.m_colGroup.Item(Index).Item(CStr((PicNum - 1) * 1000 + ObjectNum))
+            tmpGroup = cAlbumObjectDraw.m_colGroup(Index).Item(CStr((PicNum - 1) * 1000 + ObjectNum))
             If tmpGroup Is Nothing Then GoTo NextObjectNum
             ' Stored in degrees because IncrementRotation in ExcelMakeGroup takes degrees, e.g. a
             ' rotation of Math.PI / 2 is stored as 90.
@@ -295,7 +295,7 @@ ExitSub:
 
         MeasureObjNum = objClass.MeasureObjNum
         If MeasureObjNum = 0 Then Exit Function
-        tmpMeasure = cAlbumObjectDraw.m_colMeasure.Item(Index).Item(CStr((PicNum - 1) * 1000 + MeasureObjNum))
+        tmpMeasure = cAlbumObjectDraw.m_colMeasure(Index).Item(CStr((PicNum - 1) * 1000 + MeasureObjNum))
         If tmpMeasure Is Nothing Then Exit Function
 
         ' Groups are tried innermost first and the first whose arrow and line members all belong
@@ -303,7 +303,7 @@ ExitSub:
         ' when no group qualifies or the line has no measure.
         For i = 0 To objClass.MaxIndex '2段目と1段目の両方の指示線を処理するため、for文でｽｷｬﾝ
             GroupObjNum = objClass.GetGroupObjNum(i)
-            objGroup = cAlbumObjectDraw.m_colGroup.Item(Index).Item(CStr((PicNum - 1) * 1000 + GroupObjNum))
+            objGroup = cAlbumObjectDraw.m_colGroup(Index).Item(CStr((PicNum - 1) * 1000 + GroupObjNum))
             If objGroup Is Nothing Then GoTo NextPicture
 
             For MemberIndex = 0 To objGroup.MemberNum - 1
@@ -455,7 +455,7 @@ NextPicture:
         Dim RetObj As Object
 
         GroupObjNum = mObj.GetGroupObjNum(0)
-        ObjGroup = cAlbumObjectDraw.m_colGroup.Item(Index).Item(CStr((PicNum - 1) * 1000 + GroupObjNum))
+        ObjGroup = cAlbumObjectDraw.m_colGroup(Index).Item(CStr((PicNum - 1) * 1000 + GroupObjNum))
         If ObjGroup Is Nothing Then Return (mObj)
         If ObjGroup.rotation = 0 Then Return (mObj)
         ' The centre is taken from the innermost group (GetGroupObjNum(0)) before any copy is

@@ -2,6 +2,7 @@ Imports System.Drawing.Imaging
 Imports System.Runtime.InteropServices
 
 Module cPictureShow
+    Public m_FlagSmallPicTagMouseOver As Boolean     '小さい付箋の上にマウスがあるかどうか
     Public Declare Function GetDC Lib "user32.dll" (ByVal hwnd As IntPtr) As Integer
     Public Declare Function ReleaseDC Lib "user32.dll" (ByVal hwnd As Integer, ByVal hDC As Integer) As Integer
     Public Declare Function TextOut Lib "gdi32" Alias "TextOutW" (ByVal hDC As Integer, ByVal nXStart As Integer, ByVal nYStart As Integer, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpString As String, ByVal cbString As Integer) As Integer

@@ -370,6 +370,26 @@ Module cPublicVar
 
     ' '******************************************************************************
     Public m_FlagPaperSize As Integer
+    Public Enum PaperSize                          'm_FlagPaperSize の値
+        PaperA4 = 0
+        paperA3 = 1
+        PaperB4 = 2
+        PaperB5 = 3
+        paperOthers = 4   'ユーザー定義用紙
+    End Enum
+    Public Enum ePrintSetup                        'FlagTY の値
+        Portrait = 0      '縦
+    End Enum
+    Public Enum OnOffMode                          '枠線の有無（Get…Style1 の値）
+        mOff = 0
+        mOn = 1
+    End Enum
+    Public Enum PicStyle2                          '写真枠の線種（GetPicStyle2 の値）
+        MM_Kugire = 0
+        MM_Gotsugo = 1
+        MM_TenTen = 2
+        MM_Kasane = 3
+    End Enum
 
     Public m_SelectedTabNum As Integer
     Public m_SelectedPicSheetNum As Integer
@@ -538,6 +558,7 @@ Module cPublicVar
         Dim tmpTagSize As EnumTagSize
         Dim tmpIndexString As String
     End Structure
+    Public m_FlagCopyTagIndexInfo As Boolean    '付箋情報をコピー中かどうか
 
     Public Enum EnumTagSize
         MM_Standard
@@ -583,6 +604,7 @@ Module cPublicVar
     End Enum
 
     Public empicStatusFrom As picStatusFrom
+    Public m_ExtractingGroupFolderName As String   '抜き出し保存中のグループフォルダ名
     '//*************************************************************************************************************
     Public Enum EnumLayoutSettingChangeFromWhere
         MM_ChangeFromButton
@@ -817,7 +839,7 @@ Module cPublicVar
     Public m_strMyDocumentsPath As String
     Public m_AlbumDataFolderPath As String     '//'データ集合に選べるのフォルダパス
     Public m_AlbumDataParentFolderPath As String '//'データ集合の親になるフォルダ(バックアップフォルダ)
-    Public m_strPathSeparatorChar As String     '//'パスで集合するのために使用する文字
+    Public m_strPathSeparatorChar As String = IO.Path.DirectorySeparatorChar     '//'パスで集合するのために使用する文字
     Public m_FlagfrmSplashShow As Boolean       'スプラッシュ作成済みかどうか
     Public m_GroupTarget As EnumGroupTarget     '選択されているグループか
     Public m_ExcelgroupSaveSelect As EnumExcelGroupSaveSelect 'Excel複数ー時にワンファイル、複数使うか選択される

@@ -23,7 +23,7 @@ Partial Module cVB_ReportObject
                         ' Keys join picture and order number, e.g. picture 3, order 2 gives
                         ' "2002"; keys stay distinct between pictures only while the order number
                         ' stays below 1000.
-                        objAlbumobject = cAlbumObjectDraw.m_colYokoTextBox.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colYokoTextBox(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         VBReportDrawText(ColObject, RowObject, objAlbumobject, mObjectCommon.EnumObjectSelect.mm_YokoTextBox, Xorg, Yorg, Index, PicNum)
                         objAlbumobject = Nothing
                     End If
@@ -33,7 +33,7 @@ Partial Module cVB_ReportObject
                 iMaxOrderNo = cAlbumObjectArray.LineBalloonArray(Index, PicNum)
                 For i = 1 To iMaxOrderNo
                     If i = DrawOrderNum Then
-                        objAlbumobject = cAlbumObjectDraw.m_colLineBalloon.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colLineBalloon(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         VBReportDrawLineBalloon(ColObject, RowObject, objAlbumobject, Xorg, Yorg, Index, PicNum)
                         objAlbumobject = Nothing
                     End If
@@ -42,7 +42,7 @@ Partial Module cVB_ReportObject
                 iMaxOrderNo = cAlbumObjectArray.TateTextBoxArray(Index, PicNum)
                 For i = 1 To iMaxOrderNo
                     If i = DrawOrderNum Then
-                        objAlbumobject = cAlbumObjectDraw.m_colTateTextBox.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colTateTextBox(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         VBReportDrawText(ColObject, RowObject, objAlbumobject, mObjectCommon.EnumObjectSelect.mm_TateTextBox, Xorg, Yorg, Index, PicNum)
                         objAlbumobject = Nothing
                     End If
@@ -52,7 +52,7 @@ Partial Module cVB_ReportObject
                 iMaxOrderNo = cAlbumObjectArray.ArrowArray(Index, PicNum)
                 For i = 1 To iMaxOrderNo
                     If i = DrawOrderNum Then
-                        objAlbumobject = cAlbumObjectDraw.m_colArrow.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colArrow(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         ' Unlike the other drawers, the arrow drawer also receives the order
                         ' number, and its argument order differs (PicNum before Index).
                         VBReportDrawArrow(ColObject, RowObject, objAlbumobject, Xorg, Yorg, PicNum, i, Index)
@@ -64,7 +64,7 @@ Partial Module cVB_ReportObject
                 iMaxOrderNo = cAlbumObjectArray.EllipseArray(Index, PicNum)
                 For i = 1 To iMaxOrderNo
                     If i = DrawOrderNum Then
-                        objAlbumobject = cAlbumObjectDraw.m_colEllipse.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colEllipse(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         VBReportDrawEllipse(ColObject, RowObject, objAlbumobject, Xorg, Yorg, Index, PicNum)
                         objAlbumobject = Nothing
                     End If
@@ -74,7 +74,7 @@ Partial Module cVB_ReportObject
                 iMaxOrderNo = cAlbumObjectArray.RectArray(Index, PicNum)
                 For i = 1 To iMaxOrderNo
                     If i = DrawOrderNum Then
-                        objAlbumobject = cAlbumObjectDraw.m_colRect.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colRect(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         VBReportDrawRect(ColObject, RowObject, objAlbumobject, Xorg, Yorg, Index, PicNum)
                         objAlbumobject = Nothing
                     End If
@@ -84,7 +84,7 @@ Partial Module cVB_ReportObject
                 iMaxOrderNo = cAlbumObjectArray.LineArray(Index, PicNum)
                 For i = 1 To iMaxOrderNo
                     If i = DrawOrderNum Then
-                        objAlbumobject = cAlbumObjectDraw.m_colLine.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colLine(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         VBReportDrawLine(ColObject, RowObject, objAlbumobject, Xorg, Yorg, Index, PicNum)
                         objAlbumobject = Nothing
                     End If
@@ -94,7 +94,7 @@ Partial Module cVB_ReportObject
                 iMaxOrderNo = cAlbumObjectArray.BracketsArray(Index, PicNum)
                 For i = 1 To iMaxOrderNo
                     If i = DrawOrderNum Then
-                        objAlbumobject = cAlbumObjectDraw.m_colBrackets.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colBrackets(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         VBReportDrawBrackets(ColObject, RowObject, objAlbumobject, Xorg, Yorg, Index, PicNum)
                         objAlbumobject = Nothing
                     End If
@@ -104,7 +104,7 @@ Partial Module cVB_ReportObject
                 iMaxOrderNo = cAlbumObjectArray.CurlyBraceArray(Index, PicNum)
                 For i = 1 To iMaxOrderNo
                     If i = DrawOrderNum Then
-                        objAlbumobject = cAlbumObjectDraw.m_colCurlyBrace.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colCurlyBrace(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         VBReportDrawCurlyBrace(ColObject, RowObject, objAlbumobject, Xorg, Yorg, Index, PicNum)
                         objAlbumobject = Nothing
                     End If
@@ -114,7 +114,7 @@ Partial Module cVB_ReportObject
                 iMaxOrderNo = cAlbumObjectArray.LeftBracketArray(Index, PicNum)
                 For i = 1 To iMaxOrderNo
                     If i = DrawOrderNum Then
-                        objAlbumobject = cAlbumObjectDraw.m_colLeftBracket.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colLeftBracket(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         VBReportDrawLeftBracket(ColObject, RowObject, objAlbumobject, Xorg, Yorg, Index, PicNum)
                         objAlbumobject = Nothing
                     End If
@@ -124,7 +124,7 @@ Partial Module cVB_ReportObject
                 iMaxOrderNo = cAlbumObjectArray.ClipPicArray(Index, PicNum)
                 For i = 1 To iMaxOrderNo
                     If i = DrawOrderNum Then
-                        objAlbumobject = cAlbumObjectDraw.m_colClipPic.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colClipPic(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         VBReportDrawPic(ColObject, RowObject, objAlbumobject, Xorg, Yorg, Index, PicNum)
                         objAlbumobject = Nothing
                     End If
@@ -134,7 +134,7 @@ Partial Module cVB_ReportObject
                 iMaxOrderNo = cAlbumObjectArray.PolygonArray(Index, PicNum)
                 For i = 1 To iMaxOrderNo
                     If i = DrawOrderNum Then
-                        objAlbumobject = cAlbumObjectDraw.m_colPolygon.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colPolygon(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         VBReportDrawPolygon(ColObject, RowObject, objAlbumobject, Xorg, Yorg, Index, PicNum)
                         objAlbumobject = Nothing
                     End If
@@ -143,7 +143,7 @@ Partial Module cVB_ReportObject
                 iMaxOrderNo = cAlbumObjectArray.PoleArray(Index, PicNum)
                 For i = 1 To iMaxOrderNo
                     If i = DrawOrderNum Then
-                        objAlbumobject = cAlbumObjectDraw.m_colPole.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colPole(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         VBReportDrawPole(ColObject, RowObject, objAlbumobject, Xorg, Yorg, Index, PicNum)
                         objAlbumobject = Nothing
                     End If
@@ -153,7 +153,7 @@ Partial Module cVB_ReportObject
                 iMaxOrderNo = cAlbumObjectArray.LeadArray(Index, PicNum)
                 For i = 1 To iMaxOrderNo
                     If i = DrawOrderNum Then
-                        objAlbumobject = cAlbumObjectDraw.m_colLead.Item(Index).Item(CStr((PicNum - 1) * 1000 + i))
+                        objAlbumobject = cAlbumObjectDraw.m_colLead(Index).Item(CStr((PicNum - 1) * 1000 + i))
                         VBReportDrawLead(ColObject, RowObject, objAlbumobject, Xorg, Yorg, Index, PicNum)
                         objAlbumobject = Nothing
                     End If

@@ -169,6 +169,22 @@ Partial Public Class frmAlbum
     Private Sub PicSlideView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Call DisposePicSlideView()
     End Sub
+    ' スライドビュー（ページの縮小図を cAlbumPageSlideLayout が描く）をページ表示欄の中央に作る
+    Private Sub CreatePicSlideView()
+        Call DisposePicSlideView()
+        PicSlideView = New PictureBox
+        With PicSlideView
+            .Visible = False
+            .BackColor = Color.Gray
+            .BorderStyle = BorderStyle.None
+            BackPanel3.Controls.Add(PicSlideView)
+            .SetBounds(BackPanel3.ClientSize.Width \ 5, BackPanel3.ClientSize.Height \ 5, BackPanel3.ClientSize.Width * 3 \ 5, BackPanel3.ClientSize.Height * 3 \ 5)
+            .BringToFront()
+            .Visible = True
+        End With
+        AddHandler PicSlideView.Click, AddressOf PicSlideView_Click
+        AddHandler PicSlideView.Paint, AddressOf PicSlideView_Paint
+    End Sub
     Private Sub DisposePicSlideView()
         If Not PicSlideView Is Nothing Then
             PicSlideView.Visible = False

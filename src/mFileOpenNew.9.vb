@@ -597,59 +597,57 @@ Partial Module mFileOpenNew
         End If
 
         If IsVersionNameOver(VerName, "ProVer2.07.17", String.Empty) = True Then '----------2.07.17で背景図版追加
-            With mBKBoard
                 ' No count is read from the file here. The number of board styles, design rows and
                 ' item-list strings follows the arrays as sized at this point, so those sizes must
                 ' match the ones used when the file was written. Each style takes one name entry,
                 ' one entry per design row, the two item lists when the ProVer2.11.42 check
                 ' passes, and then 21 fixed entries.
-                For i = 0 To cDrawPicture.GetUbound(.m_BKBoardStyleInfo, 0)
-                    .m_BKBoardStyleInfo(i).tmStyleName = tmpStrXData(k)
+                For i = 0 To cDrawPicture.GetUbound(mBKBoard.m_BKBoardStyleInfo, 0)
+                    mBKBoard.m_BKBoardStyleInfo(i).tmStyleName = tmpStrXData(k)
                     k = k + 1
-                    For j = 0 To cDrawPicture.GetUbound(.m_BKBoardStyleInfo(i).tmRowDesign, 0)
-                        .m_BKBoardStyleInfo(i).tmRowDesign(j) = tmpStrXData(k)
+                    For j = 0 To cDrawPicture.GetUbound(mBKBoard.m_BKBoardStyleInfo(i).tmRowDesign, 0)
+                        mBKBoard.m_BKBoardStyleInfo(i).tmRowDesign(j) = tmpStrXData(k)
                         k = k + 1
                     Next
                     '---Ver2.11.42で設定用の変数追加
                     If IsVersionNameOver(VerName, "ProVer2.11.42", String.Empty) = True Then
-                        For j = 0 To cDrawPicture.GetUbound(.m_BKBoardStyleInfo(i).tmRowItem1ListString, 0)
-                            .m_BKBoardStyleInfo(i).tmRowItem1ListString(j) = tmpStrXData(k)
+                        For j = 0 To cDrawPicture.GetUbound(mBKBoard.m_BKBoardStyleInfo(i).tmRowItem1ListString, 0)
+                            mBKBoard.m_BKBoardStyleInfo(i).tmRowItem1ListString(j) = tmpStrXData(k)
                             k = k + 1
                         Next
-                        For j = 0 To cDrawPicture.GetUbound(.m_BKBoardStyleInfo(i).tmRowItem2ListString, 0)
-                            .m_BKBoardStyleInfo(i).tmRowItem2ListString(j) = tmpStrXData(k)
+                        For j = 0 To cDrawPicture.GetUbound(mBKBoard.m_BKBoardStyleInfo(i).tmRowItem2ListString, 0)
+                            mBKBoard.m_BKBoardStyleInfo(i).tmRowItem2ListString(j) = tmpStrXData(k)
                             k = k + 1
                         Next
                     End If
                     ' The 21 fixed entries sit at k + 0 through k + 20, and k then moves once by
                     ' 21. A new field needs both its own offset and a larger step.
-                    .m_BKBoardStyleInfo(i).tmBKBoardStyle.tmRatioIndex = Val(tmpStrXData(k))
-                    .m_BKBoardStyleInfo(i).tmBKBoardStyle.tmBackColorIndex = Val(tmpStrXData(k + 1))
-                    .m_BKBoardStyleInfo(i).tmBKBoardStyle.tmLineColorIndex = Val(tmpStrXData(k + 2))
-                    .m_BKBoardStyleInfo(i).tmBKBoardStyle.tmOuterLineWeightIndex = Val(tmpStrXData(k + 3))
-                    .m_BKBoardStyleInfo(i).tmBKBoardStyle.tmInnerLineWeightIndex = Val(tmpStrXData(k + 4))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmBKBoardStyle.tmRatioIndex = Val(tmpStrXData(k))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmBKBoardStyle.tmBackColorIndex = Val(tmpStrXData(k + 1))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmBKBoardStyle.tmLineColorIndex = Val(tmpStrXData(k + 2))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmBKBoardStyle.tmOuterLineWeightIndex = Val(tmpStrXData(k + 3))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmBKBoardStyle.tmInnerLineWeightIndex = Val(tmpStrXData(k + 4))
                     ' Taken as the raw string without Val, like the other flag fields. The
                     ' conversion follows the type of the field it is stored in.
-                    .m_BKBoardStyleInfo(i).tmBKBoardStyle.tmAddShade = tmpStrXData(k + 5)
-                    .m_BKBoardStyleInfo(i).tmBKBoardStyle.tmWidthIndex = Val(tmpStrXData(k + 6))
-                    .m_BKBoardStyleInfo(i).tmBKBoardStyle.tmLocationIndex = Val(tmpStrXData(k + 7))
-                    .m_BKBoardStyleInfo(i).tmBKBoardStyle.tmLocationOffset = Val(tmpStrXData(k + 8))
-                    .m_BKBoardStyleInfo(i).tmRowItemFont.tmFontName = Val(tmpStrXData(k + 9))
-                    .m_BKBoardStyleInfo(i).tmRowItemFont.tmFontBold = tmpStrXData(k + 10)
-                    .m_BKBoardStyleInfo(i).tmRowItemFont.tmFontSizeIndex = Val(tmpStrXData(k + 11))
-                    .m_BKBoardStyleInfo(i).tmRowItemFont.tmFontColorIndex = Val(tmpStrXData(k + 12))
-                    .m_BKBoardStyleInfo(i).tmRowItemFont.tmBKItemAlignH = Val(tmpStrXData(k + 13))
-                    .m_BKBoardStyleInfo(i).tmRowItemFont.tmItem1Adjust = Val(tmpStrXData(k + 14))
-                    .m_BKBoardStyleInfo(i).tmRowItemFont.tmItem2Adjust = Val(tmpStrXData(k + 15))
-                    .m_BKBoardStyleInfo(i).tmRowContentFont.tmFontName = Val(tmpStrXData(k + 16))
-                    .m_BKBoardStyleInfo(i).tmRowContentFont.tmFontBold = tmpStrXData(k + 17)
-                    .m_BKBoardStyleInfo(i).tmRowContentFont.tmFontSizeIndex = Val(tmpStrXData(k + 18))
-                    .m_BKBoardStyleInfo(i).tmRowContentFont.tmFontColorIndex = Val(tmpStrXData(k + 19))
-                    .m_BKBoardStyleInfo(i).tmRowContentFont.tmBKContentAlignH = Val(tmpStrXData(k + 20))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmBKBoardStyle.tmAddShade = tmpStrXData(k + 5)
+                    mBKBoard.m_BKBoardStyleInfo(i).tmBKBoardStyle.tmWidthIndex = Val(tmpStrXData(k + 6))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmBKBoardStyle.tmLocationIndex = Val(tmpStrXData(k + 7))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmBKBoardStyle.tmLocationOffset = Val(tmpStrXData(k + 8))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmRowItemFont.tmFontName = Val(tmpStrXData(k + 9))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmRowItemFont.tmFontBold = tmpStrXData(k + 10)
+                    mBKBoard.m_BKBoardStyleInfo(i).tmRowItemFont.tmFontSizeIndex = Val(tmpStrXData(k + 11))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmRowItemFont.tmFontColorIndex = Val(tmpStrXData(k + 12))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmRowItemFont.tmBKItemAlignH = Val(tmpStrXData(k + 13))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmRowItemFont.tmItem1Adjust = Val(tmpStrXData(k + 14))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmRowItemFont.tmItem2Adjust = Val(tmpStrXData(k + 15))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmRowContentFont.tmFontName = Val(tmpStrXData(k + 16))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmRowContentFont.tmFontBold = tmpStrXData(k + 17)
+                    mBKBoard.m_BKBoardStyleInfo(i).tmRowContentFont.tmFontSizeIndex = Val(tmpStrXData(k + 18))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmRowContentFont.tmFontColorIndex = Val(tmpStrXData(k + 19))
+                    mBKBoard.m_BKBoardStyleInfo(i).tmRowContentFont.tmBKContentAlignH = Val(tmpStrXData(k + 20))
                     ' Advance past the 21 fixed entries to the next board style.
                     k = k + 21
                 Next
-            End With
         End If
 
 

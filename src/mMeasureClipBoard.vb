@@ -41,7 +41,7 @@ Module mMeasureClipBoard
                         objClass = Nothing
                     End If
                 Case EnumObjectSelect.mm_Line
-                    objClass = colLine.Item(Index).Item(tmpNumber.ToString)
+                    objClass = colLine(Index).Item(tmpNumber.ToString)
                     '↓0107
                     If objClass Is Nothing Then
                     ElseIf objClass.FlagMeasured = False Then
@@ -57,7 +57,7 @@ Module mMeasureClipBoard
                         objClass = Nothing
                     End If
                 Case EnumObjectSelect.mm_YokoTextBox
-                    objClass = colYokoTextBox.Item(Index).Item(tmpNumber.ToString)
+                    objClass = colYokoTextBox(Index).Item(tmpNumber.ToString)
                     If objClass Is Nothing Then
                     Else
                         DrawMetaYokoText(g, objClass, rectF)

@@ -450,4 +450,224 @@ Module mSettingFileReadAndWrite
         End With
     End Sub
 
+    ''' <summary>
+    ''' 旧版（ProVer3.01.04 より前）の RayoutSettings.ini の読み込み（cDrawPicture.ReadLayoutSettingInitialFile
+    ''' がバージョンで選ぶ）。FileOpen でバージョン名まで読んだ intFileNo の続きを読み、成否にかかわらず閉じる。
+    ''' </summary>
+    Public Function FirstReadLayoutSettingInitialFile(ByVal intFileNo As Integer, ByVal VerName As String) As Boolean
+        Return ReadOldLayoutSettingFile(intFileNo, VerName)
+    End Function
+    Public Function SecondReadLayoutSettingInitialFile(ByVal intFileNo As Integer, ByVal VerName As String) As Boolean
+        Return ReadOldLayoutSettingFile(intFileNo, VerName)
+    End Function
+    Public Function ThirdReadLayoutSettingInitialFile(ByVal intFileNo As Integer, ByVal VerName As String) As Boolean
+        Return ReadOldLayoutSettingFile(intFileNo, VerName)
+    End Function
+    Public Function FifthReadLayoutSettingInitialFile(ByVal intFileNo As Integer, ByVal VerName As String) As Boolean
+        Return ReadOldLayoutSettingFile(intFileNo, VerName)
+    End Function
+    Public Function SixthReadLayoutSettingInitialFile(ByVal intFileNo As Integer, ByVal VerName As String) As Boolean
+        Return ReadOldLayoutSettingFile(intFileNo, VerName)
+    End Function
+
+    ''' <summary>
+    ''' 並びは ReadLayout と同じで、古い版にない項目を除く：用紙は4種（ProVer2.03.17 から10種とユーザー定義用紙）、
+    ''' 日付の6項目は Ver1.10 から、写真番号の4項目は Ver1.20 から、豆図の項目は ProVer1.10 から。
+    ''' 罫線の形態とタイトル自動サイズは ReadLayout と同じく、あれば読む。
+    ''' </summary>
+    Private Function ReadOldLayoutSettingFile(ByVal f As Integer, ByVal VerName As String) As Boolean
+        Dim i, j, k As Integer
+        Dim PaperMax As Integer = If(IsVersionNameOver(VerName, "ProVer2.03.17"), 9, 3)
+        Try
+            InputText(f)                                                    'レイアウト名（旧）
+            FlagTYArray = InputBool(f)                                      '同型チェック配列
+            m_FlagPaperSize = Val(InputText(f))                             'A3チェック
+            TYFlag = Val(InputText(f))                                      'タテヨコチェック
+            m_FlagSelectedPaper = Val(InputText(f))                         '選択されたチェックボタン
+            m_SelectedPicSheetNum = Val(InputText(f))                       '選択されているコンボ
+            m_SelectedTabNum = Val(InputText(f))                            '選択されているタブ
+            For i = 0 To PaperMax                                           '余白
+                Lmargin(i) = Val(InputText(f))
+            Next
+            For i = 0 To PaperMax
+                Rmargin(i) = Val(InputText(f))
+            Next
+            For i = 0 To PaperMax
+                Umargin(i) = Val(InputText(f))
+            Next
+            For i = 0 To PaperMax
+                Dmargin(i) = Val(InputText(f))
+            Next
+            For i = 0 To PaperMax                                           '通し番号
+                tmNumberInfomation(i).tmFlagShowNumber = InputBool(f)
+            Next
+            For i = 0 To PaperMax
+                tmNumberInfomation(i).tmFlagTBSelect = InputBool(f)
+            Next
+            For i = 0 To PaperMax
+                tmNumberInfomation(i).tmFlagPosition = Val(InputText(f))
+            Next
+            For i = 0 To PaperMax
+                tmNumberInfomation(i).tmTBSpace = Val(InputText(f))
+            Next
+            For i = 0 To PaperMax
+                tmNumberInfomation(i).tmLRSpace = Val(InputText(f))
+            Next
+            For i = 0 To PaperMax
+                tmNumberInfomation(i).tmNumFontName = Val(InputText(f))
+            Next
+            For i = 0 To PaperMax
+                tmNumberInfomation(i).tmNumFontSize = Val(InputText(f))
+            Next
+
+            'スタイル内容
+            For i = 0 To 3
+                For k = 0 To PaperMax
+                    For j = 0 To 5
+                        tmLayoutName(i, j, k) = InputText(f)
+                    Next
+                    For j = 0 To 5
+                        With tmStyle(i, j, k)
+                            .tmTatenum = Val(InputText(f))
+                            .tmYokonum = Val(InputText(f))
+                            .tmHeadH = Val(InputText(f))
+                            .tmFootH = Val(InputText(f))
+                            .tmTitleH = Val(InputText(f))
+                            .tmCommentH = Val(InputText(f))
+                            .tmHPV = Val(InputText(f))
+                            .tmFPV = Val(InputText(f))
+                            .tmPPV = Val(InputText(f))
+                            .tmPPH = Val(InputText(f))
+                            .tmPCV = Val(InputText(f))
+                            .tmPCH = Val(InputText(f))
+                            .tmnRatio = Val(InputText(f))
+                            .tmPhotoMin = Val(InputText(f))
+                            .tmCommentMinW = Val(InputText(f))
+                            .tmCommentMaxW = Val(InputText(f))
+                            .tmFlagTitle = InputBool(f)
+                            .tmFlagComment = InputBool(f)
+                            .tmFlagHeader = InputBool(f)
+                            .tmFlagFooter = InputBool(f)
+                            .tmYohakuShow = InputBool(f)
+                            .tmKeisenShow = InputBool(f)
+                        End With
+                    Next
+                    For j = 0 To 5
+                        With tmStyle(i, j, k).tmPicFont
+                            .tmFontName = Val(InputText(f))
+                            .tmFontSize = Val(InputText(f))
+                            .tmStyle1 = Val(InputText(f))
+                            .tmStyle2 = Val(InputText(f))
+                            .tmStyleColor = Val(InputText(f))
+                        End With
+                    Next
+                    If IsVerNameOverVersion109(VerName) Then
+                        For j = 0 To 5
+                            With tmStyle(i, j, k).tmMamezuFont
+                                .tmStyle1 = Val(InputText(f))
+                                .tmStyle2 = Val(InputText(f))
+                                .tmStyleColor = Val(InputText(f))
+                                .tmAlignH = Val(InputText(f))
+                            End With
+                        Next
+                        For j = 0 To 5
+                            tmStyle(i, j, k).tmMamezuShow = InputBool(f)
+                        Next
+                    End If
+                    For j = 0 To 5
+                        InputLayoutFont(f, tmStyle(i, j, k).tmTitleFont)
+                    Next
+                    For j = 0 To 5
+                        InputLayoutFont(f, tmStyle(i, j, k).tmCommentFont)
+                    Next
+                    For j = 0 To 5
+                        InputLayoutFont(f, tmStyle(i, j, k).tmHeaderFont)
+                    Next
+                    For j = 0 To 5
+                        InputLayoutFont(f, tmStyle(i, j, k).tmFooterFont)
+                    Next
+                    For j = 0 To 5
+                        With tmStyle(i, j, k)
+                            If IsVersionNameOver(VerName, "Ver1.10") Then
+                                .tmTitleShowSelect = Val(InputText(f))
+                                .tmCommentShowSelect = Val(InputText(f))
+                                .tmFileExtention = Val(InputText(f))
+                                .tmPictureDateFormat = Val(InputText(f))
+                                .tmFlagDatePrefix = InputBool(f)
+                                .tmstrDatePrefix = InputText(f)
+                            End If
+                            If IsVersionNameOver(VerName, "Ver1.20") Then
+                                .tmstrPicNumFormatLeft = InputText(f)
+                                .tmstrPicNumFormatRight = InputText(f)
+                                .tmPicStartNum = Val(InputText(f))
+                                .tmPicNumFormat = Val(InputText(f))
+                            End If
+                        End With
+                    Next
+                Next
+            Next
+
+            If PaperMax = 9 Then
+                'ユーザー定義の用紙のパラメータ
+                m_UserPaperName = InputText(f)
+                mUserTate = Val(InputText(f))
+                mUserYoko = Val(InputText(f))
+            End If
+
+            'ノードスタイル（罫線端）とタイトル自動サイズ。ない版では呼び出し元の初期値のまま
+            Try
+                For i = 0 To 3
+                    For k = 0 To PaperMax
+                        For j = 0 To 5
+                            tmStyle(i, j, k).tmKeisenStyle2 = Val(InputText(f))
+                        Next
+                    Next
+                Next
+                For i = 0 To 3
+                    For k = 0 To PaperMax
+                        For j = 0 To 5
+                            tmStyle(i, j, k).tmTitleAutoSize = InputBool(f)
+                        Next
+                    Next
+                Next
+            Catch
+            End Try
+
+            FileClose(f)
+            '基本設定を取得
+            Call cDrawPicture.PublicVarInput()
+            Return True
+        Catch
+            FileClose(f)
+            Return False
+        End Try
+    End Function
+
+    Private Function InputText(ByVal f As Integer) As String
+        Dim Value As String = Nothing
+        Input(f, Value)
+        Return Value
+    End Function
+
+    Private Function InputBool(ByVal f As Integer) As Boolean
+        Dim Value As Boolean
+        Input(f, Value)
+        Return Value
+    End Function
+
+    Private Sub InputLayoutFont(ByVal f As Integer, ByRef Font As LayoutFont)
+        With Font
+            .tmFontName = Val(InputText(f))
+            .tmFontBold = InputBool(f)
+            .tmFontSize = Val(InputText(f))
+            .tmFontColor = Val(InputText(f))
+            .tmAlignH = Val(InputText(f))
+            .tmAlignV = Val(InputText(f))
+            .tmULine = InputBool(f)
+            .tmStyle1 = Val(InputText(f))
+            .tmStyle2 = Val(InputText(f))
+            .tmStyleColor = Val(InputText(f))
+        End With
+    End Sub
+
 End Module

@@ -1,0 +1,3 @@
+' Excelへの保存のヘルプ（frmExcelSave の Help から表示）
+Public Class frmExcelHelp
+End Class
