@@ -44,7 +44,6 @@ GpStatus GdipGetImageWidth(GpImage *, unsigned *);
 GpStatus GdipGetImageHeight(GpImage *, unsigned *);
 GpStatus GdipGetImagePixelFormat(GpImage *, int *);
 GpStatus GdipCreateBitmapFromScan0(int, int, int, int, void *, GpImage **);
-GpStatus GdipCloneBitmapAreaI(int, int, int, int, int, GpImage *, GpImage **);
 GpStatus GdipBitmapLockBits(GpImage *, const GpRect *, unsigned, int, BitmapData *);
 GpStatus GdipBitmapUnlockBits(GpImage *, BitmapData *);
 GpStatus GdipBitmapSetResolution(GpImage *, float, float);
@@ -117,7 +116,7 @@ typedef struct {
     void *cache, *cache2;        /* GpPen / GpBrush / GpFont + GpFontFamily */
     int w, h, bpp, stride, topdown, dirty; unsigned char *bits; uint32_t *pal;   /* bitmaps */
     int pen, brush, font, bitmap, textcolor, bkmode, stretchmode, polyfill, cx, cy, emf; /* DCs */
-    int index;                   /* find: next entry to return */
+    int index;                   /* a GetHdc DC: released for the current call */
 } Obj;
 static Obj T[NOBJ];
 static int stock_ready;
@@ -130,6 +129,7 @@ static int hnew(int kind, void *p) {
 static Obj *hget(intptr_t h) { intptr_t i = h - HBASE; return (i > 0 && i < NOBJ && T[i].kind) ? &T[i] : NULL; }
 static Obj *hkind(intptr_t h, int kind) { Obj *o = hget(h); return o && o->kind == kind ? o : NULL; }
 static int hof(Obj *o) { return HBASE + (int)(o - T); }
+void dib_sync(Obj *b);
 static int is_dc(Obj *o) { return o && (o->kind == K_GDC || o->kind == K_MEMDC || o->kind == K_WINDC); }
 static Obj *dcget(intptr_t h) { Obj *o = hget(h); return is_dc(o) ? o : NULL; }
 
@@ -238,14 +238,11 @@ static int bitmap_from(GpImage *img, double s) {
     unsigned w, h; GdipGetImageWidth(img, &w); GdipGetImageHeight(img, &h);
     int nw = (int)(w * s + 0.5), nh = (int)(h * s + 0.5); GpImage *b = NULL;
     if (nw < 1) nw = 1; if (nh < 1) nh = 1;
-    if (s == 1.0) { if (GdipCloneBitmapAreaI(0, 0, w, h, PF24RGB, img, &b)) return 0; }
-    else {
-        GpGraphics *g;
-        if (GdipCreateBitmapFromScan0(nw, nh, 0, PF24RGB, NULL, &b)) return 0;
-        GdipGetImageGraphicsContext(b, &g); GdipSetInterpolationMode(g, 7);
-        GdipDrawImageRectRectI(g, img, 0, 0, nw, nh, 0, 0, w, h, 2, NULL, NULL, NULL);
-        GdipDeleteGraphics(g);
-    }
+    GpGraphics *g;
+    if (GdipCreateBitmapFromScan0(nw, nh, 0, PF24RGB, NULL, &b)) return 0;
+    GdipGetImageGraphicsContext(b, &g); GdipSetInterpolationMode(g, s == 1.0 ? 5 : 7);
+    GdipDrawImageRectRectI(g, img, 0, 0, nw, nh, 0, 0, w, h, 2, NULL, NULL, NULL);
+    GdipDeleteGraphics(g);
     int hb = hnew(K_BITMAP, b);
     Obj *o = hget(hb); o->w = nw; o->h = nh; o->bpp = 24;
     return hb;
@@ -276,7 +273,6 @@ int GetOrientation(const char *file, int *o) {
 int SaveJpeg(const char *file, int hBitmap, int ResX, int Quality, int SubSampling) {
     (void)SubSampling;
     Obj *b = hkind(hBitmap, K_BITMAP); if (!b || !b->ptr) return -1;
-    extern void dib_sync(Obj *);
     dib_sync(b);
     if (ResX > 0) GdipBitmapSetResolution(b->ptr, (float)ResX, (float)ResX);
     unsigned q = (unsigned)Quality;
@@ -324,7 +320,6 @@ int GetTiffPicInfo(const char *file, PictureInfo *info, int page) {
     return w ? 0 : -1;
 }
 /* flips change the bitmap in place; rotations return a new handle (0 on failure) */
-void dib_sync(Obj *b);
 static int turn(int hBitmap, int type, int copy, int *w, int *h) {
     Obj *b = hkind(hBitmap, K_BITMAP); if (!b || !b->ptr) return 0;
     dib_sync(b);
@@ -433,7 +428,7 @@ static Obj *new_dc(int kind, void *g) { int h = hnew(kind, g); Obj *d = hget(h);
 /* A Graphics whose HDC is out (Graphics.GetHdc) refuses to draw; it is released for the call and taken
    again afterwards, as .NET still holds the HDC. */
 static GpGraphics *dc_begin(Obj *d) {
-    if (d->kind == K_GDC) { GpStatus (*rel)(void *, void *) = real("GdipReleaseDC"); rel(d->ptr, d->ptr); return d->ptr; }
+    if (d->kind == K_GDC) { GpStatus (*rel)(void *, void *) = real("GdipReleaseDC"); d->index = rel(d->ptr, d->ptr) == 0; return d->ptr; }
     if (d->kind == K_MEMDC) {
         Obj *b = hkind(d->bitmap, K_BITMAP);
         if (b && b->dirty) { if (d->ptr) GdipDeleteGraphics(d->ptr); d->ptr = NULL; dib_sync(b); }
@@ -443,7 +438,7 @@ static GpGraphics *dc_begin(Obj *d) {
     return NULL;
 }
 static void dc_end(Obj *d) {
-    if (d->kind == K_GDC) { void *again; GpStatus (*get)(void *, void **) = real("GdipGetDC"); get(d->ptr, &again); }
+    if (d->kind == K_GDC && d->index) { void *again; GpStatus (*get)(void *, void **) = real("GdipGetDC"); get(d->ptr, &again); d->index = 0; }
 }
 static uint32_t argb(int c) { return 0xFF000000u | (c & 0xFF) << 16 | (c & 0xFF00) | (c >> 16 & 0xFF); }
 static GpPen *pen_of(Obj *d) {
@@ -850,7 +845,7 @@ void RtlMoveMemory(void *d, void *s, int n) {
     if (d && s && n > 0) memmove(d, s, (size_t)n);
 }
 int lstrlenA(int p) { const char *s = resolve((void *)(intptr_t)p); return s && (uintptr_t)s != (uintptr_t)p ? (int)strlen(s) : 0; }
-char *lstrcpyA(char *d, void *s) { const char *src = resolve(s); if (d && src) strcpy(d, src); return d; }
+char *lstrcpyA(char *d, void *s) { const char *src = resolve(s); if (d && src && src != s) strcpy(d, src); return d; }
 void *GetModuleHandleA(const char *name) { (void)name; return dlopen(NULL, RTLD_LAZY); }
 void *GetProcAddress(void *mod, const char *name) { (void)mod; Dl_info i; dladdr((void *)GetProcAddress, &i); void *h = dlopen(i.dli_fname, RTLD_LAZY | RTLD_NOLOAD); return h ? dlsym(h, name) : NULL; }
 int IsWow64Process(void *proc, int *wow) { (void)proc; *wow = 0; return 1; }   /* a 64-bit process is not WOW64 */
@@ -912,14 +907,15 @@ int SHFileOperationA(SHFILEOPSTRUCTA *op) {
     char *from = unix_path(op->from), *to = unix_path(op->to); int err = 0;
     op->aborted = 0;
     if (op->func == 2) {
-        char *slash = strrchr(from, '/'), *pat = slash ? slash + 1 : from; struct stat st;
+        char *slash = strrchr(from, '/'), *pat = slash ? slash + 1 : from, *dir = slash ? from : "."; struct stat st;
         int todir = !stat(to, &st) && S_ISDIR(st.st_mode);
         if (strpbrk(pat, "*?")) {
-            *slash = 0; DIR *d = opendir(from); struct dirent *e;
+            if (slash) *slash = 0;
+            DIR *d = opendir(*dir ? dir : "/"); struct dirent *e;
             if (!d) err = 1;
             while (d && (e = readdir(d))) {
                 if (!strcmp(e->d_name, ".") || !strcmp(e->d_name, "..") || fnmatch(pat, e->d_name, 0)) continue;
-                char *a, *b; if (asprintf(&a, "%s/%s", from, e->d_name) < 0 || asprintf(&b, "%s/%s", to, e->d_name) < 0) { err = 1; break; }
+                char *a, *b; if (asprintf(&a, "%s/%s", dir, e->d_name) < 0 || asprintf(&b, "%s/%s", to, e->d_name) < 0) { err = 1; break; }
                 err |= copy_path(a, b); free(a); free(b);
             }
             if (d) closedir(d);
@@ -977,6 +973,7 @@ int DocumentPropertiesA(int hwnd, int h, const char *name, void *out, void *in, 
 /* DC_PAPERS, DC_DUPLEX, DC_ENUMRESOLUTIONS, DC_COLORDEVICE */
 int DeviceCapabilitiesA(const char *dev, const char *port, int idx, void *out, void *dm) {
     (void)dev; (void)port; (void)dm;
+    if (!(uint32_t)(uintptr_t)out) out = NULL;           /* ByVal 0 from an Integer parameter */
     static const short papers[] = {9, 13};                 /* A4, B5 */
     static const int res[] = {600, 600, 300, 300};
     switch (idx) {
@@ -1052,7 +1049,7 @@ int RegCloseKey(int h) { Obj *k = hkind(h, K_REGKEY); if (!k) return 6; obj_free
 int RegSetValueExA(int h, const char *name, int res, int type, void *data, int cb) {
     (void)res; (void)cb; Obj *k = hkind(h, K_REGKEY); if (!k) return 6; reg_load();
     char buf[32]; const char *v;
-    if (type == 4) { int *ip = resolve(data); snprintf(buf, sizeof buf, "%d", ip ? *ip : 0); v = buf; } else v = data ? data : "";
+    if (type == 4) { int *ip = resolve((void *)(intptr_t)(int)(intptr_t)data); snprintf(buf, sizeof buf, "%d", ip ? *ip : 0); v = buf; } else v = data ? data : "";
     int i = reg_find(k->text, name ? name : "");
     if (i < 0) { reg = realloc(reg, sizeof *reg * (nreg + 1)); i = nreg++; reg[i] = (RegLine){strdup(k->text), strdup(name ? name : ""), NULL, 0}; }
     free(reg[i].data); reg[i].data = strdup(v); reg[i].type = type;
