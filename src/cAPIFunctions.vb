@@ -146,7 +146,7 @@ Module cAPIFunctions
     Public Declare Function SendMessageCharFormat Lib "user32" Alias "SendMessageA" (ByVal hwnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByRef lParam As CharFormat) As Integer
     Public Declare Function SendMessageRectangle Lib "user32" Alias "SendMessageA" (ByVal hwnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByRef lParam As RECTEx) As Integer
     Public Declare Function SendMessageByRefInt Lib "user32" Alias "SendMessageA" (ByVal hwnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByRef lParam As Integer) As Integer
-    Public Declare Function DrawTextExLong Lib "user32" Alias "DrawTextExA" (ByVal hdc As Integer, ByVal lpsz As String, ByVal n As Integer, ByRef lpRect As RECTEx, ByVal un As Integer, ByVal lpDrawTextParams As Integer) As Integer
+    Public Declare Function DrawTextExLong Lib "user32" Alias "DrawTextExA" (ByVal hdc As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal lpsz As String, ByVal n As Integer, ByRef lpRect As RECTEx, ByVal un As Integer, ByVal lpDrawTextParams As Integer) As Integer
     Public Declare Function FillRect Lib "user32" (ByVal hdc As Integer, ByRef lpRect As RECTEx, ByVal hBrush As Integer) As Integer
     Public Declare Function SetRect Lib "user32" (ByRef lpRect As RECTEx, ByVal X1 As Integer, ByVal Y1 As Integer, ByVal X2 As Integer, ByVal Y2 As Integer) As Integer
     Public Declare Function SetRectEmpty Lib "user32" (ByRef lpRect As RECTEx) As Integer
@@ -178,8 +178,8 @@ Module cAPIFunctions
     Public Declare Function SetROP2 Lib "gdi32" (ByVal hdc As Integer, ByVal nDrawMode As Integer) As Integer
     Public Declare Function CreatePen Lib "gdi32" (ByVal nPenStyle As Integer, ByVal nWidth As Integer, ByVal crColor As Integer) As Integer
     Public Declare Function CreateSolidBrush Lib "gdi32" (ByVal crColor As Integer) As Integer
-    Public Declare Function CreateFont Lib "gdi32" Alias "CreateFontA" (ByVal nHeight As Integer, ByVal nWidth As Integer, ByVal nEscapement As Integer, ByVal nOrientation As Integer, ByVal fnWeight As Integer, ByVal fdwItalic As Integer, ByVal fdwUnderline As Integer, ByVal fdwStrikeOut As Integer, ByVal fdwCharSet As Integer, ByVal fdwOutputPrecision As Integer, ByVal fdwClipPrecision As Integer, ByVal fdwQuality As Integer, ByVal fdwPitchAndFamily As Integer, ByVal lpszFace As String) As Integer
-    Public Declare Function GetTextExtentPoint32 Lib "gdi32" Alias "GetTextExtentPoint32A" (ByVal hdc As Integer, ByVal lpsz As String, ByVal cbString As Integer, ByRef lpSize As Size) As Integer
+    Public Declare Function CreateFont Lib "gdi32" Alias "CreateFontA" (ByVal nHeight As Integer, ByVal nWidth As Integer, ByVal nEscapement As Integer, ByVal nOrientation As Integer, ByVal fnWeight As Integer, ByVal fdwItalic As Integer, ByVal fdwUnderline As Integer, ByVal fdwStrikeOut As Integer, ByVal fdwCharSet As Integer, ByVal fdwOutputPrecision As Integer, ByVal fdwClipPrecision As Integer, ByVal fdwQuality As Integer, ByVal fdwPitchAndFamily As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal lpszFace As String) As Integer
+    Public Declare Function GetTextExtentPoint32 Lib "gdi32" Alias "GetTextExtentPoint32A" (ByVal hdc As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal lpsz As String, ByVal cbString As Integer, ByRef lpSize As Size) As Integer
     Public Declare Function MoveToEx Lib "gdi32" (ByVal hdc As Integer, ByVal x As Integer, ByVal y As Integer, ByRef lpPoint As Point) As Integer
     Public Declare Function LineTo Lib "gdi32" (ByVal hdc As Integer, ByVal x As Integer, ByVal y As Integer) As Integer
     Public Declare Function RectangleEx Lib "gdi32" Alias "Rectangle" (ByVal hdc As Integer, ByVal X1 As Integer, ByVal Y1 As Integer, ByVal X2 As Integer, ByVal Y2 As Integer) As Integer
@@ -189,10 +189,10 @@ Module cAPIFunctions
     Public Declare Function ExcludeClipRect Lib "gdi32" (ByVal hdc As Integer, ByVal X1 As Integer, ByVal Y1 As Integer, ByVal X2 As Integer, ByVal Y2 As Integer) As Integer
     Private Declare Function IntersectClipRect Lib "gdi32" (ByVal hdc As Integer, ByVal X1 As Integer, ByVal Y1 As Integer, ByVal X2 As Integer, ByVal Y2 As Integer) As Integer
     Public Declare Function SelectClipRgn Lib "gdi32" (ByVal hdc As Integer, ByVal hRgn As Integer) As Integer
-    Public Declare Function GetEnhMetaFile Lib "gdi32" Alias "GetEnhMetaFileA" (ByVal lpszMetaFile As String) As Integer
-    Public Declare Function CopyEnhMetaFile Lib "gdi32" Alias "CopyEnhMetaFileA" (ByVal hemfSrc As Integer, ByVal lpszFile As String) As Integer
+    Public Declare Function GetEnhMetaFile Lib "gdi32" Alias "GetEnhMetaFileA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpszMetaFile As String) As Integer
+    Public Declare Function CopyEnhMetaFile Lib "gdi32" Alias "CopyEnhMetaFileA" (ByVal hemfSrc As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal lpszFile As String) As Integer
     Public Declare Function DeleteEnhMetaFile Lib "gdi32" (ByVal hemf As Integer) As Integer
-    Public Declare Function CreateEnhMetaFile Lib "gdi32" Alias "CreateEnhMetaFileA" (ByVal hdcRef As Integer, ByVal lpFileName As String, ByRef lpRect As RECTEx, ByVal lpDescription As String) As Integer
+    Public Declare Function CreateEnhMetaFile Lib "gdi32" Alias "CreateEnhMetaFileA" (ByVal hdcRef As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String, ByRef lpRect As RECTEx, <MarshalAs(UnmanagedType.LPStr)> ByVal lpDescription As String) As Integer
     Public Declare Function CloseEnhMetaFile Lib "gdi32" (ByVal hdc As Integer) As Integer
     Private Declare Function PlayEnhMetaFile Lib "gdi32" (ByVal hdc As Integer, ByVal hemf As Integer, ByRef lpRect As RECTEx) As Integer
     Private Declare Function GetEnhMetaFileHeader Lib "gdi32" (ByVal hemf As Integer, ByVal cbBuffer As Integer, ByRef lpemh As ENHMETAHEADER) As Integer
@@ -202,17 +202,17 @@ Module cAPIFunctions
     Public Declare Sub CopyMemory Lib "kernel32" Alias "RtlMoveMemory" (ByVal Destination As Integer, ByVal Source As IntPtr, ByVal Length As Integer)
     Public Declare Function lstrlenAnsi Lib "kernel32" Alias "lstrlenA" (ByVal lpString As Integer) As Integer
     Public Declare Function lstrcpyAnsi Lib "kernel32" Alias "lstrcpyA" (ByVal lpString1 As String, ByVal lpString2 As IntPtr) As Integer
-    Public Declare Function FindFirstFile Lib "kernel32" Alias "FindFirstFileA" (ByVal lpFileName As String, ByRef lpFindFileData As tagWIN32_FIND_DATA) As Integer
+    Public Declare Function FindFirstFile Lib "kernel32" Alias "FindFirstFileA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String, ByRef lpFindFileData As tagWIN32_FIND_DATA) As Integer
     Public Declare Function FindNextFile Lib "kernel32" Alias "FindNextFileA" (ByVal hFindFile As Integer, ByRef lpFindFileData As tagWIN32_FIND_DATA) As Integer
     Public Declare Function FindClose Lib "kernel32" (ByVal hFindFile As Integer) As Integer
-    Public Declare Function GetModuleHandle Lib "kernel32" Alias "GetModuleHandleA" (ByVal lpModuleName As String) As IntPtr
-    Public Declare Function GetProcAddress Lib "kernel32" (ByVal hModule As IntPtr, ByVal lpProcName As String) As IntPtr
+    Public Declare Function GetModuleHandle Lib "kernel32" Alias "GetModuleHandleA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpModuleName As String) As IntPtr
+    Public Declare Function GetProcAddress Lib "kernel32" (ByVal hModule As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal lpProcName As String) As IntPtr
     Public Declare Function IsWow64Process Lib "kernel32" (ByVal hProcess As IntPtr, ByRef Wow64Process As Boolean) As Boolean
 #End Region
 
 #Region "shell32"
     Public Declare Function SHFileOperation Lib "shell32" Alias "SHFileOperationA" (ByRef lpFileOp As SHFILEOPSTRUCT) As Integer
-    Public Declare Function ShellExecute Lib "shell32" Alias "ShellExecuteA" (ByVal hwnd As IntPtr, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer) As Integer
+    Public Declare Function ShellExecute Lib "shell32" Alias "ShellExecuteA" (ByVal hwnd As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal lpOperation As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpFile As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpParameters As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpDirectory As String, ByVal nShowCmd As Integer) As Integer
     Public Declare Function SHGetSpecialFolderPath Lib "shell32" Alias "SHGetSpecialFolderPathA" (ByVal hwndOwner As Integer, ByVal lpszPath As String, ByVal nFolder As Integer, ByVal fCreate As Integer) As Integer
 #End Region
 

@@ -100,8 +100,8 @@ Partial Module cAlbum1
 
             If cPageAttribute.GetFlagHeader(ThisPageNum) = True Then
                 '読み込んだページのヘッダーがオンだった
-                If Not (((frmAlbum.TextHeader.Item(0))) Is Nothing) Then
-                    CType(frmAlbum.TextHeader.Item(0), RichTextBox).Text = String.Empty
+                If Not (((frmAlbum.TextHeader(0))) Is Nothing) Then
+                    CType(frmAlbum.TextHeader(0), RichTextBox).Text = String.Empty
                 End If
             End If
 
@@ -110,8 +110,8 @@ Partial Module cAlbum1
 
                 If cPageAttribute.GetFlagHeader(ThisPageNum + 1) = True Then
                     '２ページ目のヘッダーがオンだった
-                    If Not (((frmAlbum.TextHeader.Item(1))) Is Nothing) Then
-                        CType(frmAlbum.TextHeader.Item(1), RichTextBox).Text = String.Empty
+                    If Not (((frmAlbum.TextHeader(1))) Is Nothing) Then
+                        CType(frmAlbum.TextHeader(1), RichTextBox).Text = String.Empty
                     End If
                 End If
 
@@ -130,8 +130,8 @@ Partial Module cAlbum1
 
             If cPageAttribute.GetFlagFooter(ThisPageNum) = True Then
                 '読み込んだページのフッターがオンだった
-                If Not (((frmAlbum.TextFooter.Item(0))) Is Nothing) Then
-                    CType(frmAlbum.TextFooter.Item(0), RichTextBox).Text = String.Empty
+                If Not (((frmAlbum.TextFooter(0))) Is Nothing) Then
+                    CType(frmAlbum.TextFooter(0), RichTextBox).Text = String.Empty
                 End If
             End If
 
@@ -140,8 +140,8 @@ Partial Module cAlbum1
 
                 If cPageAttribute.GetFlagHeader(ThisPageNum + 1) = True Then
                     '２ページ目のヘッダーがオンだった
-                    If Not (((frmAlbum.TextFooter.Item(1))) Is Nothing) Then
-                        CType(frmAlbum.TextFooter.Item(1), RichTextBox).Text = String.Empty
+                    If Not (((frmAlbum.TextFooter(1))) Is Nothing) Then
+                        CType(frmAlbum.TextFooter(1), RichTextBox).Text = String.Empty
                     End If
                 End If
 
@@ -168,7 +168,7 @@ Partial Module cAlbum1
                     ReDim Preserve HeaderArray(ThisPageNum)
                     ReDim Preserve RTFHeaderArray(ThisPageNum)
                 End If
-                VerticalAlignment(HeaderArray(ThisPageNum), .TextHeader.Item(FirstPageNum), FirstPageNum, TextBoxType.HeaderType, -1, True)
+                VerticalAlignment(HeaderArray(ThisPageNum), .TextHeader(FirstPageNum), FirstPageNum, TextBoxType.HeaderType, -1, True)
             End If
 
             If LayoutType <> LayoutPage.SinglePage And FlagTgt = True Then
@@ -182,7 +182,7 @@ Partial Module cAlbum1
                         ReDim Preserve HeaderArray(ThisPageNum + 1)
                         ReDim Preserve RTFHeaderArray(ThisPageNum + 1)
                     End If
-                    VerticalAlignment(HeaderArray(ThisPageNum + 1), .TextHeader.Item(1), 1, TextBoxType.HeaderType, -1, True)
+                    VerticalAlignment(HeaderArray(ThisPageNum + 1), .TextHeader(1), 1, TextBoxType.HeaderType, -1, True)
                 End If
 
             End If
@@ -196,7 +196,7 @@ Partial Module cAlbum1
                     ReDim Preserve FooterArray(ThisPageNum)
                     ReDim Preserve RTFFooterArray(ThisPageNum)
                 End If
-                VerticalAlignment(FooterArray(ThisPageNum), .TextFooter.Item(FirstPageNum), FirstPageNum, TextBoxType.FooterType, -1, True)
+                VerticalAlignment(FooterArray(ThisPageNum), .TextFooter(FirstPageNum), FirstPageNum, TextBoxType.FooterType, -1, True)
             End If
 
             If LayoutType <> LayoutPage.SinglePage And FlagTgt = True Then
@@ -208,7 +208,7 @@ Partial Module cAlbum1
                         ReDim Preserve FooterArray(ThisPageNum + 1)
                         ReDim Preserve RTFFooterArray(ThisPageNum + 1)
                     End If
-                    VerticalAlignment(FooterArray(ThisPageNum + 1), .TextFooter.Item(1), 1, TextBoxType.FooterType, -1, True)
+                    VerticalAlignment(FooterArray(ThisPageNum + 1), .TextFooter(1), 1, TextBoxType.FooterType, -1, True)
                 End If
 
             End If
@@ -377,14 +377,14 @@ Partial Module cAlbum1
         With frmAlbum
 
             If cPageAttribute.GetFlagHeader(ThisPageNum) = True Then
-                If Not (.TextHeader.Item(0) Is Nothing) Then
-                    CType(.TextHeader.Item(0), RichTextBox).Text = String.Empty
+                If Not (.TextHeader(0) Is Nothing) Then
+                    CType(.TextHeader(0), RichTextBox).Text = String.Empty
                 End If
             End If
 
             If LayoutType <> LayoutPage.SinglePage And FlagTgt = True Then
                 If cPageAttribute.GetFlagHeader(ThisPageNum + 1) = True Then
-                    If Not (.TextHeader.Item(1) Is Nothing) Then
+                    If Not (.TextHeader(1) Is Nothing) Then
                         CType(.TextHeader(1), RichTextBox).Text = String.Empty
                     End If
                 End If
@@ -401,8 +401,8 @@ Partial Module cAlbum1
 
             If cPageAttribute.GetFlagFooter(ThisPageNum) = True Then
                 '読み込んだページのフッターがオンだった
-                If Not (.TextFooter.Item(0) Is Nothing) Then
-                    CType(.TextFooter.Item(0), RichTextBox).Text = String.Empty
+                If Not (.TextFooter(0) Is Nothing) Then
+                    CType(.TextFooter(0), RichTextBox).Text = String.Empty
                 End If
             End If
 
@@ -410,8 +410,8 @@ Partial Module cAlbum1
                 '見開きレイアウト　両ページを同時読み込み
                 If cPageAttribute.GetFlagHeader(ThisPageNum + 1) = True Then
                     '２ページ目のヘッダーがオンだった
-                    If Not (.TextFooter.Item(1) Is Nothing) Then
-                        CType(.TextFooter.Item(1), RichTextBox).Text = String.Empty
+                    If Not (.TextFooter(1) Is Nothing) Then
+                        CType(.TextFooter(1), RichTextBox).Text = String.Empty
                     End If
                 End If
             End If
@@ -426,8 +426,8 @@ Partial Module cAlbum1
 
             If cPageAttribute.GetFlagHeader(ThisPageNum) = True Then
                 '読み込んだページのヘッダーがオンだった
-                If .TextHeader.Item(0) Is Nothing = False Then
-                    VerticalAlignment(HeaderArray(ThisPageNum), .TextHeader.Item(0), FirstPageNum, TextBoxType.HeaderType, -1, True)
+                If .TextHeader(0) Is Nothing = False Then
+                    VerticalAlignment(HeaderArray(ThisPageNum), .TextHeader(0), FirstPageNum, TextBoxType.HeaderType, -1, True)
                 End If
             End If
 
@@ -435,8 +435,8 @@ Partial Module cAlbum1
                 '見開きレイアウト　両ページを同時読み込み
                 If cPageAttribute.GetFlagHeader(ThisPageNum + 1) = True Then
                     '２ページ目のヘッダーがオンだった
-                    If .TextHeader.Item(1) Is Nothing = False Then
-                        VerticalAlignment(HeaderArray(ThisPageNum + 1), .TextHeader.Item(1), 1, TextBoxType.HeaderType, -1, True)
+                    If .TextHeader(1) Is Nothing = False Then
+                        VerticalAlignment(HeaderArray(ThisPageNum + 1), .TextHeader(1), 1, TextBoxType.HeaderType, -1, True)
                     End If
                 End If
             End If
@@ -444,8 +444,8 @@ Partial Module cAlbum1
 
             If cPageAttribute.GetFlagFooter(ThisPageNum) = True Then
                 '読み込んだページのフッターがオンだった
-                If .TextFooter.Item(0) Is Nothing = False Then
-                    VerticalAlignment(FooterArray(ThisPageNum), .TextFooter.Item(0), FirstPageNum, TextBoxType.FooterType, -1, True)
+                If .TextFooter(0) Is Nothing = False Then
+                    VerticalAlignment(FooterArray(ThisPageNum), .TextFooter(0), FirstPageNum, TextBoxType.FooterType, -1, True)
                 End If
             End If
 
@@ -454,8 +454,8 @@ Partial Module cAlbum1
 
                 If cPageAttribute.GetFlagFooter(ThisPageNum + 1) = True Then
                     '２ページ目のフッターがオンだった
-                    If .TextFooter.Item(1) Is Nothing = False Then
-                        VerticalAlignment(FooterArray(ThisPageNum + 1), .TextFooter.Item(1), 1, TextBoxType.FooterType, -1, True)
+                    If .TextFooter(1) Is Nothing = False Then
+                        VerticalAlignment(FooterArray(ThisPageNum + 1), .TextFooter(1), 1, TextBoxType.FooterType, -1, True)
                     End If
                 End If
 

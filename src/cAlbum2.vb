@@ -159,7 +159,7 @@ Module cAlbum2
 	''' Win32 colour values are laid out as 0x00BBGGRR, so ToColor(255) gives red. FromColor is the
 	''' inverse.
 	''' </summary>
-	Public Function ToColor(ByVal RGB As Integer) As Color
+	<System.Runtime.CompilerServices.Extension> Public Function ToColor(ByVal RGB As Integer) As Color
 		Return ColorTranslator.FromWin32(RGB)
 	End Function
 	

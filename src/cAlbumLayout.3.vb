@@ -835,7 +835,7 @@ Partial Module cAlbumLayout
                     ' With FlgTYArray the outer loop walks columns, so the index is column * PCV +
                     ' row; otherwise it is row * PCH + column. In a 2 x 3 grid, row 1, column 2 is
                     ' index 7 column-major and index 5 row-major.
-                    If FlgTYArray = True Then
+                    If FlagTYArray = True Then
                         For StT = 1 To PCH
                             For YokoTmp = 1 To PCV
                                 tCg = CSng(StT - 1) * tHbai + picPos
@@ -967,7 +967,7 @@ Partial Module cAlbumLayout
                     ' inside each cell.
                     KANo2 = PTmp_T + H1 + ThPv
                     Call mSetPicTCPos.SetPicAndTCPos(wPageNum, PCL, TmP_L, PCHL, W1, TmP_W, picPos, ptcPos)
-                    If FlgTYArray = True Then
+                    If FlagTYArray = True Then
                         For StT = 1 To PCH
                             For YokoTmp = 1 To PCV
                                 tCg = CSng(StT - 1) * tHbai + picPos
@@ -1082,7 +1082,7 @@ Partial Module cAlbumLayout
                     ' Cell height sums title band, photo, comment spacing, comment and the row
                     ' gap.
                     KANo2 = ThPv + H1 + ComHpv + PPVP + PTmp_T
-                    If FlgTYArray = True Then
+                    If FlagTYArray = True Then
                         For StT = 1 To PCH
                             For YokoTmp = 1 To PCV
                                 tCg = CSng(StT - 1) * tHbai + PCL + TmP_L
@@ -1200,7 +1200,7 @@ Partial Module cAlbumLayout
                     End If
                     tHbai = W1 + PeG
                     KANo2 = ThPv + H1 + ComHpv + PPVP + PTmp_T
-                    If FlgTYArray = True Then
+                    If FlagTYArray = True Then
                         For StT = 1 To PCH
                             For YokoTmp = 1 To PCV
                                 '4-1-1

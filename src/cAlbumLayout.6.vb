@@ -151,7 +151,7 @@ Partial Module cAlbumLayout
                 ' User paper takes mUserYoko as the portrait width and mUserTate as the portrait
                 ' height, and a landscape page swaps them. In single-page layout only the left
                 ' page's orientation counts.
-                If m_FlagPaperSize <> cPublicVar.emFlagPaperSize.User Then
+                If m_FlagPaperSize <> cPublicVar.PaperSize.paperOthers Then
                     If LeftFlagPage = cPublicVar.emFlagPage.Tate Then
                         PageW = 210
                         pageH = 297  'その枚数分の基準幅
@@ -169,7 +169,7 @@ Partial Module cAlbumLayout
                     End If
                 End If
             Case Else
-                If m_FlagPaperSize <> cPublicVar.emFlagPaperSize.User Then
+                If m_FlagPaperSize <> cPublicVar.PaperSize.paperOthers Then
                     ' Two portrait pages sit side by side: two widths plus the gap, 210 + 210 +
                     ' KomaMargin.
                     If LeftFlagPage = cPublicVar.emFlagPage.Tate And RightFlagPage = cPublicVar.emFlagPage.Tate Then

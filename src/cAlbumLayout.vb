@@ -5,7 +5,7 @@ Imports PIcture_Management
 Imports System.Drawing.Printing
 Imports System.Drawing
 Imports Excel = Microsoft.Office.Interop.Excel
-Imports Interop.XlsxReport
+Imports XlsxReport
 Imports System.Runtime.InteropServices.Marshal
 Imports System.Management
 

@@ -523,7 +523,6 @@ Module cAlbumMamezuArray
             ' extension matches nothing: MamType keeps its default of Bitmap and lPictureSource
             ' stays 0.
             Case ".JPEG", ".JPG", ".BMP", ".GIF", ".PNG", ".TIF", ".TIFF"
-                lPictureSource = cDrawPicture.DrawPic(strFilePath, lPicturePtr)
                 lPictureSource = cDrawPicture.DrawPic(strFilePath, lPicturePtr, 0, 0, bPictureChanged)
                 MamType = MamezuFileType.MM_MamezuBitmap
             Case ".EMF"

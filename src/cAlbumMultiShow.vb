@@ -5,7 +5,7 @@ Imports VB = Microsoft.VisualBasic
 Imports Microsoft.Win32
 Imports CustomTabControl
 Imports System.Net.Sockets
-Imports Interop.Excel
+Imports Excel = Microsoft.Office.Interop.Excel
 Imports IxvoRia.cDrawPicture
 
 Partial Module cAlbumMultiShow

@@ -18,14 +18,14 @@ Partial Module cAlbumObjectArray
 
 
         '画面上の写真、目標図を削除
-        If Index = cAlbum1.e_MokuhyoIndex Then  '目標図だったら
+        If Index = cAlbumObject.MamezuIndex Then  '目標図だったら
             ' Target drawing files for the whole range are deleted before the per-slot loop clears
             ' their entries.
             Call cAlbumMamezuDraw.DeleteMamezuFile(startNum, endNum)
         End If
 
         For i = startNum To endNum
-            If Index = cAlbum1.e_PictureIndex Then  '目標図以外だったら
+            If Index = cAlbumObject.AlbumIndex Then  '目標図以外だったら
                 With m_AlbumThumbBitmap(i)
 
                     '写真のサムネールの領域を開放
@@ -198,7 +198,7 @@ Partial Module cAlbumObjectArray
         ' NKosu = 3, NEnd = 10 moves slot 7 to 10, 6 to 9 and so on down to 3 to 6, leaving slots
         ' 3 to 5 for the new pictures.
         For i = NEnd To NStart + NKosu + 1 Step -1
-            If Index = cAlbum1.e_PictureIndex Then
+            If Index = cAlbumObject.AlbumIndex Then
                 '画像データを移動
                 m_AlbumThumbBitmap(i) = m_AlbumThumbBitmap(i - NKosu)
                 ' The extra checks keep i and i - NKosu inside the size-rate and alignment arrays;
@@ -381,7 +381,7 @@ Partial Module cAlbumObjectArray
 
             ' Target drawings keep their own show flag, file name and size per slot, moved in step
             ' with their annotations.
-            If Index = cAlbum1.e_MokuhyoIndex Then
+            If Index = cAlbumObject.MamezuIndex Then
                 '目標図
                 MamezuShowArray(i) = MamezuShowArray(i - NKosu)
                 MamezuPicArray(i) = MamezuPicArray(i - NKosu)
@@ -478,7 +478,7 @@ Partial Module cAlbumObjectArray
         ' later slots by the loop above, and DeleteObject is not called on the handle before it is
         ' set to 0.
         For i = NStart + 1 To NStart + NKosu
-            If Index = cAlbum1.e_PictureIndex Then
+            If Index = cAlbumObject.AlbumIndex Then
                 m_AlbumThumbBitmap(i).hBitmap = 0
                 m_AlbumThumbBitmap(i).strFileName = String.Empty
                 m_PicSizeRates(i) = EnumPicSizeRate.mm_Rate1
@@ -508,7 +508,7 @@ Partial Module cAlbumObjectArray
             LeadArray(Index, i) = 0
             AddLineArray(Index, i) = 0
 
-            If Index = cAlbum1.e_MokuhyoIndex Then
+            If Index = cAlbumObject.MamezuIndex Then
                 '目標図
                 MamezuShowArray(i) = False
                 MamezuPicArray(i) = String.Empty

@@ -517,7 +517,7 @@ Partial Module cAlbumObjectArray
             j = srcGroup.MemberNum
             For Z = 0 To j - 1
                 .MemberObjNum(Z) = srcGroup.MemberObjNum(Z)
-                .MemberObjType(Z) = srcGroup.MemberObjType(Z)
+                .MemberClass(Z) = srcGroup.MemberClass(Z)
             Next
             .FlagBKBoard = srcGroup.FlagBKBoard
         End With
@@ -536,11 +536,10 @@ Partial Module cAlbumObjectArray
             .SubLineAngle = srcMeasure.SubLineAngle
             .OldSubLineAngle = srcMeasure.OldSubLineAngle
 
-            ' Points and their stagger flags are read for the source's Col entries, using slots 0
-            ' to Col - 1.
+            ' Measure texts and their stagger flags are read for the source's Col entries, using
+            ' slots 0 to Col - 1.
             For Z = 0 To srcMeasure.Col - 1
-                .X(Z) = srcMeasure.X(Z)
-                .Y(Z) = srcMeasure.Y(Z)
+                .Measure(Z) = srcMeasure.Measure(Z)
                 .FlagStaggered(Z) = srcMeasure.FlagStaggered(Z)
             Next
 

@@ -129,7 +129,7 @@ Partial Module cAlbumObjectArray
             ' Size, row and content lists are copied as exactly 7 entries (0 to 6), so both boards
             ' need at least that many.
             For i = 0 To 6
-                .BKBoardSizeList(i) = srcBKBoard.BKBoardSizeList(i)
+                .RowDesign(i) = srcBKBoard.RowDesign(i)
             Next
 
             .RatioIndex = srcBKBoard.RatioIndex

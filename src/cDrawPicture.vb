@@ -10,7 +10,7 @@ Module cDrawPicture
     ''' Declare without Ansi or Unicode marshals String as ANSI. Handles and pointers in these calls
     ''' are held in 32-bit Integer values.
     ''' </summary>
-    Declare Function JPGPictureDraw Lib "albumjpegNET1.dll" Alias "JPEGGetPicture" (ByVal FileSTR As String, ByRef hBitmap As Integer, ByVal PicW As Integer, ByVal PicH As Integer, ByVal flags As Integer, ByRef bW As Integer, ByRef bH As Integer, ByRef bitCount As Integer, ByRef Orientation As Integer) As Integer
+    Declare Function JPGPictureDraw Lib "albumjpegNET1.dll" Alias "JPEGGetPicture" (<MarshalAs(UnmanagedType.LPStr)> ByVal FileSTR As String, ByRef hBitmap As Integer, ByVal PicW As Integer, ByVal PicH As Integer, ByVal flags As Integer, ByRef bW As Integer, ByRef bH As Integer, ByRef bitCount As Integer, ByRef Orientation As Integer) As Integer
     Declare Function PointerOfInteger Lib "albumjpegNET1.dll" (ByRef intVal As Integer) As Integer
     Declare Function PointerOfByte Lib "albumjpegNET1.dll" (ByRef intVal As Byte) As Integer
     Declare Function JPGInfo Lib "albumjpegNET1.dll" Alias "GetPicInfo" (ByVal FileSTR As String, ByVal OffSet As Integer, ByVal Mode As Integer, ByRef Info As PictureInfo) As Integer
@@ -19,17 +19,17 @@ Module cDrawPicture
     Declare Function GetJPEGFileInfo Lib "albumjpegNET1.dll" Alias "GetJPEGFileInfomation" (ByVal FileSTR As String, ByRef strJPEGFile As String) As Integer
     Declare Function GetAnsiPtr Lib "albumjpegNET1.dll" Alias "GetAnsiPtr" (ByVal sString As String) As Integer
 
-    Declare Function MakeTiffhBitmap Lib "albumtif.dll" (ByVal FileName As String, ByRef hBitmap As Integer, ByVal page As Integer, ByRef Width As Integer, ByRef Height As Integer, ByRef bitCount As Integer, ByVal flags As Integer) As Integer '2010.01.13
+    Declare Function MakeTiffhBitmap Lib "albumtif.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal FileName As String, ByRef hBitmap As Integer, ByVal page As Integer, ByRef Width As Integer, ByRef Height As Integer, ByRef bitCount As Integer, ByVal flags As Integer) As Integer '2010.01.13
     Declare Function GetTiffPageNum Lib "albumtif.dll" (ByVal FileName As String) As Integer
-    Declare Function GetTiffPicInfo Lib "albumtif.dll" (ByVal FileName As String, ByRef Info As PictureInfo, ByVal page As Integer) As Integer
+    Declare Function GetTiffPicInfo Lib "albumtif.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal FileName As String, ByRef Info As PictureInfo, ByVal page As Integer) As Integer
     Declare Function TiffOpen Lib "albumtif.dll" (ByVal FileName As String) As Integer
     Declare Function SaveAsTiffByPage Lib "albumtif.dll" (ByVal hBitmap As Integer, ByVal page As Integer, ByVal Res As Integer, ByVal flags As Integer) As Integer
     Declare Function TiffClose Lib "albumtif.dll" () As Integer
 
-    Declare Function PNGInfo Lib "albumpng.dll" Alias "GetPNGInfo" (ByVal FileSTR As String, ByVal OffSet As Integer, ByVal Mode As Integer, ByRef Info As PictureInfo) As Integer
+    Declare Function PNGInfo Lib "albumpng.dll" Alias "GetPNGInfo" (<MarshalAs(UnmanagedType.LPStr)> ByVal FileSTR As String, ByVal OffSet As Integer, ByVal Mode As Integer, ByRef Info As PictureInfo) As Integer
 
-    Declare Function GetGIFSize Lib "albumpng.dll" (ByVal FileSTR As String, ByRef nWidth As Integer, ByRef nHeight As Integer) As Integer '2010.01.13
-    Declare Function GetJPGSize Lib "albumjpegNET1.dll" Alias "GetPicSizeInfo" (ByVal FileSTR As String, ByRef nWidth As Integer, ByRef nHeight As Integer) As Integer
+    Declare Function GetGIFSize Lib "albumpng.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal FileSTR As String, ByRef nWidth As Integer, ByRef nHeight As Integer) As Integer '2010.01.13
+    Declare Function GetJPGSize Lib "albumjpegNET1.dll" Alias "GetPicSizeInfo" (<MarshalAs(UnmanagedType.LPStr)> ByVal FileSTR As String, ByRef nWidth As Integer, ByRef nHeight As Integer) As Integer
     Declare Function GetJPEGOrientation Lib "albumjpegNET1.dll" (ByVal FileSTR As String) As Integer
 
     ' 規定の回転、反転関数
@@ -41,21 +41,21 @@ Module cDrawPicture
     Declare Function Rotate90 Lib "albumtif.dll" (ByVal hBitmap As Integer, ByRef iWidth As Integer, ByRef iHeight As Integer) As Integer
     Declare Function Rotate180 Lib "albumtif.dll" (ByVal hBitmap As Integer, ByRef iWidth As Integer, ByRef iHeight As Integer) As Integer
     Declare Function Rotate270 Lib "albumtif.dll" (ByVal hBitmap As Integer, ByRef iWidth As Integer, ByRef iHeight As Integer) As Integer
-    Declare Function CopyMemoryUpSideDown Lib "albumtif.dll" (ByVal lpDest As Integer, ByVal lpSrc As Integer, ByVal lengthDest As Integer, ByVal lengthSrc As Integer, ByVal height As Integer) As Integer
+    Declare Function CopyMemoryUpSideDown Lib "albumtif.dll" (ByVal lpDest As Integer, ByVal lpSrc As IntPtr, ByVal lengthDest As Integer, ByVal lengthSrc As Integer, ByVal height As Integer) As Integer
     Declare Function GetBppPallet Lib "albumtif.dll" (ByVal hBitmap As Integer, ByRef bitCount As Integer, ByRef FlagColor As Boolean, ByRef lpPallet As Integer) As Integer
-    Declare Function GetBitmapSize Lib "albumjpegNET1.dll" (ByVal FileSTR As String, ByRef nWidth As Integer, ByRef nHeight As Integer) As Integer
+    Declare Function GetBitmapSize Lib "albumjpegNET1.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal FileSTR As String, ByRef nWidth As Integer, ByRef nHeight As Integer) As Integer
     Declare Function FreePallet Lib "albumtif.dll" (ByVal lpPallet As Integer) As Integer
-    Declare Function GetCatalogThumbInfo Lib "albumjpegNET1.dll" (ByVal CatalogFilePath As String, ByRef ThumbNum As Integer, ByRef bW As Integer, ByRef bH As Integer) As Integer
+    Declare Function GetCatalogThumbInfo Lib "albumjpegNET1.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal CatalogFilePath As String, ByRef ThumbNum As Integer, ByRef bW As Integer, ByRef bH As Integer) As Integer
     Declare Function CatalogFileUnMap Lib "albumjpegNET1.dll" () As Integer
-    Declare Function GetAlbumCatalogThumbNail Lib "albumjpegNET1.dll" (ByVal lpFileName As String, ByRef hBitmap As Integer, ByRef bW As Integer, ByRef bH As Integer) As Integer
-    Declare Function ReadOpenAlbumCatalogFile Lib "albumjpegNET1.dll" (ByVal lpFileName As String, ByVal lpFolderPath As String) As Integer
+    Declare Function GetAlbumCatalogThumbNail Lib "albumjpegNET1.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String, ByRef hBitmap As Integer, ByRef bW As Integer, ByRef bH As Integer) As Integer
+    Declare Function ReadOpenAlbumCatalogFile Lib "albumjpegNET1.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpFolderPath As String) As Integer
 
     ''' <summary>
     ''' Overloads the name declared above. The argument count picks between the GetJPEGOrientation
     ''' and GetOrientation entry points.
     ''' </summary>
-    Declare Function GetJPEGOrientation Lib "albumjpegNET1.dll" Alias "GetOrientation" (ByVal FileSTR As String, ByRef Orientation As Integer) As Integer
-    Declare Function SaveJpeg Lib "albumjpegNET1.dll" (ByVal pszFileName As String, ByVal hBitmap As Integer, ByVal ResX As Integer, ByVal Quality As Integer, ByVal SubSampling As EnumSubSampling) As Integer
+    Declare Function GetJPEGOrientation Lib "albumjpegNET1.dll" Alias "GetOrientation" (<MarshalAs(UnmanagedType.LPStr)> ByVal FileSTR As String, ByRef Orientation As Integer) As Integer
+    Declare Function SaveJpeg Lib "albumjpegNET1.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal pszFileName As String, ByVal hBitmap As Integer, ByVal ResX As Integer, ByVal Quality As Integer, ByVal SubSampling As EnumSubSampling) As Integer
 
     Public Const strDummyFileName As String = "zalrazozalrazo"
 
@@ -216,11 +216,11 @@ Module cDrawPicture
                         mFontSizeDD = myText.SelectionFont.Size
                     Else
                         tmpSize = GetCommentFontSize(Sx)
-                        Ret = GetCommentLineStrMaxLength(Sx)
+                        Call GetCommentLineStrMaxLength(Sx)
                         mFontSizeDD = GetAlbumCommentFontSize(Index, tmpSize)
                     End If
                 Else
-                    Ret = GetCommentLineStrMaxLength(Sx)
+                    Call GetCommentLineStrMaxLength(Sx)
                     mFontSizeDD = GetAlbumCommentFontSize(Index, tmpSize)
                 End If
                 ' m_FlagText is True while this code rewrites the box, and is set back to False on

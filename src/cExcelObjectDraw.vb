@@ -308,7 +308,7 @@ ExitSub:
 
             For MemberIndex = 0 To objGroup.MemberNum - 1
 
-                If objGroup.Members(MemberIndex) = mObjectCommon.EnumObjectSelect.mm_Arrow Then
+                If objGroup.MemberClass(MemberIndex) = mObjectCommon.EnumObjectSelect.mm_Arrow Then
                     flagFound = False
                     For LineObjNum = 0 To tmpMeasure.ArrowNum - 1
                         If objGroup.MemberObjNum(MemberIndex) = tmpMeasure.ArrowObjNum(LineObjNum) Then
@@ -323,7 +323,7 @@ ExitSub:
                         GoTo NextMember
                     End If
 
-                ElseIf objGroup.Members(MemberIndex) = mObjectCommon.EnumObjectSelect.mm_Line Then
+                ElseIf objGroup.MemberClass(MemberIndex) = mObjectCommon.EnumObjectSelect.mm_Line Then
                     flagFound = False
                     For LineObjNum = 0 To tmpMeasure.LineNum - 1
                         If objGroup.MemberObjNum(MemberIndex) = tmpMeasure.LineObjNum(LineObjNum) Then

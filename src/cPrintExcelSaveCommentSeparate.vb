@@ -170,9 +170,9 @@ Module cPrintExcelSaveCommentSeparate
             Exit Sub
         End If
 
-        sngCurrentRowHeight = CSingle(cPrinterSetting.PrintPreviewForm.XlsxReport1.Pos(CellCol, CellRow, CellCol, CellRow).RowHeight)
+        sngCurrentRowHeight = CSng(cPrinterSetting.PrintPreviewForm.XlsxReport1.Pos(CellCol, CellRow, CellCol, CellRow).RowHeight)
         sngDownRowHeight = _
-                        CSingle(cPrinterSetting.PrintPreviewForm.XlsxReport1.Pos(CellCol, CellRow + tmpRows, CellCol, CellRow + tmpRows).RowHeight)
+                        CSng(cPrinterSetting.PrintPreviewForm.XlsxReport1.Pos(CellCol, CellRow + tmpRows, CellCol, CellRow + tmpRows).RowHeight)
 
         ' When the row tmpRows below has the same height as the first row, it still counts as
         ' comment area and one more line is allowed. With tmpRows 3 that gives 4 rows.
@@ -210,9 +210,9 @@ Module cPrintExcelSaveCommentSeparate
             Exit Sub
         End If
 
-        sngCurrentRowHeight = CSingle(cPrinterSetting.PrintPreviewForm.XlsReport1.Pos(CellCol, CellRow, CellCol, CellRow).RowHeight2)
+        sngCurrentRowHeight = CSng(cPrinterSetting.PrintPreviewForm.XlsReport1.Pos(CellCol, CellRow, CellCol, CellRow).RowHeight2)
         sngDownRowHeight = _
-                        CSingle(cPrinterSetting.PrintPreviewForm.XlsReport1.Pos(CellCol, CellRow + tmpRows, CellCol, CellRow + tmpRows).RowHeight2)
+                        CSng(cPrinterSetting.PrintPreviewForm.XlsReport1.Pos(CellCol, CellRow + tmpRows, CellCol, CellRow + tmpRows).RowHeight2)
 
         If sngCurrentRowHeight = sngDownRowHeight Then
             tmpRows = tmpRows + 1

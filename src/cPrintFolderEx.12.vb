@@ -175,7 +175,7 @@ Partial Module cPrintFolderEx
                                             End If
                                         End If
                                         Call DrawCommentOuterLine(CP, PageNum, PicNo, TX, TY, TCW, CmH, emtmpRows(Index)(SheetNo))
-                                        TY = TY + emTagH + 2
+                                        TY = TY + NW + 2
                                     Else
                                         TY = TY + 2
                                     End If
@@ -189,7 +189,7 @@ Partial Module cPrintFolderEx
                                             End If
                                         End If
                                         Call DrawCommentOuterLine(CP, PageNum, PicNo, TX, TY, TCW, CmH, emtmpRows(Index)(SheetNo))
-                                        TY = TY + emTagH + 2
+                                        TY = TY + NW + 2
                                     End If
                                 End If
                                 If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
@@ -273,7 +273,7 @@ Partial Module cPrintFolderEx
                                         ' TY goes back up by exactly what was added for this
                                         ' photo, so the next photo in the row starts on the same
                                         ' row. That is emPicH+2, plus 2 more with title and
-                                        ' comment. emTagH is never added inside this row, so it is
+                                        ' comment. NW is never added inside this row, so it is
                                         ' not taken off here either.
                                         TY = TY - (emPicH + 4)
                                     Else
@@ -290,16 +290,16 @@ Partial Module cPrintFolderEx
                             If FlagTitle = True Then
                                 If FlagComment = True Then
                                     ' Moves TY down to the next photo row: the photo height plus
-                                    ' the gaps for title and comment, plus emTagH when comments
-                                    ' are shown. With emPicH 10, emTagH 4 and both title and
+                                    ' the gaps for title and comment, plus NW when comments
+                                    ' are shown. With emPicH 10, NW 4 and both title and
                                     ' comment on, that is 4 + 10 + 6 = 20 rows.
-                                    TY = TY + emTagH + (emPicH + 6)
+                                    TY = TY + NW + (emPicH + 6)
                                 Else
                                     TY = TY + (emPicH + 4)
                                 End If
                             Else
                                 If FlagComment = True Then
-                                    TY = TY + emTagH + (emPicH + 4)
+                                    TY = TY + NW + (emPicH + 4)
                                 Else
                                     TY = TY + (emPicH + 2)
                                 End If
@@ -314,11 +314,11 @@ Partial Module cPrintFolderEx
                         End If
                         Call DrawFooterOuterLine(CP, PageNum, ColS(J), rowF(K), HFW, GetFootH(PageNum), Index, tmpTotalSheetNum, PreTotalRow)
                     End If
-                    ' With two tiles down, the lower tile starts at StartCellCol_Folder, 5 rows
+                    ' With two tiles down, the lower tile starts at tmpStartPicColLoc, 5 rows
                     ' below rowF(0) in preview or plain export and 3 rows below it in page-roll
                     ' export.
                     If K = 0 And tmTate = 1 Then '縦1段目
-                        TX = StartCellCol_Folder
+                        TX = tmpStartPicColLoc
                         TY = rowF(K)
                         If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Or m_FlagPageRollExcelSave = False Then 'ver1.0.0.8
                             TY = TY + 5                 'ver1.0.0.8
@@ -326,7 +326,7 @@ Partial Module cPrintFolderEx
                             TY = TY + 3                 'ver1.0.0.8
                         End If
                     Else
-                        TY = StartCellRow_Folder
+                        TY = tmpStartPicRowLoc
                     End If
                     If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
                     End If
@@ -350,7 +350,7 @@ Partial Module cPrintFolderEx
         ' Only a spread with a single tile has its other tile cells cleared, because with more
         ' tiles those cells were just drawn.
         If tmTate = 0 And tmYoko = 0 Then 'ver1.0.11
-            Call Layout4CellAttributeResetFor袋とじ(Index, CP, SheetNo, PageNum, StartCellRow_Folder, StartCellCol_Folder)
+            Call Layout4CellAttributeResetFor袋とじ(Index, CP, SheetNo, PageNum, tmpStartPicRowLoc, tmpStartPicColLoc)
         End If
     End Sub
 

@@ -59,7 +59,7 @@ Partial Module cPrintFolderExExcel97
 		' The starting cell moves only when saving to Excel with page roll on. It then also
 		' depends on the FlagTY direction.
 		If CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave And cPublicVar.m_FlagPageRollExcelSave = True Then
-			If FlagTY = cPageAttribute.ceTateYoko.Yoko_0 Then 'Tate_1 : 縦優先  Yoko_0 : 横優先
+			If FlagTY = 0 Then 'Tate_1 : 縦優先  Yoko_0 : 横優先
 				StartCol = 1 : StartRow = 1
 			Else
 				StartCol = 0 : StartRow = 2

@@ -78,7 +78,7 @@ Partial Module cPrintFolderExExcel97
         '1頁単位で印刷情報をセットする。
         Call SetColPicColTCFor袋とじ(PageNum, iPosX, iPosXT)
 
-        Dim ExStartAddRow As Integer
+        Dim ExStartAddRow, ExStartAddCol As Integer
 
         ' Only Excel save with page roll shifts the start. A tmFlagTY of 0 starts at row 1, column
         ' 1; otherwise it starts at row 2, column 0. Every other output starts at row 1, column 0.

@@ -613,7 +613,7 @@ Partial Module cPrintPreviewEx
         ElseIf cPublicVar.RTFTitleArray(IntWk) = String.Empty Then
             xlsx.Str = cPublicVar.TitleArray(IntWk)
         Else
-            DrawTitle(CellCol, CellRow, TCW, TcH, PageNum, IntWk)
+            DrawRTFText(CellCol, CellRow, TCW, TcH, PageNum, IntWk, cPublicVar.TextBoxType.TitleType)
         End If
         xlsx = Nothing
 
@@ -647,7 +647,7 @@ Partial Module cPrintPreviewEx
         ElseIf cPublicVar.RTFHeaderArray(PageNum) = String.Empty Then
             xlsx.Str = cPublicVar.HeaderArray(PageNum)
         Else
-            DrawHeader(CellCol, CellRow, HFW, PageNum)
+            DrawRTFText(CellCol, CellRow, HFW, GetHeadH(PageNum), PageNum, PageNum, cPublicVar.TextBoxType.HeaderType)
         End If
         xlsx = Nothing
     End Sub
@@ -673,7 +673,7 @@ Partial Module cPrintPreviewEx
         ElseIf cPublicVar.RTFFooterArray(PageNum) = String.Empty Then
             xlsx.Str = cPublicVar.FooterArray(PageNum)
         Else
-            DrawFooter(CellCol, CellRow, HFW, PageNum)
+            DrawRTFText(CellCol, CellRow, HFW, GetFootH(PageNum), PageNum, PageNum, cPublicVar.TextBoxType.FooterType)
         End If
 
         xlsx = Nothing

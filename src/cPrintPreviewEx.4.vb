@@ -2,7 +2,6 @@ Imports XlsxReport.XLSX_VERSION
 Imports XlsxReport.XLSX_PAPERSIZE
 Imports XlsxReport.XLSX_ORIENTATION
 Imports System.Windows.Forms
-Imports System.Windows
 Imports IxvoRia.cPrinterSetting
 Partial Module cPrintPreviewEx
     ''' <summary>

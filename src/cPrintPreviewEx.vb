@@ -164,7 +164,7 @@ Partial Module cPrintPreviewEx
         FooterLogoPicture = Nothing
     End Sub
 
-    Private Function HeaderLogoShow() As Boolean
+    Public Function HeaderLogoShow() As Boolean
 
         '//////////////////////////////////////////////////////////////////////////
         '
@@ -183,7 +183,7 @@ Partial Module cPrintPreviewEx
 
     End Function
 
-    Private Function FooterLogoShow() As Boolean
+    Public Function FooterLogoShow() As Boolean
 
         '//////////////////////////////////////////////////////////////////////////
         '

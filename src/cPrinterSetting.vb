@@ -88,7 +88,7 @@ Module cPrinterSetting
     Declare Function DeviceCapabilitiesPOINTAPIbyVal Lib "winspool.drv" Alias "DeviceCapabilitiesA" (ByVal lpDeviceName As String, ByVal lpPort As String, ByVal iIndex As Integer, <Out()> ByVal lpOutput() As POINTAPI, ByVal dev As Integer) As Integer
     Declare Function DeviceCapabilitiesShortbyVal Lib "winspool.drv" Alias "DeviceCapabilitiesA" (ByVal lpDeviceName As String, ByVal lpPort As String, ByVal iIndex As Integer, ByVal lpOutput() As Short, ByVal dev As Integer) As Integer
     'follow function only for test use
-    Public Declare Function EnumDisplaySettings Lib "user32" Alias "EnumDisplaySettingsA" (ByVal lpDeviceName As String, ByVal iModeNum As Integer, ByRef pDevModeOutput As DEVMODE) As Integer
+    Public Declare Function EnumDisplaySettings Lib "user32" Alias "EnumDisplaySettingsA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpDeviceName As String, ByVal iModeNum As Integer, ByRef pDevModeOutput As DEVMODE) As Integer
 
 #End Region
 

@@ -192,11 +192,11 @@ Partial Module cVB_ReportObject
                         ' With three or more points, the inner end is a sample about 5 page units
                         ' along the first curve span. VBReportGetArrowHeadOnBezierCurve returns
                         ' the point already in page units.
-                        ArrowHeadVector = VBReportGetArrowHeadOnBezierCurve(.TV(0), .TV(1), .TV(2), Xorg, Yorg, True)
+                        ArrowHeadVector = VBReportGetArrowHeadOnBezierCurve(.Point(0), .Point(1), .Point(2), Xorg, Yorg, True)
                     ElseIf .NumPoint >= 2 Then
-                        ArrowHeadVector = .TV(1)
+                        ArrowHeadVector = .Point(1)
                     Else
-                        ArrowHeadVector = .TV(0)
+                        ArrowHeadVector = .Point(0)
                     End If
                     X1 = ArrowHeadVector.x
                     Y1 = ArrowHeadVector.y
@@ -232,11 +232,11 @@ Partial Module cVB_ReportObject
                     Y1 = (Yorg + Y0 * CPixelToMillY)
                 ElseIf .PolyLineType = mPolygonObject.EnumPolyLineType.mm_LineTypeCurve Then
                     If .NumPoint >= 3 Then
-                        ArrowHeadVector = VBReportGetArrowHeadOnBezierCurve(.TV(.NumPoint - 3), .TV(.NumPoint - 2), .TV(.NumPoint - 1), Xorg, Yorg, False)
+                        ArrowHeadVector = VBReportGetArrowHeadOnBezierCurve(.Point(.NumPoint - 3), .Point(.NumPoint - 2), .Point(.NumPoint - 1), Xorg, Yorg, False)
                     ElseIf .NumPoint >= 2 Then
-                        ArrowHeadVector = .TV(.NumPoint - 2)
+                        ArrowHeadVector = .Point(.NumPoint - 2)
                     Else
-                        ArrowHeadVector = .TV(.NumPoint - 1)
+                        ArrowHeadVector = .Point(.NumPoint - 1)
                     End If
                     X1 = ArrowHeadVector.x
                     Y1 = ArrowHeadVector.y
@@ -298,7 +298,7 @@ Partial Module cVB_ReportObject
             ReDim strPoints(.NumPoint - 1)
             Dim PointIdx As Integer
             For PointIdx = 0 To UBound(strPoints)
-                strPoints(PointIdx) = .TV(PointIdx)
+                strPoints(PointIdx) = .Point(PointIdx)
             Next PointIdx
 
             For i = 0 To LastIndex

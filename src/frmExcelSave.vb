@@ -727,11 +727,11 @@ Partial Public Class frmExcelSave
         Dim Pen1 As Pen = New Pen(Color.DarkGray, 1.0!)
         ' These draw tree-style connector lines from each parent checkbox down to the option that
         ' depends on it.
-        e.Graphics.DrawLine(Pen1, LabelSaveStyle1.Left - 10, chkSaveStyleChange.Top + chkSaveStyleChange.Height + 1, LabelSaveStyle1.Left - 10, LabelSaveStyle1.Top + (LabelSaveStyle1.Height / 2))
-        e.Graphics.DrawLine(Pen1, LabelSaveStyle1.Left - 10, LabelSaveStyle1.Top + (LabelSaveStyle1.Height / 2), LabelSaveStyle1.Left - 2, LabelSaveStyle1.Top + (LabelSaveStyle1.Height / 2))
+        e.Graphics.DrawLine(Pen1, LabelSaveStyle1.Left - 10, chkSaveStyleChange.Top + chkSaveStyleChange.Height + 1, LabelSaveStyle1.Left - 10, LabelSaveStyle1.Top + (LabelSaveStyle1.Height \ 2))
+        e.Graphics.DrawLine(Pen1, LabelSaveStyle1.Left - 10, LabelSaveStyle1.Top + (LabelSaveStyle1.Height \ 2), LabelSaveStyle1.Left - 2, LabelSaveStyle1.Top + (LabelSaveStyle1.Height \ 2))
 
-        e.Graphics.DrawLine(Pen1, CheckGroupTitleShowNum.Left - 10, chkSaveCover.Top + chkSaveCover.Height + 1, CheckGroupTitleShowNum.Left - 10, CheckGroupTitleShowNum.Top + (CheckGroupTitleShowNum.Height / 2))
-        e.Graphics.DrawLine(Pen1, CheckGroupTitleShowNum.Left - 10, CheckGroupTitleShowNum.Top + (CheckGroupTitleShowNum.Height / 2), CheckGroupTitleShowNum.Left - 2, CheckGroupTitleShowNum.Top + (CheckGroupTitleShowNum.Height / 2))
+        e.Graphics.DrawLine(Pen1, CheckGroupTitleShowNum.Left - 10, chkSaveCover.Top + chkSaveCover.Height + 1, CheckGroupTitleShowNum.Left - 10, CheckGroupTitleShowNum.Top + (CheckGroupTitleShowNum.Height \ 2))
+        e.Graphics.DrawLine(Pen1, CheckGroupTitleShowNum.Left - 10, CheckGroupTitleShowNum.Top + (CheckGroupTitleShowNum.Height \ 2), CheckGroupTitleShowNum.Left - 2, CheckGroupTitleShowNum.Top + (CheckGroupTitleShowNum.Height \ 2))
 
         If Label9.Visible Then
             e.Graphics.DrawLine(Pen1, 5, Label9.Top - 8, Me.ClientRectangle.Width - 5, Label9.Top - 8)

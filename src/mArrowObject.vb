@@ -187,7 +187,7 @@ Module mArrowObject
                                     ByRef ArrowHeadX As Single, _
                                     ByRef ArrowHeadY As Single, _
                                     ByVal tmpPageScale As Single, _
-                                    ByVal CP As Boolean)
+                                    Optional ByVal CP As Boolean = False)
 
         Dim ArrowLength As Single
         Dim XX1, XX2, YY1, YY2 As Single
@@ -241,7 +241,7 @@ Module mArrowObject
                                      ByRef ArrowHeadX As Single, _
                                      ByRef ArrowHeadY As Single, _
                                      ByVal tmpPageScale As Single, _
-                                     ByVal CP As Boolean)
+                                     Optional ByVal CP As Boolean = False)
 
         Dim ArrowLength As Single
         Dim XX1, XX2, YY1, YY2 As Single

@@ -605,7 +605,7 @@ Partial Module mFileOpenNew
             Ctl1Handle = CType(GraObj.GetHdc, Integer)
 
             retInteger = DrawPic(m_AlbumDataFolderPath & strFileName, TmpHandle, _
-            cAlbum1.ThumbNailWidth, cAlbum1.ThumbNailHeight, False, Height, Width, bmpEx)
+            cAlbum1.ThumbNailWidth, cAlbum1.ThumbNailHeight, False, Height, Width)
 
             If retInteger = 0 Then
                 If TmpHandle <> 0 Then

@@ -28,7 +28,7 @@ Partial Module mFileOpenNew
         For j = 0 To l_cPolygon.NumPoint - 1
             tmp_Vector2f.x = AdjustByDPI(CSng(Val(TempstrXData(k + 2 * j + 1))))
             tmp_Vector2f.y = AdjustByDPI(CSng(Val(TempstrXData(k + 2 * j + 2))))
-            l_cPolygon.Item(j) = tmp_Vector2f
+            l_cPolygon.Point(j) = tmp_Vector2f
         Next j
 
         k = k + l_cPolygon.NumPoint * 2
@@ -147,7 +147,7 @@ Partial Module mFileOpenNew
         For j = 0 To l_cPolygon.NumPoint - 1
             tmp_Vector2f.x = AdjustByDPI(CSng(Val(TempstrXData(k + 2 * j + 1))))
             tmp_Vector2f.y = AdjustByDPI(CSng(Val(TempstrXData(k + 2 * j + 2))))
-            l_cPolygon.Item(j) = tmp_Vector2f
+            l_cPolygon.Point(j) = tmp_Vector2f
         Next j
 
         k = k + l_cPolygon.NumPoint * 2
@@ -482,7 +482,7 @@ Partial Module mFileOpenNew
         l_cBKBoard.StyleName = TempstrXData(k)
         k = k + 1
         For j = 0 To 6
-            l_cBKBoard.ColumnUnitString(j) = TempstrXData(k)
+            l_cBKBoard.RowDesign(j) = TempstrXData(k)
             k = k + 1
         Next j
         l_cBKBoard.RatioIndex = Val(TempstrXData(k))

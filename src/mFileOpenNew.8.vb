@@ -45,7 +45,7 @@ Partial Module mFileOpenNew
             k = k + 5
 
             For i = 0 To kakunin - 1
-                .strObjSelect(i) = Val(TempData(k))
+                .MemberClass(i) = Val(TempData(k))
                 .MemberObjNum(i) = Val(TempData(k + 1))
                 k = k + 2
             Next
@@ -104,11 +104,11 @@ Partial Module mFileOpenNew
                 ' This loop does not advance k itself. The position after each text comes back
                 ' through the ByRef k passed to GetstrTextFromTwoWay.
                 For j = 0 To kakunin - 1
-                    .Item(j) = ChangeRichTextFormat(GetstrTextFromTwoWay(k, FlagArrayList))
+                    .Measure(j) = ChangeRichTextFormat(GetstrTextFromTwoWay(k, FlagArrayList))
                 Next j
             Else
                 For j = 0 To kakunin - 1
-                    .Item(j) = TempData(k)
+                    .Measure(j) = TempData(k)
                     k = k + 1
                 Next j
             End If

@@ -148,12 +148,12 @@ Module mGroupRotateAndMove
         tmpY1 = tmpY1 + pY / 2
 
         For i As Integer = 0 To (mObj.MemberNum - 1)
-            Select Case mObj.Item(i)
+            Select Case mObj.MemberClass(i)
                 Case mObjectCommon.EnumObjectSelect.mm_Ellipse
                     ' Members live in per-kind hashtables picked by Index and keyed by the member
                     ' number as a string.
                     Dim e As Hashtable = mEllipseObject.colEllipse(Index)
-                    tmpItemID = mObj.get_MemberObjNum(i)
+                    tmpItemID = mObj.MemberObjNum(i)
                     tmpObject = e(CStr(tmpItemID))
                     If tmpObject Is Nothing Then GoTo NextI2
                     ee = New cEllipse
@@ -179,7 +179,7 @@ Module mGroupRotateAndMove
                     End With
                 Case mObjectCommon.EnumObjectSelect.mm_Rect
                     Dim e As Hashtable = mRectObject.colRect(Index)
-                    tmpItemID = mObj.get_MemberObjNum(i)
+                    tmpItemID = mObj.MemberObjNum(i)
                     tmpObject = e(CStr(tmpItemID))
                     If tmpObject Is Nothing Then GoTo NextI2
                     ee = New cRect
@@ -201,7 +201,7 @@ Module mGroupRotateAndMove
                     End With
                 Case mObjectCommon.EnumObjectSelect.mm_Lead
                     Dim e As Hashtable = mLeadObject.colLead(Index)
-                    tmpItemID = mObj.get_MemberObjNum(i)
+                    tmpItemID = mObj.MemberObjNum(i)
                     tmpObject = e(CStr(tmpItemID))
                     If tmpObject Is Nothing Then GoTo NextI2
                     ee = New cLead
@@ -225,7 +225,7 @@ Module mGroupRotateAndMove
                     End With
                 Case mObjectCommon.EnumObjectSelect.mm_Line
                     Dim e As Hashtable = mLineObject.colLine(Index)
-                    tmpItemID = mObj.get_MemberObjNum(i)
+                    tmpItemID = mObj.MemberObjNum(i)
                     tmpObject = e(CStr(tmpItemID))
                     If tmpObject Is Nothing Then GoTo NextI2
                     ee = New cLine
@@ -250,7 +250,7 @@ Module mGroupRotateAndMove
                     End With
                 Case mObjectCommon.EnumObjectSelect.mm_Arrow
                     Dim e As Hashtable = mArrowObject.colArrow(Index)
-                    tmpItemID = mObj.get_MemberObjNum(i)
+                    tmpItemID = mObj.MemberObjNum(i)
                     tmpObject = e(CStr(tmpItemID))
                     If tmpObject Is Nothing Then GoTo NextI2
                     ' The arrow's endpoints are handled as a line, so the same two-step rotation
@@ -275,7 +275,7 @@ Module mGroupRotateAndMove
                     End With
                 Case mObjectCommon.EnumObjectSelect.mm_Polygon
                     Dim e As Hashtable = mPolygonObject.colPolygon(Index)
-                    tmpItemID = mObj.get_MemberObjNum(i)
+                    tmpItemID = mObj.MemberObjNum(i)
                     tmpObject = e(CStr(tmpItemID))
                     If tmpObject Is Nothing Then GoTo NextI2
                     ee = New cPolygon

@@ -33,7 +33,7 @@ Module mMeasureClipBoard
 
             Select Case tmpObjectSelect
                 Case EnumObjectSelect.mm_Arrow
-                    objClass = colArrow.Item(Index).Item(tmpNumber.ToString)
+                    objClass = colArrow(Index).Item(tmpNumber.ToString)
                     If objClass Is Nothing Then
                     ElseIf objClass.FlagMeasured = False Then
                     Else
@@ -50,7 +50,7 @@ Module mMeasureClipBoard
                         objClass = Nothing
                     End If
                 Case EnumObjectSelect.mm_Pole
-                    objClass = colPole.Item(Index).Item(tmpNumber.ToString)
+                    objClass = colPole(Index).Item(tmpNumber.ToString)
                     If objClass Is Nothing Then
                     Else
                         DrawMetaPole(g, objClass, rectF)
@@ -313,8 +313,8 @@ Module mMeasureClipBoard
         Dim tmpMeasureObject As cMeasure
         Dim tmpArrowObject As cLine
 
-        tmpMeasureObject = colMeasure.Item(Index).Item(MeasureObjNum.ToString)
-        tmpArrowObject = colArrow.Item(Index).Item(ArrowObjNum.ToString)
+        tmpMeasureObject = colMeasure(Index).Item(MeasureObjNum.ToString)
+        tmpArrowObject = colArrow(Index).Item(ArrowObjNum.ToString)
 
         If tmpMeasureObject Is Nothing Then
             Exit Sub

@@ -69,7 +69,7 @@ Module mPicNum
     Public Function GetMaxEnumShowSelectOrder(ByVal _Enum As System.Type) As Integer
         Dim tmp As Integer
         Dim retVal As Integer = Integer.MinValue
-        For Each val In System.Enum.GetValues(_Enum)
+        For Each val As Object In System.Enum.GetValues(_Enum)
             tmp = CType(val, Integer)
             If tmp > retVal Then retVal = tmp
         Next

@@ -70,7 +70,7 @@ Module mPoleDraw
 
             PenStyle = .PenStyle
             '始まり色の設定（前景色白背景黒のとき、前が白で始まる）
-            If .StartColorIndex = cPole.cStartColorIndex.mP_StartColor_White Then
+            If .StartColorIndex = 0 Then
                 ' White start: bands begin with the fore colour and alternate with the back
                 ' colour. With no back colour, those bands are left unfilled.
                 BrushFore = New SolidBrush(Pcolor)

@@ -153,7 +153,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Sub SaveAs(Optional ByVal Filename As Object = Nothing, Optional ByVal AccessMode As XlSaveAsAccessMode = XlSaveAsAccessMode.xlNoChange)
             Dim path As String = If(Filename Is Nothing, FullName, CStr(Filename))
             For Each ws As Worksheet In m_Sheets.Items
-                Drawing.Write(ws)
+                NpoiDrawing.Write(ws)
             Next
             Native.SetActiveSheet(m_ActiveSheet.Index - 1)
             Using fs As New FileStream(path, FileMode.Create, FileAccess.Write)
@@ -195,7 +195,7 @@ Namespace Microsoft.Office.Interop.Excel
         Friend ReadOnly Native As ISheet
         Friend ReadOnly Book As Workbook
         Friend ActiveCell As Range
-        Private m_Shapes As Shapes
+        Friend m_Shapes As Shapes
 
         Friend Sub New(ByVal book As Workbook, ByVal sheet As ISheet)
             Me.Book = book

@@ -6,7 +6,7 @@
    GdipCreateBitmapFromHBITMAP (Mono maps "gdiplus" to this file), so that HDCs and HBITMAPs are small
    numbers from one table and survive the program's Integer handles on 64-bit Mono.
    The host stand-ins: one A4 printer, a registry kept in a small text file, ShellExecute that opens
-   nothing, a 1280x1024 screen. Strings arrive as UTF-8 (Mono's "ANSI"). */
+   nothing, the X screen at 96 dpi. Strings arrive as UTF-8 (Mono's "ANSI"). */
 #define _GNU_SOURCE
 #include <dirent.h>
 #include <dlfcn.h>
@@ -28,7 +28,7 @@ typedef struct { float X, Y, Width, Height; } RectF;
 typedef struct { int X, Y, Width, Height; } GpRect;
 typedef struct { int x, y; } POINT;
 typedef struct { int left, top, right, bottom; } RECT;
-typedef struct { unsigned Width, Height; int Stride, PixelFormat; void *Scan0; uintptr_t Reserved; } BitmapData;
+typedef struct { unsigned Width, Height; int Stride, PixelFormat; void *Scan0; uintptr_t Reserved; char more[96]; } BitmapData;   /* libgdiplus writes its longer form */
 typedef struct { uint32_t d1; uint16_t d2, d3; uint8_t d4[8]; } GUID;
 typedef struct { unsigned id, length; uint16_t type; void *value; } PropertyItem;
 typedef struct { GUID Guid; unsigned NumberOfValues, Type; void *Value; } EncoderParameter;
@@ -278,7 +278,15 @@ int SaveJpeg(const char *file, int hBitmap, int ResX, int Quality, int SubSampli
     unsigned q = (unsigned)Quality;
     EncoderParameters ep = {1, {{QUALITY, 1, 4, &q}}};
     WCHAR *w = path16(file); GpStatus st = GdipSaveImageToFile(b->ptr, w, &JPEG_CLSID, &ep); free(w);
-    return st ? -1 : 0;
+    if (st) return -1;
+    /* libgdiplus leaves the JFIF density at 1:1; it is set to ResX dots per inch */
+    char *p = unix_path(file); FILE *f = fopen(p, "r+b"); unsigned char hd[18];
+    if (f && ResX > 0 && fread(hd, 1, 18, f) == 18 && hd[2] == 0xFF && hd[3] == 0xE0 && !memcmp(hd + 6, "JFIF", 5)) {
+        unsigned char den[5] = {1, ResX >> 8, ResX & 0xFF, ResX >> 8, ResX & 0xFF};
+        fseek(f, 13, SEEK_SET); fwrite(den, 1, 5, f);
+    }
+    if (f) fclose(f);
+    free(p); return 0;
 }
 /* the catalog cache (Catalog.phm) is the maker's own format: no catalog is ever readable here, so the
    program makes its thumbnails from the pictures */
@@ -515,9 +523,11 @@ int GetObjectA(int h, int cb, void *out) {
     int n = cb < (int)sizeof r ? cb : (int)sizeof r;
     memcpy(out, &r, n); return n;
 }
+static void screen(int *w, int *h);
+/* a 96 dpi screen */
 int GetDeviceCaps(int hdc, int i) {
-    (void)hdc;
-    switch (i) { case 4: return 339; case 6: return 271; case 8: return 1280; case 10: return 1024; case 88: case 90: return 96; }
+    int w, h; (void)hdc; screen(&w, &h);
+    switch (i) { case 4: return (int)lround(w * 25.4 / 96); case 6: return (int)lround(h * 25.4 / 96); case 8: return w; case 10: return h; case 88: case 90: return 96; }
     return 0;
 }
 int SetStretchBltMode(int hdc, int m) { Obj *d = dcget(hdc); if (!d) return 0; int o = d->stretchmode; d->stretchmode = m; return o; }
@@ -804,6 +814,22 @@ int GdipCreateBitmapFromHBITMAP(void *hbm, void *pal, void **bmp) {
 }
 
 /* ---------------- user32 ---------------- */
+/* the X screen's size (1280x1024 without a display); only XOpenDisplay and size queries, which raise
+   no X errors */
+static void screen(int *w, int *h) {
+    static int sw, sh;
+    if (!sw) {
+        void *x = dlopen("libX11.so.6", RTLD_LAZY); void *d = NULL;
+        void *(*open)(const char *) = x ? dlsym(x, "XOpenDisplay") : NULL;
+        if (open && getenv("DISPLAY")) d = open(NULL);
+        if (d) {
+            int (*def)(void *) = dlsym(x, "XDefaultScreen"), (*dw)(void *, int) = dlsym(x, "XDisplayWidth"), (*dh)(void *, int) = dlsym(x, "XDisplayHeight"), (*close)(void *) = dlsym(x, "XCloseDisplay");
+            sw = dw(d, def(d)); sh = dh(d, def(d)); close(d);
+        }
+        if (sw <= 0 || sh <= 0) { sw = 1280; sh = 1024; }
+    }
+    *w = sw; *h = sh;
+}
 int GetSystemMetrics(int i) { return (i == 45 || i == 46) ? 2 : 0; }       /* SM_CXEDGE, SM_CYEDGE */
 int MessageBeep(int type) { (void)type; return 1; }
 int GetDesktopWindow(void) { return 0xFFF0; }
@@ -828,7 +854,7 @@ int MsgWaitForMultipleObjects(int n, int h, int all, int ms, int mask) {
 typedef struct { char name[32]; short spec, drv, size, extra; int fields; short orient, paper, plen, pwid, scale, copies, source, quality, color, duplex, yres, tt, collate; char form[32]; short logpix; int bpp, pelsw, pelsh, flags, freq; } DEVMODEA;
 int EnumDisplaySettingsA(const char *dev, int mode, DEVMODEA *dm) {
     (void)dev; if (mode != -1 && mode != 0) return 0;
-    dm->bpp = 24; dm->pelsw = 1280; dm->pelsh = 1024; dm->freq = 60; dm->fields = 0x1C0000;
+    screen(&dm->pelsw, &dm->pelsh); dm->bpp = 24; dm->freq = 60; dm->fields = 0x1C0000;
     return 1;
 }
 int SetRect(RECT *r, int l, int t, int rr, int b) { r->left = l; r->top = t; r->right = rr; r->bottom = b; return 1; }
