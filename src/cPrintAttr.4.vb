@@ -1,4 +1,5 @@
 Imports System.Runtime.InteropServices
+Imports XlsxReport
 
 Partial Module cPrintAttr
 

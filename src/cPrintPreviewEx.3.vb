@@ -7,7 +7,7 @@ Partial Module cPrintPreviewEx
     ''' <summary>
     ''' ANSI FindWindow, which returns 0 when no window matches.
     ''' </summary>
-    Public Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As Integer
+    Public Declare Function FindWindow Lib "user32" Alias "FindWindowA" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpClassName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpWindowName As String) As Integer
     ''' <summary>
     ''' The GetExcelVar overloads read the stored layout of one page and differ only in which values
     ''' they return.

@@ -7,7 +7,6 @@ Partial Module mFileOpenNew
     Public Function AlbumFileOpen(ByVal tmpAlbumPath As String, ByVal tmpAlbumFolderPath As String, Optional ByVal CP As Boolean = True) As Integer
         ' Returns 1 on success. It returns 0 when the file cannot be opened, a loader is cancelled
         ' or any exception occurs, and 2 for a wrong file type, title or unsupported version.
-        Dim FileNumber As Integer
         Dim Title As String = String.Empty
         Dim foo As System.Drawing.Graphics
         Dim strKAKUTYOSI As String
@@ -140,21 +139,13 @@ Partial Module mFileOpenNew
             m_FlagDraw = True
             frmAlbum.Cursor = System.Windows.Forms.Cursors.WaitCursor
             Try
-                FileNumber = FreeFile()
-                'Openしてファイルの先頭行を読む
-                FileOpen(FileNumber, tmpAlbumPath, OpenMode.Input)
-                ' Reads only the first two fields, the title and the version string. The file is
-                ' closed straight away and the version loader is given the path, not this file
-                ' number.
-                Input(FileNumber, Title)
-                Input(FileNumber, intAlbumVersion)
-
-                FileClose(FileNumber)
+                'Openしてファイルの先頭行を読む（アルバムは Shift-JIS。FileOpen は実行環境の文字コードで読むので使わない）
+                ' Only the first two lines are used, the title and the version string. The version
+                ' loader is given the path and reads the file itself.
+                Dim HeadLines() As String = System.IO.File.ReadAllLines(tmpAlbumPath, System.Text.Encoding.GetEncoding("shift_jis"))
+                Title = HeadLines(0)
+                intAlbumVersion = HeadLines(1)
             Catch
-                ' FileNumber was taken from FreeFile before the open, so it is closed here even
-                ' when FileOpen or Input failed.
-                FileClose(FileNumber)
-
                 m_FlagDraw = False
                 '
                 frmAlbum.Cursor = System.Windows.Forms.Cursors.Default

@@ -88,23 +88,18 @@ Module mFileOpenNewest
     ''' <remarks></remarks>
     Public Function GetVerName(ByVal tmpAlbumPath As String) As String
 
-        Dim FileNo As Integer
         Dim strIdent As String = String.Empty, strVerName As String = String.Empty
         Try
-            FileNo = FreeFile()
-            FileOpen(FileNo, tmpAlbumPath, OpenMode.Input)
+            'Shift-JIS で読む（FileOpen は実行環境の文字コードで読むので使わない）
+            Dim HeadLines() As String = File.ReadAllLines(tmpAlbumPath, Encoding.GetEncoding("shift_jis"))
             '1行目：識別文（デジカメアルバム台帳)
-            Input(FileNo, strIdent)
+            strIdent = HeadLines(0)
             '2行目：作成者：（アプリケーション名）Ver.0.0
-            Input(FileNo, strVerName)
-            ' The file is closed before the identifier check so that both return paths leave it
-            ' closed.
-            FileClose(FileNo)
+            strVerName = HeadLines(1)
             If strIdent <> "デジカメアルバム台帳" Then
                 Return String.Empty
             End If
         Catch
-            FileClose(FileNo)
             Return String.Empty
         End Try
         Return strVerName

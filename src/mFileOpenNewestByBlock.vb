@@ -154,7 +154,6 @@ Module mFileOpenNewestByBlock
       Dim j As Integer
       Dim AlbumPicNum As Integer
       Dim tmpAlbumTabNum As Integer
-      Dim fnum As Integer
       Dim mDirectory As String
 
       Dim TopLmt As Integer         '現在の最上段タブのインデックス
@@ -249,21 +248,13 @@ Module mFileOpenNewestByBlock
             ClearArrayList()
             m_strXDataArrayList = New ArrayList()
 
-            fnum = FreeFile()
             ' The whole group file is read into memory line by line before parsing, because blocks
             ' are located by searching forward through the lines.
-            FileOpen(fnum, tmpAlbumPath, OpenMode.Input) '（1行目）
-            Do Until EOF(fnum)
-               '■■■2009.9.14
-               m_strXDataArrayList.Add(LineInput(fnum))
-
-            Loop
-            FileClose(fnum)                               '上から１行読み込む
+            ' Shift-JIS（FileOpen は実行環境の文字コードで読むので使わない）
+            m_strXDataArrayList.AddRange(IO.File.ReadAllLines(tmpAlbumPath, System.Text.Encoding.GetEncoding("shift_jis")))
 
          Catch
             ' A read error on any group file aborts the whole open and returns 0.
-            FileClose(fnum)                          '上から１行読み込む
-
             cAlbumLayout.m_FlagDraw = False
             Call ClearArrayList()
 

@@ -114,7 +114,7 @@ typedef struct {
     int style, width, color, hatch, weight, italic, underline, esc;   /* pen, brush, font */
     char *text;                  /* font face, registry key, find pattern, printer name */
     void *cache, *cache2;        /* GpPen / GpBrush / GpFont + GpFontFamily */
-    int w, h, bpp, stride, topdown, dirty; unsigned char *bits; uint32_t *pal;   /* bitmaps */
+    int w, h, bpp, stride, topdown, dirty, sel; unsigned char *bits; uint32_t *pal;   /* bitmaps; sel: DCs holding it */
     int pen, brush, font, bitmap, textcolor, bkmode, stretchmode, polyfill, cx, cy, emf; /* DCs */
     int index;                   /* a GetHdc DC: released for the current call */
 } Obj;
@@ -129,7 +129,7 @@ static int hnew(int kind, void *p) {
 static Obj *hget(intptr_t h) { intptr_t i = h - HBASE; return (i > 0 && i < NOBJ && T[i].kind) ? &T[i] : NULL; }
 static Obj *hkind(intptr_t h, int kind) { Obj *o = hget(h); return o && o->kind == kind ? o : NULL; }
 static int hof(Obj *o) { return HBASE + (int)(o - T); }
-void dib_sync(Obj *b);
+static void dib_sync(Obj *b);
 static int is_dc(Obj *o) { return o && (o->kind == K_GDC || o->kind == K_MEMDC || o->kind == K_WINDC); }
 static Obj *dcget(intptr_t h) { Obj *o = hget(h); return is_dc(o) ? o : NULL; }
 
@@ -376,7 +376,7 @@ int IsPointInPolygon(const POINT *pt, int n, const POINT *p) {
 /* ---------------- DIB sections ---------------- */
 /* the program writes DIB bits through the shim (CopyMemory, CopyMemoryUpSideDown, SetDIBColorTable);
    they are turned into the GDI+ bitmap the next time the bitmap is used */
-void dib_sync(Obj *b) {
+static void dib_sync(Obj *b) {
     if (!b->dirty || !b->bits || !b->ptr) return;
     b->dirty = 0;
     BitmapData d; GpRect r = {0, 0, b->w, b->h};
@@ -481,8 +481,9 @@ static GpFont *font_of(Obj *d) {
 
 int CreateCompatibleDC(int hdc) { (void)hdc; gdip_up(); Obj *d = new_dc(K_MEMDC, NULL); return d ? hof(d) : 0; }
 int DeleteDC(int hdc) {
-    Obj *d = dcget(hdc); if (!d || d->kind == K_GDC) return 0;
+    Obj *d = dcget(hdc), *b; if (!d || d->kind == K_GDC) return 0;
     if (d->kind == K_MEMDC && d->ptr) GdipDeleteGraphics(d->ptr);
+    if ((b = hkind(d->bitmap, K_BITMAP))) b->sel--;
     obj_free(d); return 1;
 }
 int SelectObject(int hdc, int h) {
@@ -494,15 +495,15 @@ int SelectObject(int hdc, int h) {
     case K_BITMAP:
         if (d->kind != K_MEMDC) return 0;
         if (d->ptr) GdipDeleteGraphics(d->ptr);
-        d->ptr = NULL; old = d->bitmap; d->bitmap = h; break;
+        Obj *ob = hkind(d->bitmap, K_BITMAP); if (ob) ob->sel--;
+        o->sel++; d->ptr = NULL; old = d->bitmap; d->bitmap = h; break;
     default: return 0;
     }
     return old;
 }
 int DeleteObject(int h) {
     Obj *o = hget(h); if (!o || is_dc(o)) return 0;
-    if (o->kind == K_BITMAP)                 /* a bitmap still selected into a DC is not deleted */
-        for (int i = 32; i < NOBJ; i++) if (T[i].kind == K_MEMDC && T[i].bitmap == h) return 0;
+    if (o->kind == K_BITMAP && o->sel > 0) return 0;     /* a bitmap still selected into a DC is not deleted */
     obj_free(o); return 1;
 }
 int GetStockObject(int i) { stock_init(); return (i >= 0 && i < 19 && T[i + 1].kind) ? STOCK(i) : 0; }

@@ -45,8 +45,11 @@ Namespace XlsxReportLib
             End Set
         End Property
 
-        ''' <summary>行の高さ（pt）</summary>
-        Public WriteOnly Property RowHeight As Single
+        ''' <summary>行の高さ（pt）。読むと先頭の行の高さ。</summary>
+        Public Property RowHeight As Single
+            Get
+                Return Sheet.RowPt(R1)
+            End Get
             Set(ByVal value As Single)
                 For r As Integer = R1 To R2
                     Sheet.RowHeights(r) = Math.Max(0, value)
@@ -257,7 +260,7 @@ Namespace XlsxReportLib
         ''' <summary>直前の図形か、MoveTo から引いた線で囲んだ形を塗る。translucent は半透明。</summary>
         Public Sub FillColor(ByVal color As Integer, Optional ByVal translucent As Boolean = False)
             Dim p As RptPen = Pen(), c As Color = RgbColor(color)
-            If translucent Then c = Drawing.Color.FromArgb(128, c)
+            If translucent Then c = System.Drawing.Color.FromArgb(128, c)
             If p.LastShape IsNot Nothing Then
                 p.LastShape.Fill = c
             ElseIf p.Path.Count >= 3 Then

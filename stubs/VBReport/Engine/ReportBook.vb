@@ -559,9 +559,6 @@ Namespace XlsxReportLib
                     Dim xf = s.GetCTShape().spPr.xfrm
                     xf.flipH = d.W < 0
                     xf.flipV = d.H < 0
-                    Dim ln = s.GetCTShape().spPr.ln
-                    If d.StartArrow And 15 Then ln.AddNewHeadEnd().type = ArrowOf(d.StartArrow)
-                    If d.EndArrow And 15 Then ln.AddNewTailEnd().type = ArrowOf(d.EndArrow)
                 Case RptKind.Shape
                     s.ShapeType = d.ShapeType
                 Case RptKind.Text
@@ -584,14 +581,25 @@ Namespace XlsxReportLib
                 s.LineStyle = LineStyleOf(d.Dash)
             End If
             If d.Fill.IsEmpty Then s.IsNoFill = True Else s.SetFillColor(d.Fill.R, d.Fill.G, d.Fill.B)
+            If d.Kind = RptKind.Line AndAlso d.Dash <> 0 Then
+                Dim ln = s.GetCTShape().spPr.ln
+                If (d.StartArrow And 15) <> 0 Then ln.headEnd = ArrowOf(d.StartArrow)
+                If (d.EndArrow And 15) <> 0 Then ln.tailEnd = ArrowOf(d.EndArrow)
+            End If
         End Sub
 
-        Private Shared Function ArrowOf(ByVal a As Integer) As NPOI.OpenXmlFormats.Dml.ST_LineEndType
+        ''' <summary>矢印: 下位 4 ビットが形（1 三角, 2 開いた矢, 3 丸）、ビット 4～5 が長さ、6～7 が幅（1 小, 2 中, 3 大）</summary>
+        Private Shared Function ArrowOf(ByVal a As Integer) As NPOI.OpenXmlFormats.Dml.CT_LineEndProperties
+            Dim e As New NPOI.OpenXmlFormats.Dml.CT_LineEndProperties
             Select Case a And 15
-                Case 2 : Return NPOI.OpenXmlFormats.Dml.ST_LineEndType.arrow
-                Case 3 : Return NPOI.OpenXmlFormats.Dml.ST_LineEndType.oval
-                Case Else : Return NPOI.OpenXmlFormats.Dml.ST_LineEndType.triangle
+                Case 2 : e.type = NPOI.OpenXmlFormats.Dml.ST_LineEndType.arrow
+                Case 3 : e.type = NPOI.OpenXmlFormats.Dml.ST_LineEndType.oval
+                Case Else : e.type = NPOI.OpenXmlFormats.Dml.ST_LineEndType.triangle
             End Select
+            Dim l As Integer = (a >> 4) And 3, w As Integer = (a >> 6) And 3
+            e.len = CType(If(l = 0, 1, l - 1), NPOI.OpenXmlFormats.Dml.ST_LineEndLength)
+            e.w = CType(If(w = 0, 1, w - 1), NPOI.OpenXmlFormats.Dml.ST_LineEndWidth)
+            Return e
         End Function
 
         Private Sub DrawHssf(ByVal dr As HSSFPatriarch, ByVal d As RptDrawing, ByVal a As HSSFClientAnchor)

@@ -32,10 +32,10 @@ Namespace XlsxReportLib
         Private Sub BookChanged()
             Dim pages = Book.Pages()
             Dim sz As Size = Size.Empty
-            If pages.Count > 0 Then
-                Dim k As Single = Scale(pages(Math.Max(0, Math.Min(pages.Count, Book.ViewPage) - 1)).Sheet.Setup.PaperMm())
-                Dim p As SizeF = pages(0).Sheet.Setup.PaperMm()
-                If Book.ViewZoom >= 20 Then sz = New Size(CInt(p.Width * k) + 20, CInt(p.Height * k) + 20)
+            If pages.Count > 0 AndAlso Book.ViewZoom >= 20 Then
+                Dim p As SizeF = pages(Math.Max(1, Math.Min(pages.Count, Book.ViewPage)) - 1).Sheet.Setup.PaperMm()
+                Dim k As Single = Scale(p)
+                sz = New Size(CInt(p.Width * k) + 20, CInt(p.Height * k) + 20)
             End If
             AutoScrollMinSize = sz
             Invalidate()
@@ -206,9 +206,11 @@ Namespace XlsxReportLib
                 If String.IsNullOrEmpty(parts(i)) Then Continue For
                 Dim s As String = parts(i).Replace("&P", no.ToString()).Replace("&N", total.ToString())
                 s = Regex.Replace(s, "&""[^""]*""|&\d+|&[A-Za-z]", "").Replace("&&", "&")
-                Dim box As New RectangleF(10, If(bottom, y - 10, y), paper.Width - 20, 10)
-                Text(g, s, New RectangleF(box.X / MmPerPt, box.Y / MmPerPt, box.Width / MmPerPt, box.Height / MmPerPt), Nothing, 10, False, False, Color.Black, 21 + i, If(bottom, 3, 1), False, 0,
-                     1 / MmPerPt)
+                Dim st As GraphicsState = g.Save()
+                g.ScaleTransform(MmPerPt, MmPerPt)
+                Dim box As New RectangleF(10 / MmPerPt, If(bottom, y - 10, y) / MmPerPt, (paper.Width - 20) / MmPerPt, 10 / MmPerPt)
+                Text(g, s, box, Nothing, 10, False, False, Color.Black, 21 + i, If(bottom, 3, 1), False, 0)
+                g.Restore(st)
             Next
         End Sub
     End Class
