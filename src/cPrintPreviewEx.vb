@@ -26,14 +26,17 @@ Partial Module cPrintPreviewEx
     Public Const m_XOffset As Integer = 30
 
     ''' <summary>
-    ''' A nonzero fPictureOwnsHandle makes the OLE picture destroy the bitmap handle when the
-    ''' picture is released, so after a successful call the handle belongs to the picture.
+    ''' Wraps the handle of lpPictDesc in a picture object and returns 0 (S_OK). The picture only
+    ''' holds the handle; the callers free it themselves with DeleteObject(.Handle).
     ''' </summary>
-    Public Declare Function OleCreatePictureIndirect Lib "olepro32.dll" ( _
+    Public Function OleCreatePictureIndirect( _
         ByRef lpPictDesc As tagPICTDESC, _
         ByRef riid As System.Guid, _
         ByVal fPictureOwnsHandle As Integer, _
         ByRef iPic As stdole.IPictureDisp) As Integer
+        iPic = New stdole.StdPicture(lpPictDesc.Handle)
+        Return 0
+    End Function
 
     Public emtmpRows()() As Integer
     Public emTotalCol()() As Integer

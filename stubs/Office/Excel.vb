@@ -1,11 +1,6 @@
 ' Excel の代役（stand-in）: アプリケーション、ブック、シート、セル範囲、改ページ、ページ設定。
 ' COM ではない普通のクラスで、Workbooks.Open と SaveAs は NPOI で実ファイルを読み書きする。
 ' 画面・ウィンドウのように保存ファイルに残らないものは値を持つだけ。位置と大きさはポイント単位。
-Imports System.IO
-Imports NPOI.SS.UserModel
-Imports NPOI.SS.Util
-Imports NPOI.XSSF.UserModel
-Imports NPOI.HSSF.UserModel
 
 Namespace Microsoft.Office.Interop.Excel
 
@@ -323,32 +318,38 @@ Namespace Microsoft.Office.Interop.Excel
             Return If(r Is Nothing, Native.DefaultRowHeightInPoints, r.HeightInPoints)
         End Function
 
+        ' 列の左端・行の上端（シート左上から）。行の高さと列の幅は開いている間変わらないので、必要な所まで足して覚えておく。
+        Private ReadOnly m_ColLefts As New List(Of Double) From {0.0}
+        Private ReadOnly m_RowTops As New List(Of Double) From {0.0}
+
+        Friend Function Edge(ByVal index As Integer, ByVal isCol As Boolean) As Double
+            Dim edges As List(Of Double) = If(isCol, m_ColLefts, m_RowTops)
+            While edges.Count < index
+                edges.Add(edges(edges.Count - 1) + If(isCol, ColWidth(edges.Count), RowHeight(edges.Count)))
+            End While
+            Return edges(index - 1)
+        End Function
+
         Friend Function ColLeft(ByVal col As Integer) As Double
-            Dim x As Double = 0
-            For c As Integer = 1 To col - 1
-                x += ColWidth(c)
-            Next
-            Return x
+            Return Edge(col, True)
         End Function
 
         Friend Function RowTop(ByVal row As Integer) As Double
-            Dim y As Double = 0
-            For r As Integer = 1 To row - 1
-                y += RowHeight(r)
-            Next
-            Return y
+            Return Edge(row, False)
         End Function
 
         ''' <summary>シート上の位置 pos（ポイント）が入る列（行）番号（1 から）と、その左端（上端）からの距離。</summary>
         Friend Sub Locate(ByVal pos As Double, ByVal isCol As Boolean, ByRef index As Integer, ByRef offset As Double)
-            index = 1
-            offset = Math.Max(pos, 0)
-            Dim size As Double = If(isCol, ColWidth(1), RowHeight(1))
-            While offset >= size AndAlso size > 0 AndAlso index < If(isCol, MaxCol, MaxRow)
-                offset -= size
-                index += 1
-                size = If(isCol, ColWidth(index), RowHeight(index))
+            Dim edges As List(Of Double) = If(isCol, m_ColLefts, m_RowTops)
+            Dim max As Integer = If(isCol, MaxCol, MaxRow)
+            pos = Math.Max(pos, 0)
+            While edges(edges.Count - 1) <= pos AndAlso edges.Count < max
+                Edge(edges.Count + 1, isCol)
             End While
+            Dim i As Integer = edges.BinarySearch(pos)
+            If i < 0 Then i = (Not i) - 1
+            index = i + 1
+            offset = pos - edges(i)
         End Sub
     End Class
 
@@ -528,21 +529,13 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property Width As Double
             Get
-                Dim w As Double = 0
-                For c As Integer = C1 To C2
-                    w += Sheet.ColWidth(c)
-                Next
-                Return w
+                Return Sheet.Edge(C2 + 1, True) - Sheet.Edge(C1, True)
             End Get
         End Property
 
         Public ReadOnly Property Height As Double
             Get
-                Dim h As Double = 0
-                For r As Integer = R1 To R2
-                    h += Sheet.RowHeight(r)
-                Next
-                Return h
+                Return Sheet.Edge(R2 + 1, False) - Sheet.Edge(R1, False)
             End Get
         End Property
 

@@ -1,13 +1,6 @@
 ' Excel の代役（stand-in）: 図形とファイルの間をつなぐ NPOI の描画（.xlsx は XSSF、.xls は HSSF）。
 ' 開くときにもとからある図形を読み、保存のときに加えた図形を書き出す。グループは中の図形を一つずつ書く。
 ' .xls では角かっこ・中かっこ・吹き出しを四角形で書く（HSSF の図形の種類にないため）。
-Imports System.IO
-Imports Microsoft.Office.Core
-Imports NPOI.SS.UserModel
-Imports NPOI.XSSF.UserModel
-Imports NPOI.HSSF.UserModel
-Imports NPOI.OpenXmlFormats.Dml
-Imports Drawing2 = System.Drawing
 
 Namespace Microsoft.Office.Interop.Excel
 
@@ -71,7 +64,7 @@ Namespace Microsoft.Office.Interop.Excel
             If ws.m_Shapes Is Nothing Then Return
             Dim placed As New List(Of Placed)
             For Each s In ws.m_Shapes.Items
-                Flatten(s, New List(Of KeyValuePair(Of Double, Drawing2.PointF)), placed)
+                Flatten(s, New List(Of KeyValuePair(Of Double, Drawing.PointF)), placed)
                 s.Written = True
             Next
             If placed.Count = 0 Then Return
@@ -89,11 +82,11 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
 
         ' グループの中の図形は、外側へ向かって順にグループの回転をグループの中心の周りに受ける。
-        Private Sub Flatten(ByVal s As Shape, ByVal turns As List(Of KeyValuePair(Of Double, Drawing2.PointF)), ByVal placed As List(Of Placed))
+        Private Sub Flatten(ByVal s As Shape, ByVal turns As List(Of KeyValuePair(Of Double, Drawing.PointF)), ByVal placed As List(Of Placed))
             If s.Kind = ShapeKind.Native OrElse s.Written Then Return
-            Dim c As New Drawing2.PointF(CSng(s.Left + s.Width / 2), CSng(s.Top + s.Height / 2))
+            Dim c As New Drawing.PointF(CSng(s.Left + s.Width / 2), CSng(s.Top + s.Height / 2))
             If s.Kind = ShapeKind.Group Then
-                Dim inner As New List(Of KeyValuePair(Of Double, Drawing2.PointF)) From {New KeyValuePair(Of Double, Drawing2.PointF)(s.Rotation, c)}
+                Dim inner As New List(Of KeyValuePair(Of Double, Drawing.PointF)) From {New KeyValuePair(Of Double, Drawing.PointF)(s.Rotation, c)}
                 inner.AddRange(turns)
                 s.Children.ForEach(Sub(ch) Flatten(ch, inner, placed))
                 Return
@@ -101,7 +94,7 @@ Namespace Microsoft.Office.Interop.Excel
             Dim rot As Double = s.Rotation
             For Each t In turns
                 Dim rad As Double = t.Key * Math.PI / 180, dx As Double = c.X - t.Value.X, dy As Double = c.Y - t.Value.Y
-                c = New Drawing2.PointF(CSng(t.Value.X + dx * Math.Cos(rad) - dy * Math.Sin(rad)), CSng(t.Value.Y + dx * Math.Sin(rad) + dy * Math.Cos(rad)))
+                c = New Drawing.PointF(CSng(t.Value.X + dx * Math.Cos(rad) - dy * Math.Sin(rad)), CSng(t.Value.Y + dx * Math.Sin(rad) + dy * Math.Cos(rad)))
                 rot += t.Key
             Next
             placed.Add(New Placed With {.Shape = s, .Left = c.X - s.Width / 2, .Top = c.Y - s.Height / 2, .Rotation = rot})
@@ -128,9 +121,10 @@ Namespace Microsoft.Office.Interop.Excel
                 Case ShapeKind.Picture
                     Dim pic As XSSFPicture = CType(dr.CreatePicture(a, ws.Book.Native.AddPicture(s.PictureData, PictureTypeOf(s.PictureData))), XSSFPicture)
                     spPr = pic.GetCTPicture().spPr
+                    pic.GetCTPicture().nvPicPr.cNvPr.name = s.Name
                     Dim pf As PictureFormat = s.PictureFormat
                     If pf.CropLeft <> 0 OrElse pf.CropRight <> 0 OrElse pf.CropTop <> 0 OrElse pf.CropBottom <> 0 Then
-                        Dim size As Drawing2.SizeF = ImageSize(s.PictureData)
+                        Dim size As Drawing.SizeF = ImageSize(s.PictureData)
                         pic.GetCTPicture().blipFill.srcRect = New CT_RelativeRect With {
                             .l = CInt(pf.CropLeft / size.Width * 100000), .r = CInt(pf.CropRight / size.Width * 100000),
                             .t = CInt(pf.CropTop / size.Height * 100000), .b = CInt(pf.CropBottom / size.Height * 100000)}
@@ -139,9 +133,11 @@ Namespace Microsoft.Office.Interop.Excel
                     Dim cx As XSSFConnector = dr.CreateConnector(a)
                     cx.ShapeType = ST_ShapeType.line
                     spPr = cx.GetCTConnector().spPr
+                    cx.GetCTConnector().nvCxnSpPr.cNvPr.name = s.Name
                 Case Else
                     Dim sh As XSSFSimpleShape = If(s.Kind = ShapeKind.TextBox, dr.CreateTextbox(a), dr.CreateSimpleShape(a))
                     spPr = sh.GetCTShape().spPr
+                    sh.GetCTShape().nvSpPr.cNvPr.name = s.Name
                     If s.Kind = ShapeKind.AutoShape Then
                         sh.ShapeType = CInt(PresetOf(s.AutoShapeType))
                         If s.Adjustments.Values.Count > 0 Then
@@ -154,7 +150,8 @@ Namespace Microsoft.Office.Interop.Excel
                     End If
                     If s.Text <> String.Empty Then TextXssf(ws.Book, sh, s)
             End Select
-            If spPr.xfrm Is Nothing Then spPr.AddNewXfrm()
+            spPr.xfrm = New CT_Transform2D With {.off = New CT_Point2D With {.x = CLng(p.Left * Emu), .y = CLng(p.Top * Emu)},
+                                                 .ext = New CT_PositiveSize2D With {.cx = CLng(s.Width * Emu), .cy = CLng(s.Height * Emu)}}
             spPr.xfrm.rot = CInt(p.Rotation * 60000)
             spPr.xfrm.flipH = s.FlipH
             spPr.xfrm.flipV = s.FlipV
@@ -199,7 +196,7 @@ Namespace Microsoft.Office.Interop.Excel
         ' フリーフォームの頂点を、いまの大きさに合わせた直線の区間（3 次ベジェで表す）の道筋にする。
         Private Function PathOf(ByVal s As Shape) As CT_CustomGeometry2D
             Dim w As Long = Math.Max(1L, CLng(s.Width * Emu)), h As Long = Math.Max(1L, CLng(s.Height * Emu))
-            Dim pt = Function(q As Drawing2.PointF) New CT_AdjPoint2D With {
+            Dim pt = Function(q As Drawing.PointF) New CT_AdjPoint2D With {
                 .x = CLng(If(s.PointsSize.Width = 0, 0, q.X / s.PointsSize.Width * w)).ToString(),
                 .y = CLng(If(s.PointsSize.Height = 0, 0, q.Y / s.PointsSize.Height * h)).ToString()}
             Dim path As New CT_Path2D With {.w = w, .h = h, .moveto = New CT_Path2DMoveTo With {.pt = pt(s.Points(0))}}
@@ -306,14 +303,19 @@ Namespace Microsoft.Office.Interop.Excel
             Return PictureType.JPEG
         End Function
 
-        ''' <summary>画像の大きさ（ポイント）。読めなければ 1 インチ四方。</summary>
-        Friend Function ImageSize(ByVal data As Byte()) As Drawing2.SizeF
+        ''' <summary>画像の大きさ（ポイント）。拡張メタファイルはヘッダーの枠（0.01mm 単位）から。読めなければ 1 インチ四方。</summary>
+        Friend Function ImageSize(ByVal data As Byte()) As Drawing.SizeF
+            If PictureTypeOf(data) = PictureType.EMF Then
+                Return New Drawing.SizeF((BitConverter.ToInt32(data, 32) - BitConverter.ToInt32(data, 24)) * 72.0F / 2540,
+                                         (BitConverter.ToInt32(data, 36) - BitConverter.ToInt32(data, 28)) * 72.0F / 2540)
+            End If
             Try
-                Using ms As New MemoryStream(data), img As Drawing2.Image = Drawing2.Image.FromStream(ms)
-                    Return New Drawing2.SizeF(img.Width * 72.0F / img.HorizontalResolution, img.Height * 72.0F / img.VerticalResolution)
+                Using ms As New MemoryStream(data), img As Drawing.Image = Drawing.Image.FromStream(ms)
+                    Dim dx As Single = If(img.HorizontalResolution > 0, img.HorizontalResolution, 96), dy As Single = If(img.VerticalResolution > 0, img.VerticalResolution, 96)
+                    Return New Drawing.SizeF(img.Width * 72.0F / dx, img.Height * 72.0F / dy)
                 End Using
             Catch
-                Return New Drawing2.SizeF(72, 72)
+                Return New Drawing.SizeF(72, 72)
             End Try
         End Function
     End Module

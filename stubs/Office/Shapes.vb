@@ -1,8 +1,6 @@
 ' Excel の代役（stand-in）: 図形（オートシェイプ、テキストボックス、直線、画像、フリーフォーム、グループ）と書式。
-' 図形はシートごとの一覧に値として持ち、保存のときに Drawing が NPOI の描画へ書き出す。
+' 図形はシートごとの一覧に値として持ち、保存のときに NpoiDrawing が NPOI の描画へ書き出す。
 ' 一覧の順が重なり順（先頭が最背面）。位置と大きさはシート左上からのポイント、回転は度。
-Imports Microsoft.Office.Core
-Imports Drawing2 = System.Drawing
 
 Namespace Microsoft.Office.Interop.Excel
 
@@ -98,7 +96,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Function AddPicture(ByVal Filename As String, ByVal LinkToFile As MsoTriState, ByVal SaveWithDocument As MsoTriState, ByVal Left As Single, ByVal Top As Single, Optional ByVal Width As Single = -1, Optional ByVal Height As Single = -1) As Shape
             Dim data As Byte() = System.IO.File.ReadAllBytes(Filename)
             If Width < 0 OrElse Height < 0 Then
-                Dim size As Drawing2.SizeF = NpoiDrawing.ImageSize(data)
+                Dim size As Drawing.SizeF = NpoiDrawing.ImageSize(data)
                 If Width < 0 Then Width = size.Width
                 If Height < 0 Then Height = size.Height
             End If
@@ -112,11 +110,11 @@ Namespace Microsoft.Office.Interop.Excel
             Return New FreeformBuilder(Me, X1, Y1)
         End Function
 
-        Friend Function AddFreeform(ByVal pts As List(Of Drawing2.PointF)) As Shape
+        Friend Function AddFreeform(ByVal pts As List(Of Drawing.PointF)) As Shape
             Dim l = pts.Min(Function(p) p.X), t = pts.Min(Function(p) p.Y)
             Dim s As New Shape(ShapeKind.Freeform, l, t, pts.Max(Function(p) p.X) - l, pts.Max(Function(p) p.Y) - t)
-            s.Points = pts.Select(Function(p) New Drawing2.PointF(p.X - l, p.Y - t)).ToList()
-            s.PointsSize = New Drawing2.SizeF(CSng(s.Width), CSng(s.Height))
+            s.Points = pts.Select(Function(p) New Drawing.PointF(p.X - l, p.Y - t)).ToList()
+            s.PointsSize = New Drawing.SizeF(CSng(s.Width), CSng(s.Height))
             Return Add(s, "Freeform")
         End Function
 
@@ -153,8 +151,8 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Text As String = String.Empty
         Friend TextFont As New Font
         Friend PictureData As Byte()
-        Friend Points As List(Of Drawing2.PointF)    ' フリーフォームの頂点（枠の左上から、PointsSize の大きさのとき）
-        Friend PointsSize As Drawing2.SizeF
+        Friend Points As List(Of Drawing.PointF)    ' フリーフォームの頂点（枠の左上から、PointsSize の大きさのとき）
+        Friend PointsSize As Drawing.SizeF
         Friend Children As List(Of Shape)
         Friend NativeShape As Object
         Friend Written As Boolean       ' 保存で書き出し済み
@@ -320,12 +318,12 @@ Namespace Microsoft.Office.Interop.Excel
 
         Friend Sub FitToText()
             If Text = String.Empty Then Return
-            Dim size As Drawing2.SizeF
-            Dim style As Drawing2.FontStyle = If(TextFont.Bold, Drawing2.FontStyle.Bold, Drawing2.FontStyle.Regular)
-            Using bmp As New Drawing2.Bitmap(1, 1), g As Drawing2.Graphics = Drawing2.Graphics.FromImage(bmp),
-                  f As New Drawing2.Font(TextFont.Name, CSng(TextFont.Size), style, Drawing2.GraphicsUnit.Point)
-                g.PageUnit = Drawing2.GraphicsUnit.Point
-                size = g.MeasureString(Text, f, New Drawing2.PointF(0, 0), Drawing2.StringFormat.GenericTypographic)
+            Dim size As Drawing.SizeF
+            Dim style As Drawing.FontStyle = If(TextFont.Bold, Drawing.FontStyle.Bold, Drawing.FontStyle.Regular)
+            Using bmp As New Drawing.Bitmap(1, 1), g As Drawing.Graphics = Drawing.Graphics.FromImage(bmp),
+                  f As New Drawing.Font(TextFont.Name, CSng(TextFont.Size), style, Drawing.GraphicsUnit.Point)
+                g.PageUnit = Drawing.GraphicsUnit.Point
+                size = g.MeasureString(Text, f, New Drawing.PointF(0, 0), Drawing.StringFormat.GenericTypographic)
             End Using
             Dim w As Double = size.Width + TextFrame.MarginLeft + TextFrame.MarginRight
             Dim h As Double = size.Height + TextFrame.MarginTop + TextFrame.MarginBottom
@@ -724,16 +722,16 @@ Namespace Microsoft.Office.Interop.Excel
     ''' <summary>頂点をつないだフリーフォーム。曲線の区間も頂点を直線でつなぐ。</summary>
     Public Class FreeformBuilder
         Private ReadOnly m_Shapes As Shapes
-        Private ReadOnly m_Points As New List(Of Drawing2.PointF)
+        Private ReadOnly m_Points As New List(Of Drawing.PointF)
 
         Friend Sub New(ByVal shapes As Shapes, ByVal x As Single, ByVal y As Single)
             m_Shapes = shapes
-            m_Points.Add(New Drawing2.PointF(x, y))
+            m_Points.Add(New Drawing.PointF(x, y))
         End Sub
 
         Public Sub AddNodes(ByVal SegmentType As MsoSegmentType, ByVal EditingType As MsoEditingType, ByVal X1 As Single, ByVal Y1 As Single,
                             Optional ByVal X2 As Object = Nothing, Optional ByVal Y2 As Object = Nothing, Optional ByVal X3 As Object = Nothing, Optional ByVal Y3 As Object = Nothing)
-            m_Points.Add(New Drawing2.PointF(X1, Y1))
+            m_Points.Add(New Drawing.PointF(X1, Y1))
         End Sub
 
         Public Function ConvertToShape() As Shape

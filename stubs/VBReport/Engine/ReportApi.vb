@@ -417,14 +417,11 @@ Namespace XlsxReportLib
             Book.EndSheet()
         End Sub
 
+        ''' <summary>開いているシートの名前（ほかのシートと同じなら後ろに番号を付ける）</summary>
         Public WriteOnly Property Name As String
             Set(ByVal value As String)
                 Dim sh As RptSheet = Book.Sheet()
-                If Book.Sheets.Any(Function(s) s IsNot sh AndAlso String.Equals(s.Name, value, StringComparison.OrdinalIgnoreCase)) Then
-                    Book.SetError(5, "シート名 """ & value & """ はもう使われています。")
-                Else
-                    sh.Name = value
-                End If
+                sh.Name = Book.UniqueName(value, sh)
             End Set
         End Property
 
@@ -541,14 +538,13 @@ Namespace XlsxReportLib
             book.WriteFile(path)
         End Sub
 
-        ''' <summary>ページを作り直してコントロールに ViewPage を表示する</summary>
+        ''' <summary>ページを作り直してコントロールに ViewPage を表示する（作る途中の ErrorNo はそのまま残る）</summary>
         Public Sub PreView()
-            book.ClearError()
             book.EndSheet()
             book.RaiseChanged()
         End Sub
 
-        ''' <summary>印刷の代役: ページ範囲（"1-3,5" の形）と部数を受けて各ページの進み具合を知らせるだけで、紙には出さない。
+        ''' <summary>印刷の代役: ページ範囲（"1-3,5" の形）と部数を受けて各ページの進み具合（Progress）を知らせるだけで、紙には出さない。
         ''' 範囲が読めないかページがなければ ErrorNo 5。</summary>
         Public Sub DoPrint(ByVal docName As String, ByVal pageRange As String, Optional ByVal copies As Object = Nothing)
             book.ClearError()

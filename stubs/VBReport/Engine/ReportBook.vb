@@ -227,7 +227,8 @@ Namespace XlsxReportLib
         Public CanvasUnit As Integer = 1          ' VB の ScaleMode の番号: 1 twip, 2 pt, 3 ピクセル, 5 インチ, 6 mm, 7 cm
         Public ViewPage As Integer = 1
         Public ViewZoom As Integer = -1           ' 20～600 は %、-1 以下と 0 は全体、-2 横に合わせる、-3 縦に合わせる
-        Public DspMarginArea, ProgressDialog, ViewSaveButtonHide As Boolean
+        Public DspMarginArea, ViewSaveButtonHide As Boolean
+        Public ProgressDialog As Boolean = True   ' False の間は自前の進み具合の画面の代わりに Progress を起こす
         Public ViewCaption As String = ""
         Public PrinterName As String = ""
         Public Copies As Integer = 1
@@ -237,7 +238,7 @@ Namespace XlsxReportLib
 
         ''' <summary>プレビューを描き直す時</summary>
         Public Event Changed()
-        ''' <summary>印刷の進み具合（ページ数）。stopIt を True にすると止まる。</summary>
+        ''' <summary>書き出しと印刷の進み具合。stopIt を True にすると止まる。</summary>
         Public Event Progress(ByVal count As Integer, ByVal total As Integer, ByRef stopIt As Boolean)
 
         Public Sub New()
@@ -280,14 +281,19 @@ Namespace XlsxReportLib
         End Function
 
         Public Sub BeginSheet(ByVal name As String)
-            Dim n As String = name, i As Integer = 1
-            While Sheets.Any(Function(s) String.Equals(s.Name, n, StringComparison.OrdinalIgnoreCase))
-                i += 1
-                n = name & " (" & i & ")"
-            End While
-            Current = New RptSheet(n, Defaults.Clone())
+            Current = New RptSheet(UniqueName(name, Nothing), Defaults.Clone())
             Sheets.Add(Current)
         End Sub
+
+        ''' <summary>Excel のシート名にできる名前（31 文字まで、使えない文字は _）で、self 以外のシートと重ならないもの</summary>
+        Public Function UniqueName(ByVal name As String, ByVal self As RptSheet) As String
+            Dim baseName As String = WorkbookUtil.CreateSafeSheetName(name), n As String = baseName, i As Integer = 1
+            While Sheets.Any(Function(s) s IsNot self AndAlso String.Equals(s.Name, n, StringComparison.OrdinalIgnoreCase))
+                i += 1
+                n = Strings.Left(baseName, 31 - 3 - CStr(i).Length) & " (" & i & ")"
+            End While
+            Return n
+        End Function
 
         Public Sub EndSheet()
             If Current IsNot Nothing Then Defaults = Current.Setup.Clone()
@@ -298,9 +304,12 @@ Namespace XlsxReportLib
             RaiseEvent Changed()
         End Sub
 
+        ''' <summary>ProgressDialog が False なら Progress を起こし、止めるよう言われたら ErrorNo 18 にして True を返す</summary>
         Public Function RaiseProgress(ByVal count As Integer, ByVal total As Integer) As Boolean
+            If ProgressDialog Then Return False
             Dim stopIt As Boolean
             RaiseEvent Progress(count, total, stopIt)
+            If stopIt Then SetError(18, "中断しました。")
             Return stopIt
         End Function
 
@@ -334,15 +343,17 @@ Namespace XlsxReportLib
             Return segs
         End Function
 
-        ''' <summary>Out.File: 本物のブックを書く。書けない時は ErrorNo 214（開いている同名ファイルなど）か 7（メモリ不足）。</summary>
+        ''' <summary>Out.File: 本物のブックを書く。シートごとに Progress を起こす。書けない時は ErrorNo 214（開いている同名ファイルなど）か
+        ''' 7（メモリ不足）、止められた時は 18 で、ファイルは書かない。</summary>
         Public Sub WriteFile(ByVal path As String)
             ClearError()
             Try
                 Dim wb As IWorkbook = If(Xlsx, CType(New XSSFWorkbook(), IWorkbook), New HSSFWorkbook())
                 If Sheets.Count = 0 Then BeginSheet("sheet1") : EndSheet()
                 Dim w As New RptWriter(wb)
-                For Each sh In Sheets
-                    w.WriteSheet(sh, OverFit)
+                For i As Integer = 0 To Sheets.Count - 1
+                    w.WriteSheet(Sheets(i), OverFit)
+                    If RaiseProgress(i + 1, Sheets.Count) Then Return
                 Next
                 Using fs As New FileStream(path, FileMode.Create, FileAccess.Write)
                     wb.Write(fs)
@@ -381,7 +392,7 @@ Namespace XlsxReportLib
         End Sub
 
         Public Sub WriteSheet(ByVal sh As RptSheet, ByVal fit As Boolean)
-            Dim ws As ISheet = wb.CreateSheet(WorkbookUtil.CreateSafeSheetName(sh.Name))
+            Dim ws As ISheet = wb.CreateSheet(sh.Name)
             ws.DefaultRowHeightInPoints = RptSheet.DefaultRowPt
             For Each kv In sh.ColWidths
                 ws.SetColumnWidth(kv.Key, CInt(Math.Min(255, Math.Max(0, kv.Value)) * 256))
@@ -393,7 +404,7 @@ Namespace XlsxReportLib
                 Dim c As RptCell = kv.Value
                 Dim cell As ICell = Row(ws, CInt(kv.Key \ 65536)).CreateCell(CInt(kv.Key Mod 65536))
                 If c.Text IsNot Nothing Then
-                    If c.IsNumber Then cell.SetCellValue(Val(c.Text)) Else cell.SetCellValue(c.Text)
+                    If c.IsNumber Then cell.SetCellValue(CDbl(c.Text)) Else cell.SetCellValue(c.Text)
                 End If
                 cell.CellStyle = Style(c)
             Next
@@ -634,6 +645,7 @@ Namespace XlsxReportLib
                     bff.AddNode(New NPOI.Util.Coords(CLng((x0 + p.X) * EmuPerPt), CLng((y0 + p.Y) * EmuPerPt)))
                 Next
                 bff.AddNode(New NPOI.Util.Coords(CLng((x0 + d.Points(0).X) * EmuPerPt), CLng((y0 + d.Points(0).Y) * EmuPerPt)))
+                bff.Build()
                 Dim s As XSSFFreeform = DirectCast(dr, XSSFDrawing).CreateFreeform(ws, bff)
                 s.SetFillColor(d.Fill.R, d.Fill.G, d.Fill.B)
                 s.LineStyle = LineStyle.None
