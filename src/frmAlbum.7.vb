@@ -750,6 +750,8 @@ Partial Public Class frmAlbum
             Next strPrinter
             SetDefaultPrinter(strPrinter)
 
+        Catch exp As NotImplementedException
+            ' WMI（System.Management）のない環境では既定のプリンタをそのままにする
         Catch exp As Exception
             MessageBox.Show(exp.Message, "IxvoRia", MessageBoxButtons.OK, _
             MessageBoxIcon.Warning)
