@@ -3,7 +3,7 @@
 # and prints a closing line "xunit: N passed, N failed, N skipped".
 set -u
 cd "$(dirname "$0")"
-dotnet build -c Release -nologo -v q || exit 1
+dotnet build -c Release -nologo -v q -clp:ErrorsOnly || exit 1
 OUT=bin/Release/net48
 cp /etc/mono/config $OUT/mono.config
 if [ -f $OUT/libwinshim.so ]; then   # send gdiplus to the interposer (../stubs/native)
