@@ -7,6 +7,9 @@ OUT=$here/src/bin/Release/net48
 [ -f "$OUT/IxvoRia.exe" ] || dotnet build -c Release -nologo -v q "$here/src/IxvoRia.vbproj" || exit 1
 # Mono config: the system one with gdiplus sent to the interposer of stubs/native
 sed "s|<dllmap dll=\"gdiplus\" target=\"libgdiplus.so.0\" os=\"!windows\"/>|<dllmap dll=\"gdiplus\" target=\"$OUT/libwinshim.so\" os=\"!windows\"/>|" /etc/mono/config > "$OUT/mono.config"
+# printers: Mono's System.Drawing asks libcups.so.2 for them; a link to the stand-in answers (stubs/native)
+mkdir -p "$OUT/cups" && ln -sf ../libwinshim.so "$OUT/cups/libcups.so.2"
+export LD_LIBRARY_PATH=$OUT/cups${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}
 # App Paths\excel.exe points at the Excel stand-in, so GetExcelVersion picks the .xlsx output
 d="$HOME/.mono/registry/CurrentUser/software/microsoft/windows/currentversion/app paths/excel.exe"
 mkdir -p "$d" && printf '<values>\n<value name="" type="string">%s</value>\n</values>\n' "$OUT/Microsoft.Office.Interop.Excel.dll" > "$d/values.xml"

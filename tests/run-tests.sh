@@ -8,6 +8,9 @@ OUT=bin/Release/net48
 cp /etc/mono/config $OUT/mono.config
 if [ -f $OUT/libwinshim.so ]; then   # send gdiplus to the interposer (../stubs/native)
   sed -i "s|<dllmap dll=\"gdiplus\" target=\"libgdiplus.so.0\" os=\"!windows\"/>|<dllmap dll=\"gdiplus\" target=\"$PWD/$OUT/libwinshim.so\" os=\"!windows\"/>|" $OUT/mono.config
+  # printers: Mono's System.Drawing asks libcups.so.2 for them; a link to the stand-in answers
+  mkdir -p $OUT/cups && ln -sf ../libwinshim.so $OUT/cups/libcups.so.2
+  export LD_LIBRARY_PATH=$PWD/$OUT/cups${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}
 fi
 RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 rm -f $OUT/results.xml

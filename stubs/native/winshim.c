@@ -1012,6 +1012,39 @@ int DeviceCapabilitiesA(const char *dev, const char *port, int idx, void *out, v
     return -1;
 }
 
+/* ---------------- libcups: the same printers for Mono's System.Drawing.Printing ----------------
+   The start scripts put a link named libcups.so.2 to this file first on LD_LIBRARY_PATH. Only the calls
+   with which Mono lists printers and reads their settings are here: a paper printer (the default) and a
+   PDF writer, both with the papers and resolutions of DeviceCapabilitiesA above. The PPD structures are
+   laid out as Mono's System.Drawing reads them. */
+typedef struct { char *name, *instance; int is_default, num_options; void *options; } cups_dest_t;
+typedef struct { unsigned char marked; char choice[41], text[81]; char *code; void *option; } ppd_choice_t;
+typedef struct { unsigned char conflicted; char keyword[41], defchoice[41], text[81]; int ui, section; float order; int num_choices; ppd_choice_t *choices; } ppd_option_t;
+typedef struct { int marked; char name[41]; float width, length, left, bottom, right, top; } ppd_size_t;
+typedef struct { int language_level, color_device, variable_sizes, accurate_screens, contone_only, landscape, model_number, manual_copies, throughput, colorspace;
+                 char *patches; int num_emulations; void *emulations; char *jcl_begin, *jcl_ps, *jcl_end, *lang_encoding, *lang_version, *modelname, *ttrasterizer,
+                 *manufacturer, *product, *nickname, *shortnickname; int num_groups; void *groups; int num_sizes; ppd_size_t *sizes; } ppd_file_t;
+static const char *cups_names[] = {"A4-Printer", "PDF"};
+static ppd_choice_t ppd_papers[] = {{0, "A4", "A4", NULL, NULL}, {0, "B5", "B5 (JIS)", NULL, NULL}};
+static ppd_choice_t ppd_dpi[] = {{0, "600dpi", "600 dpi", NULL, NULL}, {0, "300dpi", "300 dpi", NULL, NULL}};
+static ppd_option_t ppd_options[] = {{0, "PageSize", "A4", "Media Size", 1, 0, 10, 2, ppd_papers}, {0, "Resolution", "600dpi", "Resolution", 1, 0, 20, 2, ppd_dpi}};
+static ppd_size_t ppd_sizes[] = {{0, "A4", 595.5, 842, 12, 12, 583, 830}, {0, "B5", 516.3, 728.7, 12, 12, 504, 717}};
+static ppd_file_t ppd = {.language_level = 3, .color_device = 1, .landscape = 90, .num_sizes = 2, .sizes = ppd_sizes};
+const char *cupsGetDefault(void) { return cups_names[0]; }
+int cupsGetDests(cups_dest_t **dests) {
+    *dests = calloc(2, sizeof **dests);
+    for (int i = 0; i < 2; i++) { (*dests)[i].name = strdup(cups_names[i]); (*dests)[i].is_default = i == 0; }
+    return 2;
+}
+void cupsFreeDests(int n, cups_dest_t *dests) { for (int i = 0; i < n; i++) free(dests[i].name); free(dests); }
+const char *cupsGetPPD(const char *printer) { (void)printer; return "winshim.ppd"; }
+ppd_file_t *ppdOpenFile(const char *file) { (void)file; return &ppd; }
+ppd_option_t *ppdFindOption(ppd_file_t *p, const char *keyword) {
+    (void)p; for (int i = 0; i < 2; i++) if (!strcmp(ppd_options[i].keyword, keyword)) return &ppd_options[i];
+    return NULL;
+}
+void ppdClose(ppd_file_t *p) { (void)p; }
+
 /* ---------------- advapi32: the registry, kept in one text file ---------------- */
 /* lines: "K\t<key>" or "V\t<key>\t<name>\t<type>\t<data>"; keys are case-insensitive */
 typedef struct { char *key, *name, *data; int type; } RegLine;
