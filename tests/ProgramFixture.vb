@@ -8,6 +8,10 @@ Imports IxvoRia
 Public Module ProgramFixture
 
     Public ReadOnly Dialogs As New List(Of String)
+    ' A test may answer one of the program's own modal forms as a user would (by form name, e.g.
+    ' click its OK button); forms without an answer are closed with Cancel. Each form is answered once.
+    Public ReadOnly Answers As New Dictionary(Of String, Action(Of Form))
+    Private ReadOnly Answered As New HashSet(Of Form)
     Private WithEvents Watch As Timer
 
     Public ReadOnly Property Main As frmAlbum
@@ -61,12 +65,18 @@ Public Module ProgramFixture
     End Sub
 
     Private Sub Watch_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Watch.Tick
+        Answered.RemoveWhere(Function(x) Not x.Visible)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If f.Modal Then
+            If f.Modal AndAlso Not Answered.Contains(f) Then
                 Dim text = TryCast(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f), String)
                 Dialogs.Add(f.Name & ": " & f.Text & " " & text)
-                f.DialogResult = DialogResult.Cancel
-                f.Close()
+                If Answers.ContainsKey(f.Name) Then
+                    Answered.Add(f)
+                    Answers(f.Name)(f)
+                Else
+                    f.DialogResult = DialogResult.Cancel
+                    f.Close()
+                End If
             End If
         Next
     End Sub
