@@ -34,6 +34,26 @@ Public Class RichTextBoxEx
         End Set
     End Property
 
+    ' Windows の RichTextBox はフォントの写しを持つので、渡したフォントを呼び出し側が Dispose してよい。
+    ' Mono の RichTextBox は渡された Font そのものを行の計算に使うため、写しを持たせる
+    Public Overrides Property Font As Font
+        Get
+            Return MyBase.Font
+        End Get
+        Set(ByVal value As Font)
+            MyBase.Font = If(value Is Nothing, Nothing, CType(value.Clone(), Font))
+        End Set
+    End Property
+
+    Public Shadows Property SelectionFont As Font
+        Get
+            Return MyBase.SelectionFont
+        End Get
+        Set(ByVal value As Font)
+            MyBase.SelectionFont = If(value Is Nothing, Nothing, CType(value.Clone(), Font))
+        End Set
+    End Property
+
     Protected Overrides Sub WndProc(ByRef m As Message)
         MyBase.WndProc(m)
         ' 描画のあとで知らせる（先に描くとテキストの描画で消される）

@@ -55,6 +55,7 @@ GpStatus GdipGetPropertyItem(GpImage *, unsigned, unsigned, PropertyItem *);
 GpStatus GdipSaveImageToFile(GpImage *, const WCHAR *, const GUID *, const EncoderParameters *);
 GpStatus GdipGetImageGraphicsContext(GpImage *, GpGraphics **);
 GpStatus GdipDeleteGraphics(GpGraphics *);
+GpStatus GdipFlush(GpGraphics *, int);
 GpStatus GdipDrawImageRectRectI(GpGraphics *, GpImage *, int, int, int, int, int, int, int, int, int, void *, void *, void *);
 GpStatus GdipSetInterpolationMode(GpGraphics *, int);
 GpStatus GdipSetCompositingMode(GpGraphics *, int);
@@ -445,8 +446,12 @@ static GpGraphics *dc_begin(Obj *d) {
     }
     return NULL;
 }
+/* the drawing is flushed first: a double-buffered control copies its X pixmap to the window at once */
 static void dc_end(Obj *d) {
-    if (d->kind == K_GDC && d->index) { void *again; GpStatus (*get)(void *, void **) = real("GdipGetDC"); get(d->ptr, &again); d->index = 0; }
+    if (d->kind == K_GDC && d->index) {
+        void *again; GpStatus (*get)(void *, void **) = real("GdipGetDC");
+        GdipFlush(d->ptr, 1); get(d->ptr, &again); d->index = 0;
+    }
 }
 static uint32_t argb(int c) { return 0xFF000000u | (c & 0xFF) << 16 | (c & 0xFF00) | (c >> 16 & 0xFF); }
 static GpPen *pen_of(Obj *d) {
@@ -839,7 +844,12 @@ int GetDesktopWindow(void) { return 0xFFF0; }
 int GetDC(intptr_t hwnd) { (void)hwnd; gdip_up(); Obj *d = new_dc(K_WINDC, NULL); return d ? hof(d) : 0; }
 int ReleaseDC(int hwnd, int hdc) { (void)hwnd; Obj *d = hkind(hdc, K_WINDC); if (!d) return 0; obj_free(d); return 1; }
 int GetClientRect(int hwnd, RECT *r) { (void)hwnd; memset(r, 0, sizeof *r); return 0; }
-int SendMessageA(int hwnd, int msg, int wp, intptr_t lp) { (void)hwnd; (void)wp; (void)lp; return msg == 0xBA ? 1 : 0; }  /* EM_GETLINECOUNT: 1 */
+static int richedit_para(int hwnd, int msg, void *lp);
+int SendMessageA(int hwnd, int msg, int wp, intptr_t lp) {
+    (void)wp;
+    if (msg == 0x447 || msg == 0x43D) return richedit_para(hwnd, msg, (void *)lp);   /* EM_SETPARAFORMAT, EM_GETPARAFORMAT */
+    return msg == 0xBA ? 1 : 0;                                                        /* EM_GETLINECOUNT: 1 */
+}
 int SetWindowPos(int hwnd, int after, int x, int y, int cx, int cy, int flags) { (void)hwnd; (void)after; (void)x; (void)y; (void)cx; (void)cy; (void)flags; return 1; }
 int LockWindowUpdate(int hwnd) { (void)hwnd; return 1; }
 int FindWindowA(const char *cls, const char *name) { (void)cls; (void)name; return 0; }
@@ -865,6 +875,34 @@ int InflateRect(RECT *r, int dx, int dy) { r->left -= dx; r->top -= dy; r->right
 int OffsetRect(RECT *r, int dx, int dy) { r->left += dx; r->top += dy; r->right += dx; r->bottom += dy; return 1; }
 int IsRectEmpty(const RECT *r) { return r->right <= r->left || r->bottom <= r->top; }
 int PtInRect(const RECT *r, int x, int y) { return x >= r->left && x < r->right && y >= r->top && y < r->bottom; }
+
+/* ---------------- RichEdit paragraph format ----------------
+   Mono's RichTextBox is managed and never sees EM_* messages. The line spacing that the program sets
+   with EM_SETPARAFORMAT is kept per window and given back by EM_GETPARAFORMAT (the comment rules are
+   drawn at that spacing). */
+typedef struct {
+    unsigned cbSize, dwMask; short wNumbering, wEffects; int dxStartIndent, dxRightIndent, dxOffset;
+    short wAlignment, cTabCount; int rgxTabs[32]; int dySpaceBefore, dySpaceAfter, dyLineSpacing;
+    short sStyle; unsigned char bLineSpacingRule, bOutlineLevel;
+} PARAFORMAT2;                                  /* the head of PARAFORMAT2, up to the spacing rule */
+#define PFM_LINESPACING 0x100
+#define NPARA 512
+static struct { int hwnd, spacing; unsigned char rule; } Para[NPARA];
+static int richedit_para(int hwnd, int msg, void *lp) {
+    PARAFORMAT2 *pf = lp; int i, free_i = -1;
+    if (!pf) return 0;
+    for (i = 0; i < NPARA && Para[i].hwnd != hwnd; i++) if (free_i < 0 && !Para[i].hwnd) free_i = i;
+    if (msg == 0x43D) {                         /* EM_GETPARAFORMAT: single spacing until one was set */
+        pf->dwMask |= PFM_LINESPACING;
+        pf->dyLineSpacing = i < NPARA ? Para[i].spacing : 0;
+        pf->bLineSpacingRule = i < NPARA ? Para[i].rule : 0;
+        return (int)pf->dwMask;
+    }
+    if (!(pf->dwMask & PFM_LINESPACING)) return 1;
+    if (i == NPARA) i = free_i >= 0 ? free_i : (int)((unsigned)hwnd % NPARA);
+    Para[i].hwnd = hwnd; Para[i].spacing = pf->dyLineSpacing; Para[i].rule = pf->bLineSpacingRule;
+    return 1;
+}
 
 /* ---------------- kernel32 ---------------- */
 void RtlMoveMemory(void *d, void *s, int n) {
