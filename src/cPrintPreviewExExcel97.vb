@@ -13,11 +13,11 @@ Module cPrintPreviewExExcel97
     End Sub
 
     ''' <summary>
-    ''' 用紙サイズと向き（tmFlagTY = 0 が縦）。A4・A3・B4・B5 以外は変えない。
+    ''' 用紙サイズと向き（tmFlagTY = 0 が縦）。向きの値は SetVBReportPaperSize と同じく縦の頁に 2。A4・A3・B4・B5 以外は変えない。
     ''' </summary>
     Public Sub SetVBReportPaperSizeExcel97(ByVal tmpFlagPaperSize As Integer, ByVal tmFlagTY As Integer)
-        Dim Orientation As Report.ENUM_ORIENTATION = Report.ENUM_ORIENTATION.LANDSCAPE
-        If tmFlagTY = 0 Then Orientation = Report.ENUM_ORIENTATION.PORTRAIT
+        Dim Orientation As Report.ENUM_ORIENTATION = Report.ENUM_ORIENTATION.PORTRAIT
+        If tmFlagTY = 0 Then Orientation = Report.ENUM_ORIENTATION.LANDSCAPE
         With cPrinterSetting.PrintPreviewForm.XlsReport1
             Select Case tmpFlagPaperSize
                 Case cPublicVar.PaperSize.PaperA4

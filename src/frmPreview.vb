@@ -131,6 +131,9 @@ Public Class frmPreview
     '------------------------------------------------------------------------------------------------------------------------------
     Private Sub frmPreview_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.ToolStrip1.ImageScalingSize = New System.Drawing.Size(16, 16)
+        ' Mono sizes a ToolStripTextBox by its text alone (0 when empty, the box inside then 1 pixel),
+        ' not by the designer's width of 50.
+        txtPageNum.TextBox.MinimumSize = New System.Drawing.Size(50, 0)
         ToolStrip1.CanOverflow = True
         FlagCombo = True
         With ComboPrinter

@@ -344,9 +344,10 @@ Namespace XlsxReportLib
             If footer IsNot Nothing AndAlso IsNumeric(footer) Then m(5) = CSng(Math.Max(0, CDbl(footer)))
         End Sub
 
-        ''' <summary>用紙の向き（2 で横）と用紙番号（省略か 0 ならそのまま）</summary>
+        ''' <summary>用紙の向きと用紙番号（省略か 0 ならそのまま）。プログラムは縦の頁（FlagTY 0、210×297 mm）に 2
+        ''' （XLSX_ORIENTATION_LANDSCAPE）を、横の頁と袋とじの 2 頁並びの紙に 0 か XO_PORT を渡すので、2 で縦、ほかは横。</summary>
         Public Sub Size(ByVal orientation As Integer, Optional ByVal reserved As Object = Nothing, Optional ByVal paper As Integer = 0)
-            Book.Setup().Landscape = orientation = 2
+            Book.Setup().Landscape = orientation <> 2
             If paper > 0 Then Book.Setup().Paper = paper
         End Sub
 

@@ -200,12 +200,13 @@ Namespace XlsxReportLib
             End Using
         End Sub
 
-        ''' <summary>ヘッダー・フッターの 3 つの部分。Excel の書式記号は取り除き、&amp;P と &amp;N はページ番号と総数にする。</summary>
+        ''' <summary>ヘッダー・フッターの 3 つの部分。Excel の書式記号は取り除き、&amp;P（&amp;P+n、&amp;P-n）と &amp;N はページ番号と総数にする。</summary>
         Private Shared Sub HeaderFooter(ByVal g As Graphics, ByVal parts() As String, ByVal y As Single, ByVal paper As SizeF, ByVal bottom As Boolean, ByVal no As Integer, ByVal total As Integer)
             For i As Integer = 0 To 2
                 If String.IsNullOrEmpty(parts(i)) Then Continue For
-                Dim s As String = parts(i).Replace("&P", no.ToString()).Replace("&N", total.ToString())
-                s = Regex.Replace(s, "&""[^""]*""|&\d+|&[A-Za-z]", "").Replace("&&", "&")
+                Dim s As String = Regex.Replace(parts(i), "&""[^""]*""|&\d+", "")
+                s = Regex.Replace(s, "&P([+-]\d+)?", Function(m) (no + If(m.Groups(1).Success, CInt(m.Groups(1).Value), 0)).ToString())
+                s = Regex.Replace(s.Replace("&N", total.ToString()), "&[A-Za-z]", "").Replace("&&", "&")
                 Dim st As GraphicsState = g.Save()
                 g.ScaleTransform(MmPerPt, MmPerPt)
                 Dim box As New RectangleF(10 / MmPerPt, If(bottom, y - 10, y) / MmPerPt, (paper.Width - 20) / MmPerPt, 10 / MmPerPt)
