@@ -1052,8 +1052,8 @@ int DeviceCapabilitiesA(const char *dev, const char *port, int idx, void *out, v
 
 /* ---------------- libcups: the same printers for Mono's System.Drawing.Printing ----------------
    The start scripts put a link named libcups.so.2 to this file first on LD_LIBRARY_PATH. Only the calls
-   with which Mono lists printers and reads their settings are here: a paper printer (the default) and a
-   PDF writer, both with the papers and resolutions of DeviceCapabilitiesA above. The PPD structures are
+   with which Mono lists printers, reads their settings and prints are here: a paper printer (the default)
+   and a PDF writer, both with the papers and resolutions of DeviceCapabilitiesA above. The PPD structures are
    laid out as Mono's System.Drawing reads them. */
 typedef struct { char *name, *instance; int is_default, num_options; void *options; } cups_dest_t;
 typedef struct { unsigned char marked; char choice[41], text[81]; char *code; void *option; } ppd_choice_t;
@@ -1082,6 +1082,46 @@ ppd_option_t *ppdFindOption(ppd_file_t *p, const char *keyword) {
     return NULL;
 }
 void ppdClose(ppd_file_t *p) { (void)p; }
+/* A print job: Mono writes it (PostScript) to the file from cupsTempFd and hands it over with its
+   options ("copies=2 Collate=True ..."). The printer keeps it as $HOME/printer/<n>.ps and adds the line
+   "<n>.ps <TAB> printer <TAB> title <TAB> options" to $HOME/printer/jobs.txt. */
+typedef struct { char *name, *value; } cups_option_t;
+int cupsTempFd(char *buf, int len) {
+    char t[] = "/tmp/winshim-job-XXXXXX"; int fd = mkstemp(t);
+    snprintf(buf, len, "%s", t); return fd;
+}
+int cupsParseOptions(const char *arg, int n, cups_option_t **options) {
+    char *s = strdup(arg ? arg : ""), *save = NULL;
+    for (char *w = strtok_r(s, " ", &save); w; w = strtok_r(NULL, " ", &save)) {
+        char *eq = strchr(w, '='); if (eq) *eq = 0;
+        *options = realloc(*options, sizeof **options * (n + 1));
+        (*options)[n].name = strdup(w); (*options)[n].value = strdup(eq ? eq + 1 : ""); n++;
+    }
+    free(s); return n;
+}
+void cupsFreeOptions(int n, cups_option_t *options) {
+    for (int i = 0; i < n; i++) { free(options[i].name); free(options[i].value); }
+    free(options);
+}
+int cupsPrintFile(const char *printer, const char *file, const char *title, int n, cups_option_t *options) {
+    const char *home = getenv("HOME"); char dir[1024], path[1100], buf[65536]; int job = 1;
+    snprintf(dir, sizeof dir, "%s/printer", home ? home : "/tmp"); mkdir(dir, 0755);
+    snprintf(path, sizeof path, "%s/jobs.txt", dir);
+    FILE *log = fopen(path, "r"); int c;
+    while (log && (c = fgetc(log)) != EOF) if (c == '\n') job++;
+    if (log) fclose(log);
+    snprintf(path, sizeof path, "%s/%d.ps", dir, job);
+    FILE *in = fopen(file, "rb"), *out = fopen(path, "wb"); size_t k;
+    while (in && out && (k = fread(buf, 1, sizeof buf, in)) > 0) fwrite(buf, 1, k, out);
+    if (in) fclose(in);
+    if (out) fclose(out);
+    snprintf(path, sizeof path, "%s/jobs.txt", dir);
+    if (!(log = fopen(path, "a"))) return 0;
+    fprintf(log, "%d.ps\t%s\t%s\t", job, printer, title ? title : "");
+    for (int i = 0; i < n; i++) fprintf(log, "%s%s=%s", i ? " " : "", options[i].name, options[i].value);
+    fputc('\n', log); fclose(log);
+    return job;
+}
 
 /* ---------------- advapi32: the registry, kept in one text file ---------------- */
 /* lines: "K\t<key>" or "V\t<key>\t<name>\t<type>\t<data>"; keys are case-insensitive */

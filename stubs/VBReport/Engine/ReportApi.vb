@@ -545,12 +545,12 @@ Namespace XlsxReportLib
             book.RaiseChanged()
         End Sub
 
-        ''' <summary>印刷の代役: ページ範囲（"1-3,5" の形）と部数を受けて各ページの進み具合（Progress）を知らせるだけで、紙には出さない。
-        ''' 範囲が読めないかページがなければ ErrorNo 5。</summary>
+        ''' <summary>印刷: ページ範囲（"1-3,5" の形）のページを、選ばれたプリンターへ部数を付けて System.Drawing.Printing で送る。
+        ''' ページはプレビューと同じに描き、1 ページごとに進み具合（Progress）を知らせる。範囲が読めないかページがなければ ErrorNo 5。</summary>
         Public Sub DoPrint(ByVal docName As String, ByVal pageRange As String, Optional ByVal copies As Object = Nothing)
             book.ClearError()
             book.EndSheet()
-            Dim total As Integer = book.Pages().Count, pages As New List(Of Integer)
+            Dim all As List(Of RptPageArea) = book.Pages(), total As Integer = all.Count, pages As New List(Of Integer)
             For Each part In If(pageRange, "").Split(","c)
                 Dim ab() As String = part.Split("-"c)
                 Dim a As Integer, b As Integer
@@ -561,9 +561,32 @@ Namespace XlsxReportLib
                 pages.AddRange(Enumerable.Range(a, b - a + 1))
             Next
             Dim n As Integer = If(copies Is Nothing OrElse TypeOf copies Is Reflection.Missing, book.Copies, CInt(copies))
-            For i As Integer = 1 To pages.Count * Math.Max(1, n)
-                If book.RaiseProgress(i, pages.Count * Math.Max(1, n)) Then Exit For
-            Next
+            Dim k As Integer = 0
+            Using doc As New Printing.PrintDocument
+                doc.DocumentName = docName
+                doc.PrinterSettings.PrinterName = book.PrinterName
+                doc.PrinterSettings.Copies = CShort(Math.Max(1, n))
+                ' 紙と向きは最初のページのもの
+                Dim first As RptPageSetup = all(pages(0) - 1).Sheet.Setup, paper As SizeF = first.PaperMm()
+                If first.Landscape Then paper = New SizeF(paper.Height, paper.Width)
+                doc.DefaultPageSettings.Landscape = first.Landscape
+                doc.DefaultPageSettings.PaperSize = New Printing.PaperSize("", CInt(paper.Width / 0.254), CInt(paper.Height / 0.254))
+                AddHandler doc.PrintPage,
+                    Sub(sender, e)
+                        ' プレビューと同じ描き方で 200 dpi の画像に描いてから紙に置く（libgdiplus の PostScript は変換した座標の文字を正しく置かない）
+                        Dim area As RptPageArea = all(pages(k) - 1), mm As SizeF = area.Sheet.Setup.PaperMm(), px As Single = 200 / 25.4F
+                        Using bmp As New Bitmap(CInt(mm.Width * px), CInt(mm.Height * px)), g As Graphics = Graphics.FromImage(bmp)
+                            g.PageUnit = GraphicsUnit.Pixel
+                            g.ScaleTransform(px, px)
+                            RptPainter.PaintPage(g, area, pages(k), total, False, book.OverFit)
+                            e.Graphics.PageUnit = GraphicsUnit.Millimeter
+                            e.Graphics.DrawImage(bmp, 0, 0, mm.Width, mm.Height)
+                        End Using
+                        k += 1
+                        e.HasMorePages = Not book.RaiseProgress(k, pages.Count) AndAlso k < pages.Count
+                    End Sub
+                doc.Print()
+            End Using
         End Sub
     End Class
 
