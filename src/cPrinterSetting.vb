@@ -232,7 +232,7 @@ Module cPrinterSetting
     Public m_FlagfrmPreviewNoActivate As Boolean    'Flag - Is frmPreview Activate
     Public PrintPreviewForm As frmPreview           'PrintPreview Object
     Public cPrintSet As PrinterSet
-    Public m_FlagAdobeNoticeShow As Boolean         'Flag - Show Adobe PDF Note
+    Public m_FlagAdobeNoticeShow As Boolean = True  'Flag - Show Adobe PDF Note (until "今後、この画面を表示しない")
     Public m_PrintLayoutType As PrintType           'Printer Layout Type
     Public m_FlagPageFolder As Boolean              'Flag - Page Folder
     Public m_FlagPageRoll As Boolean                'Flag - Page Roll

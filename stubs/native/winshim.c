@@ -1024,7 +1024,7 @@ static void a4_devmode(DEVMODEA *dm, const char *name) {
     dm->spec = 0x401; dm->size = (short)sizeof *dm;
     dm->fields = 0x1 | 0x2 | 0x100 | 0x400 | 0x800 | 0x1000 | 0x2000 | 0x8000 | 0x10000;
     dm->orient = 1; dm->paper = 9; dm->plen = 2970; dm->pwid = 2100; dm->scale = 100; dm->copies = 1; dm->source = 7;
-    dm->quality = 600; dm->color = 2; dm->duplex = 1; dm->yres = 600; dm->collate = 1;
+    dm->quality = name && strstr(name, "PDF") ? 600 : -4; dm->color = 2;   /* a paper printer: DMRES_HIGH */ dm->duplex = 1; dm->yres = 600; dm->collate = 1;
     snprintf(dm->form, sizeof dm->form, "A4");
 }
 /* fMode 0: the DEVMODE size; DM_OUT_BUFFER: an A4 portrait DEVMODE */
@@ -1053,8 +1053,8 @@ int DeviceCapabilitiesA(const char *dev, const char *port, int idx, void *out, v
 /* ---------------- libcups: the same printers for Mono's System.Drawing.Printing ----------------
    The start scripts put a link named libcups.so.2 to this file first on LD_LIBRARY_PATH. Only the calls
    with which Mono lists printers, reads their settings and prints are here: a paper printer (the default)
-   and a PDF writer, both with the papers and resolutions of DeviceCapabilitiesA above. The PPD structures are
-   laid out as Mono's System.Drawing reads them. */
+   and a PDF writer under the name the program looks for, both with the papers and resolutions of
+   DeviceCapabilitiesA above. The PPD structures are laid out as Mono's System.Drawing reads them. */
 typedef struct { char *name, *instance; int is_default, num_options; void *options; } cups_dest_t;
 typedef struct { unsigned char marked; char choice[41], text[81]; char *code; void *option; } ppd_choice_t;
 typedef struct { unsigned char conflicted; char keyword[41], defchoice[41], text[81]; int ui, section; float order; int num_choices; ppd_choice_t *choices; } ppd_option_t;
@@ -1062,7 +1062,7 @@ typedef struct { int marked; char name[41]; float width, length, left, bottom, r
 typedef struct { int language_level, color_device, variable_sizes, accurate_screens, contone_only, landscape, model_number, manual_copies, throughput, colorspace;
                  char *patches; int num_emulations; void *emulations; char *jcl_begin, *jcl_ps, *jcl_end, *lang_encoding, *lang_version, *modelname, *ttrasterizer,
                  *manufacturer, *product, *nickname, *shortnickname; int num_groups; void *groups; int num_sizes; ppd_size_t *sizes; } ppd_file_t;
-static const char *cups_names[] = {"A4-Printer", "PDF"};
+static const char *cups_names[] = {"A4-Printer", "Adobe PDF"};
 static ppd_choice_t ppd_papers[] = {{0, "A4", "A4", NULL, NULL}, {0, "B5", "B5 (JIS)", NULL, NULL}};
 static ppd_choice_t ppd_dpi[] = {{0, "600dpi", "600 dpi", NULL, NULL}, {0, "300dpi", "300 dpi", NULL, NULL}};
 static ppd_option_t ppd_options[] = {{0, "PageSize", "A4", "Media Size", 1, 0, 10, 2, ppd_papers}, {0, "Resolution", "600dpi", "Resolution", 1, 0, 20, 2, ppd_dpi}};

@@ -1,0 +1,153 @@
+Imports IxvoRia
+
+' Jobs 5, 6, 7 and 22: print preview, the preview window, printing and aborting from the progress bar,
+' with the album open as the program opens it and the program's dialogs answered as a user would
+' (ProgramFixture.Answers). The printer stand-in keeps each job as $HOME/printer/<n>.ps and a line
+' "<n>.ps TAB printer TAB title TAB options" in jobs.txt.
+Public Class PrintJobTests
+    Implements IDisposable
+
+    Private ReadOnly Form As frmAlbum = ProgramFixture.Main
+    Private ReadOnly Preview As frmPreview
+    Private ReadOnly JobCount As Integer
+
+    Public Sub New()
+        OpenAlbum(MakeTestAlbum())
+        Preview = cPrinterSetting.PrintPreviewForm
+        JobCount = Jobs().Length
+        Dialogs.Clear()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Answers.Clear()
+        If Preview.Visible Then Preview.btn閉じる.PerformClick()
+        ' Mono's finalizer disposes the controls of the preview's ToolStripComboBox/TextBox at the end of
+        ' the run, off the UI thread, and hangs there once they have been shown.
+        For Each item As ToolStripItem In Preview.ToolStrip1.Items
+            GC.SuppressFinalize(item)
+        Next
+    End Sub
+
+    ' The jobs printed since the test began, as {file, printer, title, options}
+    Private Function Jobs() As String()()
+        Dim p = IO.Path.Combine(Environment.GetEnvironmentVariable("HOME"), "printer", "jobs.txt")
+        Dim lines = If(IO.File.Exists(p), IO.File.ReadAllLines(p), New String() {})
+        Return lines.Skip(JobCount).Select(Function(l) l.Split(ControlChars.Tab)).ToArray()
+    End Function
+
+    Private Function Pages(ByVal job() As String) As String
+        Dim ps = IO.File.ReadAllText(IO.Path.Combine(Environment.GetEnvironmentVariable("HOME"), "printer", job(0)))
+        Return Text.RegularExpressions.Regex.Match(ps, "%%Pages: (\d+)").Groups(1).Value
+    End Function
+
+    Private Function DialogNames() As String()
+        Return Dialogs.Select(Function(d) d.Split(":"c)(0)).ToArray()
+    End Function
+
+    Private Sub ShowPreview()
+        Answers("frmPrintSetting") = Sub(d) DirectCast(d, frmPrintSetting).btnOK.PerformClick()
+        Form.印刷プレビューToolStripButton1.PerformClick()
+        Pump(300)
+    End Sub
+
+    <Fact>
+    Public Sub PreviewShowsTheAlbumPageUprightAfterThePrintSettings()
+        ShowPreview()
+
+        Assert.Equal({"frmPrintSetting"}, DialogNames())
+        Assert.True(Preview.Visible)
+        Assert.Equal("1/1", Preview.txtPageNum.Text)
+        Using bmp As New Bitmap(Preview.XlsxReport1.Width, Preview.XlsxReport1.Height)
+            Preview.XlsxReport1.DrawToBitmap(bmp, New Rectangle(Point.Empty, bmp.Size))
+            Dim px = From x In Enumerable.Range(0, bmp.Width \ 4) From y In Enumerable.Range(0, bmp.Height \ 4) Select p = bmp.GetPixel(x * 4, y * 4), x, y
+            Dim white = px.Where(Function(q) q.p.ToArgb() = Color.White.ToArgb()).ToList()
+            Assert.Contains(px, Function(q) q.p.R > 200 AndAlso q.p.G < 60 AndAlso q.p.B < 60)
+            Assert.Contains(px, Function(q) q.p.B > 200 AndAlso q.p.R < 60 AndAlso q.p.G < 60)
+            Assert.True(white.Max(Function(q) q.y) - white.Min(Function(q) q.y) > white.Max(Function(q) q.x) - white.Min(Function(q) q.x))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PreviewWindowPrintsEachCollatedCopyAsItsOwnJobAndCloses()
+        ShowPreview()
+        Answers("frmPrint") = Sub(d)
+                                  DirectCast(d, frmPrint).NumericCopies.Value = 2
+                                  DirectCast(d, frmPrint).btnPrint.PerformClick()
+                              End Sub
+
+        Preview.btn印刷.PerformClick()
+        Preview.btn閉じる.PerformClick()
+
+        Assert.Equal({"frmPrintSetting", "frmPrint"}, DialogNames())
+        Assert.Equal(2, Jobs().Length)
+        Assert.All(Jobs(), Sub(j) Assert.Equal({"A4-Printer", "1"}, {j(1), Pages(j)}))
+        Assert.All(Jobs(), Sub(j) Assert.StartsWith("copies=1 ", j(3)))
+        Assert.False(Preview.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub PrintFromTheToolbarSendsUncollatedCopiesInOneJob()
+        Answers("frmPrintSetting") = Sub(d)
+                                         Dim s = DirectCast(d, frmPrintSetting)
+                                         s.NumericCopies.Value = 3
+                                         s.CheckCollate.Checked = False
+                                         s.btnOK.PerformClick()
+                                     End Sub
+        Answers("frmPrint") = Sub(d) DirectCast(d, frmPrint).btnPrint.PerformClick()
+
+        Form.印刷ToolStripButton1.PerformClick()
+
+        Assert.Equal({"frmPrintSetting", "frmPrint"}, DialogNames())
+        Dim job = Assert.Single(Jobs())
+        Assert.Equal({"A4-Printer", "1"}, {job(1), Pages(job)})
+        Assert.StartsWith("copies=3 ", job(3))
+    End Sub
+
+    ' A cover turned the other way from the pages makes printing to the PDF writer ask first.
+    <Theory>
+    <InlineData(True, 1)>
+    <InlineData(False, 0)>
+    Public Sub PrintToThePdfWriterAsksFirstWhenTheCoverIsTurned(ByVal start As Boolean, ByVal jobCount As Integer)
+        Dim printer = cPrinterSetting.PrinterDeviceName
+        Try
+            cPrinterSetting.PrinterDeviceName = "Adobe PDF"
+            cPublicVar.FlagCoverPrintOrientation = 1
+            Answers("frmPrintSetting") = Sub(d) DirectCast(d, frmPrintSetting).btnOK.PerformClick()
+            Answers("frmPrint") = Sub(d) DirectCast(d, frmPrint).btnPrint.PerformClick()
+            Answers("frmPDFnotice") = Sub(d)
+                                          Dim n = DirectCast(d, frmPDFnotice)
+                                          Dim button = If(start, n.btnStart, n.btnAbort)
+                                          button.PerformClick()
+                                      End Sub
+
+            Form.印刷ToolStripButton1.PerformClick()
+
+            Assert.Equal({"frmPrintSetting", "frmPrint", "frmPDFnotice"}, DialogNames())
+            Assert.Equal(jobCount, Jobs().Length)
+            Assert.All(Jobs(), Sub(j) Assert.Equal("Adobe PDF", j(1)))
+        Finally
+            cPrinterSetting.PrinterDeviceName = printer
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AbortOnTheProgressBarStopsThePreview()
+        Dim abort As New Timer With {.Interval = 10}
+        AddHandler abort.Tick, Sub()
+                                   Dim bar = TryCast(Application.OpenForms("frmProgressBar"), frmProgressBar)
+                                   If bar IsNot Nothing AndAlso bar.Visible Then bar.btnAbort.PerformClick()
+                               End Sub
+        abort.Start()
+        Try
+            ShowPreview()
+        Finally
+            abort.Dispose()
+        End Try
+
+        Assert.Equal({"frmPrintSetting"}, DialogNames())
+        Assert.True(cPublicVar.m_FlagBreak)
+        Assert.False(Preview.Visible)
+        Assert.Null(Application.OpenForms("frmProgressBar"))
+    End Sub
+
+End Class
