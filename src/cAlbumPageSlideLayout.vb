@@ -21,7 +21,7 @@ Module cAlbumPageSlideLayout
     Private Const PageGap As Integer = 3
     Private Const WHITENESS As Integer = &HFF0062
 
-    ' ページ tmpPageNumL（見開きでは次のページも）の縮小図を作る。FlagPicture で写真のサムネールまで描く
+    ' ページ tmpPageNumL（見開きでは次のページも）の縮小図を作ってスライドビューに出す。FlagPicture で写真のサムネールまで描く
     Public Sub GethViewBitmap(ByVal tmpPageNumL As Integer, ByVal FlagPicture As Boolean)
         DeletehViewBitmap()
         If frmAlbum.PicSlideView Is Nothing Then Exit Sub
@@ -32,6 +32,7 @@ Module cAlbumPageSlideLayout
             m_hViewBitmap(Side) = GethBitmap(GetSlideViewPageRect(PageNum, FlagDouble))
             If m_hViewBitmap(Side) <> 0 Then TemplateDraw(m_hViewBitmap(Side), PageNum, FlagPicture, True)
         Next
+        frmAlbum.PicSlideView.Refresh()
     End Sub
 
     Public Sub DeletehViewBitmap()

@@ -103,6 +103,8 @@ Partial Public Class frmAlbum
             Call RegAlbumDataName(m_AlbumPath)
 
             AlbumMultiShowRestoreData(m_AlbumTabIndex)
+            ' 開くダイアログから読んだ時（OpenAlbumFile）と同じく、ページビュー欄の段表示を出す
+            Call ComboPicPageViewRowVisible(m_FlagPageViewShow)
 
             Me.Cursor = Cursors.Default
 
