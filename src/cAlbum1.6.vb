@@ -866,12 +866,14 @@ Partial Module cAlbum1
 
         With frmAlbum
 
-            ' A ChangeIndex of 6 or more disables zoom in; below that, zoom out is enabled.
+            ' The zoom buttons follow the zoom step kept for the album or group: zoom in is off at
+            ' 6, zoom out at 0.
             If .ChangeIndex >= 6 Then
                 .拡大ToolStripButton1.Enabled = False
             Else
-                .縮小ToolStripButton1.Enabled = True
+                .拡大ToolStripButton1.Enabled = True
             End If
+            .縮小ToolStripButton1.Enabled = .ChangeIndex > 0
 
             '説明
             .単ページ表示ToolStripButton1.Checked = False
