@@ -11,9 +11,28 @@ Partial Public Class frmAlbum
             .Visible = False
             .Tag = i
             .BorderStyle = BorderStyle.None
+            .ContextMenuStrip = mnuPicTag
         End With
         PagePanel(k).Controls.Add(PicTag(i))
         PicTag(i).BringToFront()
+    End Sub
+
+    ' 付箋の右クリックメニュー：表示中のグループの全付箋の大きさを「標準」か「小」にして描き直す
+    Private Sub mnuAllTagStandard_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAllTagStandard.Click
+        SetAllTagSize(EnumTagSize.MM_Standard)
+    End Sub
+
+    Private Sub mnuAllTagSmall_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAllTagSmall.Click
+        SetAllTagSize(EnumTagSize.MM_Small)
+    End Sub
+
+    Private Sub SetAllTagSize(ByVal TagSize As EnumTagSize)
+        If cAlbumLayout.m_FlagDraw Then Exit Sub
+        If cAlbumLayout.m_FlagPrePrint Then Exit Sub
+        For i As Integer = 1 To cDrawPicture.GetUbound(m_AlbumPicInfo, 0)
+            m_AlbumPicInfo(i).tmpTagIndexInfo.tmpTagSize = TagSize
+        Next
+        cAlbum1.PictureRenewal()
     End Sub
 
     Public Sub DisposePicTag(ByVal i As Integer)
