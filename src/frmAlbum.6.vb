@@ -417,6 +417,13 @@ WheelScroll:
             cPublicVar.m_AlbumWindowState = Me.WindowState
         End If
         '##2010/09/07追加-修正 =====ここまで=====
+        ' X11 の Mono は ResizeEnd を出さない（Album_ResizeEnd が位置と大きさを取らない）ので、通常表示の時はここで取る
+        If Me.WindowState = FormWindowState.Normal Then
+            cPublicVar.m_AlbumLeft = Me.Left
+            cPublicVar.m_AlbumTop = Me.Top
+            cPublicVar.m_AlbumWidth = Me.Width
+            cPublicVar.m_AlbumHeight = Me.Height
+        End If
 
         If cPublicVar.m_AlbumPath <> String.Empty Then
             cRegisterAlbum.DeleteRegAlbumDataName()     'アプリケーションが正常終了していることにする
