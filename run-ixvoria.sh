@@ -12,6 +12,8 @@ d="$HOME/.mono/registry/CurrentUser/software/microsoft/windows/currentversion/ap
 mkdir -p "$d" && printf '<values>\n<value name="" type="string">%s</value>\n</values>\n' "$OUT/Microsoft.Office.Interop.Excel.dll" > "$d/values.xml"
 # the program expects a Japanese system (ANSI code page 932); the help viewer must not block
 export LANG=ja_JP.UTF-8 LC_ALL=ja_JP.UTF-8 MONO_IOMAP=all MONO_HELP_VIEWER=/bin/true
+# a URL is opened through xdg-open; without one on the host, the stand-in of stubs/host
+command -v xdg-open >/dev/null || export PATH="$here/stubs/host:$PATH"
 album=()
 [ $# -gt 0 ] && album=("$(cd "$(dirname "$1")" && pwd)/$(basename "$1")")
 if [ -n "${DISPLAY:-}" ]; then

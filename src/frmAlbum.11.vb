@@ -690,6 +690,11 @@ Partial Public Class frmAlbum
 		Dim currentProcess As New Process
 		
 		currentProcess.StartInfo.FileName = "http://www.photo-album-vendor.example/"
+		' Mono on Linux opens no address itself: the desktop's xdg-open is given it.
+		If Environment.OSVersion.Platform = PlatformID.Unix Then
+			currentProcess.StartInfo.Arguments = currentProcess.StartInfo.FileName
+			currentProcess.StartInfo.FileName = "xdg-open"
+		End If
 		currentProcess.Start()
     End Sub
 

@@ -6,6 +6,11 @@ Public Class frmNewVersionNotice
         Try
             Dim cp As New Process()
             cp.StartInfo.FileName = "http://www.vendor.example/"
+            ' Mono on Linux opens no address itself: the desktop's xdg-open is given it.
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                cp.StartInfo.Arguments = cp.StartInfo.FileName
+                cp.StartInfo.FileName = "xdg-open"
+            End If
             cp.Start()
         Catch
         End Try
