@@ -8,6 +8,8 @@ Imports IxvoRia
 Public Module ProgramFixture
 
     Public ReadOnly Dialogs As New List(Of String)
+    ' A test can answer a modal dialog itself: Answer gets it first and returns True when it did.
+    Public Answer As Func(Of Form, Boolean)
     Private WithEvents Watch As Timer
 
     Public ReadOnly Property Main As frmAlbum
@@ -62,6 +64,7 @@ Public Module ProgramFixture
 
     Private Sub Watch_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Watch.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If f.Modal AndAlso Answer IsNot Nothing AndAlso Answer(f) Then Continue For
             If f.Modal Then
                 Dim text = TryCast(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f), String)
                 Dialogs.Add(f.Name & ": " & f.Text & " " & text)

@@ -12,6 +12,7 @@ fi
 RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 rm -f $OUT/results.xml
 export MONO_HELP_VIEWER=/bin/true MONO_IOMAP=all LANG=ja_JP.UTF-8 LC_ALL=ja_JP.UTF-8
+export PATH="$PWD/../stubs/host:$PATH"   # URLs go to the xdg-open stand-in, never to a browser
 export HOME=$PWD/$OUT/home; mkdir -p "$HOME"
 timeout 1200 xvfb-run -a -s "-screen 0 1280x1024x24" \
   mono --config $OUT/mono.config "$RUNNER" $OUT/tests.dll -noshadow -parallel none -xml $OUT/results.xml
