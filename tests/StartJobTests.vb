@@ -17,6 +17,16 @@ Public Class StartJobTests
         End Get
     End Property
 
+    ' The colour on the X screen at the middle of a control.
+    Private Shared Function ScreenColor(ByVal c As Control) As Color
+        Using bmp As New Bitmap(1, 1)
+            Using g = Graphics.FromImage(bmp)
+                g.CopyFromScreen(c.PointToScreen(New Point(c.Width \ 2, c.Height \ 2)), Point.Empty, New Size(1, 1))
+            End Using
+            Return bmp.GetPixel(0, 0)
+        End Using
+    End Function
+
     <Fact>
     Public Sub OpenButton_OpensTheAlbumChosenInTheDialog_AndCancelKeepsIt()
         Dim f = ProgramFixture.Main
@@ -41,6 +51,9 @@ Public Class StartJobTests
         Assert.Equal(alm, cPublicVar.m_AlbumPath)
         Assert.Equal({"a.jpg", "b.jpg"}, cPublicVar.PicArray.Skip(1).Take(2).ToArray())
         Assert.Contains(alm, Registry)
+        ' the first page shows a.jpg (red) and b.jpg (blue)
+        Assert.True(ScreenColor(f.ExPic(0)).R > 200 AndAlso ScreenColor(f.ExPic(0)).B < 60)
+        Assert.True(ScreenColor(f.ExPic(1)).B > 200 AndAlso ScreenColor(f.ExPic(1)).R < 60)
 
         f.開くToolStripButton1.PerformClick()   ' the watchdog cancels the dialog
         Assert.Contains("アルバムデータファイルを開く", Assert.Single(Dialogs))
