@@ -219,7 +219,10 @@ Partial Public Class frmAlbum
             End If
         Else
             cPublicVar.m_PageNumL = cPublicVar.m_TotalpageNum
-            cAlbum1.EndPageShow()
+            ' The end spread has no right page (total + 1), which always counts as a different
+            ' layout, so the page is laid out again as in the other layouts; LayoutChange shows the
+            ' end page and hides the right page's number box.
+            Call LayoutChange(False)
         End If
         '   ストライプのカレント表示
         cAlbum1.PageStripeVisible()

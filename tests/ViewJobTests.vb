@@ -236,6 +236,17 @@ Public Class ViewJobTests
         Assert.Equal(Enumerable.Range(1, 10).Select(Function(k) "p" & k & ".jpg"), cPublicVar.PicArray.Skip(1))
     End Sub
 
+    ' In spreads, |>| from the cover shows the end page alone: no right page and no number box for it.
+    <Fact>
+    Public Sub Spreads_LastFromTheCoverShowsTheEndPageAlone()
+        Dim f = OpenBig(5)
+        f.見開き表示ToolStripButton1.PerformClick()
+        f.btnLastPage.PerformClick()
+        Assert.Equal("6/6", Shown(f).Split(" "c)(0))
+        Assert.True(f.PagePanel(0).Visible And f.txtLeftPageNum.Visible)
+        Assert.False(f.PagePanel(1).Visible Or f.txtRightPageNum.Visible)
+    End Sub
+
     ' Job 15: 拡大/縮小 step the zoom 0..6 (the buttons disable at the ends), Ctrl+wheel does the
     ' same, 全体表示 goes back to the whole page.
     <Fact>
