@@ -82,7 +82,8 @@ Public Class ViewJobTests
         table(&H11) = If((mods And Keys.Control) <> 0, &H80, 0)
     End Sub
 
-    ' A wheel turn (WM_MOUSEWHEEL) on control c, through its window procedure as X11 delivers it.
+    ' A wheel turn (WM_MOUSEWHEEL) through control c's window procedure, as X11 delivers it to the
+    ' focused control.
     Private Shared Sub Wheel(ByVal c As Control, ByVal delta As Integer, Optional ByVal mods As Keys = Keys.None)
         Dim asm = GetType(Control).Assembly
         Dim msgType = asm.GetType("System.Windows.Forms.Msg")
