@@ -2,7 +2,8 @@
 Module cPrintPreviewExExcel97
 
     ''' <summary>
-    ''' 袋とじでない配置の Excel 保存。ページの配置・画像・オブジェクトは XlsxReport 版と同じ処理で作る。
+    ''' 袋とじでない配置の Excel 保存。ページの配置・画像・オブジェクトは XlsxReport 版と同じ処理で作る
+    ''' （XlsxReport の Out.File は .xls の名前には Excel 97 の形式で書く）。
     ''' </summary>
     Public Sub Print_Preview_ExcelSavePerOneSheetExcel97(ByVal CP As cPrinterSetting.vbReportOutPut, Optional ByVal tmpPath As String = "", Optional ByVal startPageNum As Integer = 0, Optional ByVal endPageNum As Integer = 0, Optional ByVal nCopies As Integer = 0)
         cPrintPreviewEx.Print_Preview_ExcelSavePerOneSheet(CP, tmpPath, startPageNum, endPageNum, nCopies)

@@ -344,11 +344,12 @@ Namespace XlsxReportLib
         End Function
 
         ''' <summary>Out.File: 本物のブックを書く。シートごとに Progress を起こす。書けない時は ErrorNo 214（開いている同名ファイルなど）か
-        ''' 7（メモリ不足）、止められた時は 18 で、ファイルは書かない。</summary>
+        ''' 7（メモリ不足）、止められた時は 18 で、ファイルは書かない。名前が .xls なら Excel 97 の形式で書く。</summary>
         Public Sub WriteFile(ByVal path As String)
             ClearError()
             Try
-                Dim wb As IWorkbook = If(Xlsx, CType(New XSSFWorkbook(), IWorkbook), New HSSFWorkbook())
+                Dim xls As Boolean = Not Xlsx OrElse path.EndsWith(".xls", StringComparison.OrdinalIgnoreCase)
+                Dim wb As IWorkbook = If(xls, New HSSFWorkbook(), CType(New XSSFWorkbook(), IWorkbook))
                 If Sheets.Count = 0 Then BeginSheet("sheet1") : EndSheet()
                 Dim w As New RptWriter(wb)
                 For i As Integer = 0 To Sheets.Count - 1
