@@ -30,7 +30,7 @@ Namespace Microsoft.Office.Interop.Excel
                 Dim s As New Shape(ShapeKind.Native, l, t, AnchorX(ws, a.Col2, a.Dx2, dr) - l, AnchorY(ws, a.Row2, a.Dy2, dr) - t)
                 s.NativeShape = n
                 s.Owner = shapes
-                s.Name = CStr(NativeName(n))
+                s.Name = If(NativeName(n), String.Empty)    ' .xls の図形は名前を持たないことがある
                 If TypeOf n Is IPicture Then s.PictureData = CType(n, IPicture).PictureData.Data
                 shapes.Items.Add(s)
             Next
