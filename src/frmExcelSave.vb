@@ -553,7 +553,9 @@ Partial Public Class frmExcelSave
         ' The control allows -3 to 3 and is read-only, so a stored value outside that range throws
         ' here.
         ExcelManualCorrect.Value = CDec(m_ExcelManualCorrect)
-        Me.Height = height
+        ' The controls were scaled by the default font (designed at 6x12), which need not follow the
+        ' DPI ratio (Mono's font gives 7x14 at 96 dpi); the height follows the same scale.
+        Me.Height = height * Me.CurrentAutoScaleDimensions.Height / (12 * DPIAdjustRatio)
 
     End Sub
 
