@@ -1,0 +1,99 @@
+Imports System.Reflection
+Imports IxvoRia
+Imports Microsoft.Win32
+Imports NPOI.HSSF.UserModel
+Imports NPOI.SS.UserModel
+Imports NPOI.XSSF.UserModel
+
+' Job 8 (save the album as Excel) through the toolbar button: frmExcelSave → the save dialog → the
+' page layout written by VB-Report (stand-in) → pictures and ruled lines added through the Excel
+' stand-in → "Excelへ保存しました". App Paths\excel.exe decides the engine (GetExcelVersion).
+Public Class ExcelJobTests
+
+    Private Const AppPaths As String = "Software\Microsoft\Windows\CurrentVersion\App Paths\excel.exe"
+    Private okShown As Boolean
+
+    ' Saves the open album under path with the Excel stand-in registered (2007 engine) or not
+    ' (Excel 97 engine). The watchdog presses OK in frmExcelSave (without opening the file
+    ' afterwards) and types path into the save dialog. Returns the workbook written.
+    Private Function SaveAsExcel(ByVal excel2007 As Boolean, ByVal path As String) As IWorkbook
+        Registry.CurrentUser.DeleteSubKeyTree(AppPaths, False)
+        If excel2007 Then
+            Using k = Registry.CurrentUser.CreateSubKey(AppPaths)
+                k.SetValue(String.Empty, GetType(Microsoft.Office.Interop.Excel.Application).Assembly.Location)
+            End Using
+        End If
+        Answer = Function(d)
+                     Dim options = TryCast(d, frmExcelSave)
+                     If options IsNot Nothing Then
+                         okShown = options.ClientRectangle.Contains(options.btnOK.Bounds)
+                         options.chkExcelOpen.Checked = False
+                         options.btnOK.PerformClick()
+                         Return True
+                     End If
+                     Dim dlg = TryCast(d.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(d), SaveFileDialog)
+                     If dlg Is Nothing Then Return False
+                     Dim field = Function(n As String) GetType(FileDialog).GetField(n, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dlg)
+                     CType(field("fileNameComboBox"), ComboBox).Text = path
+                     CType(field("openSaveButton"), Button).PerformClick()
+                     Return True
+                 End Function
+        Try
+            Main.Excel保存ToolStripButton1.PerformClick()
+        Finally
+            Answer = Nothing
+            Registry.CurrentUser.DeleteSubKeyTree(AppPaths, False)
+        End Try
+        Return WorkbookFactory.Create(New IO.MemoryStream(IO.File.ReadAllBytes(path)))
+    End Function
+
+    ' The test album's page: both titles and comments in cells, both pictures, and the comment boxes'
+    ' ruled lines (11 each) as line shapes.
+    Private Shared Sub AssertAlbumPage(ByVal book As IWorkbook)
+        Dim sheet = book.GetSheetAt(0)
+        Assert.Equal("テスト", sheet.SheetName)
+        Dim texts = sheet.Cast(Of IRow)().SelectMany(Function(r) r.Cells).Select(Function(c) c.ToString().Trim()).Where(Function(t) t <> "")
+        Assert.Equal({"タイトル1", "コメント1", "タイトル2", "コメント2"}, texts)
+        Assert.Equal(2, book.GetAllPictures().Count)
+        Dim lines As Integer
+        If TypeOf sheet.DrawingPatriarch Is XSSFDrawing Then
+            lines = CType(sheet.DrawingPatriarch, XSSFDrawing).GetShapes().OfType(Of XSSFConnector)().Count()
+        Else
+            lines = CType(sheet.DrawingPatriarch, HSSFPatriarch).Children.OfType(Of HSSFSimpleShape)().Count(
+                Function(s) s.ShapeType = HSSFSimpleShape.OBJECT_TYPE_LINE AndAlso s.LineStyle <> LineStyle.None)
+        End If
+        Assert.Equal(22, lines)
+    End Sub
+
+    <Fact>
+    Public Sub ExcelSaveButton_WritesTheAlbumToAnXlsx()
+        Dim alm = MakeTestAlbum()
+        OpenAlbum(alm)
+        Dialogs.Clear()
+
+        Dim book = SaveAsExcel(True, IO.Path.Combine(IO.Path.GetDirectoryName(alm), "保存.xlsx"))
+
+        Assert.True(okShown)    ' frmExcelSave is tall enough for its OK button
+        Assert.Contains("Excelへ保存しました", Assert.Single(Dialogs))
+        Assert.IsType(Of XSSFWorkbook)(book)
+        AssertAlbumPage(book)
+    End Sub
+
+    ' Without Excel 2007 the Excel 97 engine writes the .xls; with it, a .xls name chosen in the
+    ' dialog switches to the Excel 97 engine. Either way the file is a real Excel 97 workbook.
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub AnXlsFile_IsAnExcel97Workbook(ByVal excel2007 As Boolean)
+        Dim alm = MakeTestAlbum()
+        OpenAlbum(alm)
+        Dialogs.Clear()
+
+        Dim book = SaveAsExcel(excel2007, IO.Path.Combine(IO.Path.GetDirectoryName(alm), "保存.xls"))
+
+        Assert.Contains("Excelへ保存しました", Assert.Single(Dialogs))
+        Assert.IsType(Of HSSFWorkbook)(book)
+        AssertAlbumPage(book)
+    End Sub
+
+End Class
