@@ -417,6 +417,13 @@ WheelScroll:
             cPublicVar.m_AlbumWindowState = Me.WindowState
         End If
         '##2010/09/07追加-修正 =====ここまで=====
+        ' X11 の Mono は ResizeEnd を出さない（Album_ResizeEnd が位置と大きさを取らない）ので、通常表示の時はここで取る
+        If Me.WindowState = FormWindowState.Normal Then
+            cPublicVar.m_AlbumLeft = Me.Left
+            cPublicVar.m_AlbumTop = Me.Top
+            cPublicVar.m_AlbumWidth = Me.Width
+            cPublicVar.m_AlbumHeight = Me.Height
+        End If
 
         If cPublicVar.m_AlbumPath <> String.Empty Then
             cRegisterAlbum.DeleteRegAlbumDataName()     'アプリケーションが正常終了していることにする
@@ -686,6 +693,15 @@ WheelScroll:
         lblMessage.AllowDrop = True
         Me.BackPanel3.AllowDrop = True
         Me.PageBackPanel.AllowDrop = True
+        AddHandler lblMessage.DragDrop, AddressOf DropTarget_DragDrop
+        AddHandler lblMessage.DragEnter, AddressOf DropTarget_DragEnter
+        AddHandler lblMessage.GiveFeedback, AddressOf DropTarget_GiveFeedback
+        AddHandler BackPanel3.DragDrop, AddressOf DropTarget_DragDrop
+        AddHandler BackPanel3.DragEnter, AddressOf DropTarget_DragEnter
+        AddHandler BackPanel3.GiveFeedback, AddressOf DropTarget_GiveFeedback
+        AddHandler PageBackPanel.DragDrop, AddressOf DropTarget_DragDrop
+        AddHandler PageBackPanel.DragEnter, AddressOf DropTarget_DragEnter
+        AddHandler PageBackPanel.GiveFeedback, AddressOf DropTarget_GiveFeedback
 
         '##2010/11/04追加-修正 =====ここから=====
         If IsLocationValid(cPublicVar.m_AlbumLeft, _
@@ -911,6 +927,17 @@ WheelScroll:
             Return String.Empty
         End If
     End Function
+
+    ' lblMessage, BackPanel3, PageBackPanel（アルバムを開く前のドロップ先）
+    Private Sub DropTarget_GiveFeedback(ByVal sender As Object, ByVal e As System.Windows.Forms.GiveFeedbackEventArgs)
+
+    End Sub
+    Private Sub DropTarget_DragDrop(ByVal sender As Object, ByVal e As DragEventArgs)
+        OpenDragDropAlbumFile(e)
+    End Sub
+    Private Sub DropTarget_DragEnter(ByVal sender As Object, ByVal e As DragEventArgs)
+        SetDragDropEffect(e)
+    End Sub
 
     Private Sub SetDragDropEffect(ByVal e As System.Windows.Forms.DragEventArgs)
         Dim Path As String

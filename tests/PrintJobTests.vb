@@ -2,24 +2,32 @@ Imports IxvoRia
 
 ' Jobs 5, 6, 7 and 22: print preview, the preview window, printing and aborting from the progress bar,
 ' with the album open as the program opens it and the program's dialogs answered as a user would
-' (ProgramFixture.Answers). The printer stand-in keeps each job as $HOME/printer/<n>.ps and a line
-' "<n>.ps TAB printer TAB title TAB options" in jobs.txt.
+' (Answers, by form name, through ProgramFixture.Answer). The printer stand-in keeps each job as
+' $HOME/printer/<n>.ps and a line "<n>.ps TAB printer TAB title TAB options" in jobs.txt.
 Public Class PrintJobTests
     Implements IDisposable
 
     Private ReadOnly Form As frmAlbum = ProgramFixture.Main
     Private ReadOnly Preview As frmPreview
     Private ReadOnly JobCount As Integer
+    Private ReadOnly Answers As New Dictionary(Of String, Action(Of Form))
+    Private ReadOnly Answered As New List(Of String)
 
     Public Sub New()
         OpenAlbum(MakeTestAlbum())
         Preview = cPrinterSetting.PrintPreviewForm
         JobCount = Jobs().Length
         Dialogs.Clear()
+        Answer = Function(d)
+                     If Not Answers.ContainsKey(d.Name) Then Return False
+                     Answered.Add(d.Name)
+                     Answers(d.Name)(d)
+                     Return True
+                 End Function
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Answers.Clear()
+        Answer = Nothing
         If Preview.Visible Then Preview.btn閉じる.PerformClick()
         ' Mono's finalizer disposes the controls of the preview's ToolStripComboBox/TextBox at the end of
         ' the run, off the UI thread, and hangs there once they have been shown.
@@ -40,10 +48,6 @@ Public Class PrintJobTests
         Return Text.RegularExpressions.Regex.Match(ps, "%%Pages: (\d+)").Groups(1).Value
     End Function
 
-    Private Function DialogNames() As String()
-        Return Dialogs.Select(Function(d) d.Split(":"c)(0)).ToArray()
-    End Function
-
     Private Sub ShowPreview()
         Answers("frmPrintSetting") = Sub(d) DirectCast(d, frmPrintSetting).btnOK.PerformClick()
         Form.印刷プレビューToolStripButton1.PerformClick()
@@ -54,7 +58,8 @@ Public Class PrintJobTests
     Public Sub PreviewShowsTheAlbumPageUprightAfterThePrintSettings()
         ShowPreview()
 
-        Assert.Equal({"frmPrintSetting"}, DialogNames())
+        Assert.Equal({"frmPrintSetting"}, Answered)
+        Assert.Empty(Dialogs)
         Assert.True(Preview.Visible)
         Assert.Equal("1/1", Preview.txtPageNum.Text)
         Using bmp As New Bitmap(Preview.XlsxReport1.Width, Preview.XlsxReport1.Height)
@@ -78,7 +83,8 @@ Public Class PrintJobTests
         Preview.btn印刷.PerformClick()
         Preview.btn閉じる.PerformClick()
 
-        Assert.Equal({"frmPrintSetting", "frmPrint"}, DialogNames())
+        Assert.Equal({"frmPrintSetting", "frmPrint"}, Answered)
+        Assert.Empty(Dialogs)
         Assert.Equal(2, Jobs().Length)
         Assert.All(Jobs(), Sub(j) Assert.Equal({"A4-Printer", "1"}, {j(1), Pages(j)}))
         Assert.All(Jobs(), Sub(j) Assert.StartsWith("copies=1 ", j(3)))
@@ -97,7 +103,8 @@ Public Class PrintJobTests
 
         Form.印刷ToolStripButton1.PerformClick()
 
-        Assert.Equal({"frmPrintSetting", "frmPrint"}, DialogNames())
+        Assert.Equal({"frmPrintSetting", "frmPrint"}, Answered)
+        Assert.Empty(Dialogs)
         Dim job = Assert.Single(Jobs())
         Assert.Equal({"A4-Printer", "1"}, {job(1), Pages(job)})
         Assert.StartsWith("copies=3 ", job(3))
@@ -122,7 +129,8 @@ Public Class PrintJobTests
 
             Form.印刷ToolStripButton1.PerformClick()
 
-            Assert.Equal({"frmPrintSetting", "frmPrint", "frmPDFnotice"}, DialogNames())
+            Assert.Equal({"frmPrintSetting", "frmPrint", "frmPDFnotice"}, Answered)
+            Assert.Empty(Dialogs)
             Assert.Equal(jobCount, Jobs().Length)
             Assert.All(Jobs(), Sub(j) Assert.Equal("Adobe PDF", j(1)))
         Finally
@@ -144,7 +152,8 @@ Public Class PrintJobTests
             abort.Dispose()
         End Try
 
-        Assert.Equal({"frmPrintSetting"}, DialogNames())
+        Assert.Equal({"frmPrintSetting"}, Answered)
+        Assert.Empty(Dialogs)
         Assert.True(cPublicVar.m_FlagBreak)
         Assert.False(Preview.Visible)
         Assert.Null(Application.OpenForms("frmProgressBar"))

@@ -8,10 +8,8 @@ Imports IxvoRia
 Public Module ProgramFixture
 
     Public ReadOnly Dialogs As New List(Of String)
-    ' A test may answer one of the program's own modal forms as a user would (by form name, e.g.
-    ' click its OK button); forms without an answer are closed with Cancel. Each form is answered once.
-    Public ReadOnly Answers As New Dictionary(Of String, Action(Of Form))
-    Private ReadOnly Answered As New HashSet(Of Form)
+    ' A test can answer a modal dialog itself: Answer gets it first and returns True when it did.
+    Public Answer As Func(Of Form, Boolean)
     Private WithEvents Watch As Timer
 
     Public ReadOnly Property Main As frmAlbum
@@ -65,18 +63,13 @@ Public Module ProgramFixture
     End Sub
 
     Private Sub Watch_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Watch.Tick
-        Answered.RemoveWhere(Function(x) Not x.Visible)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If f.Modal AndAlso Not Answered.Contains(f) Then
+            If f.Modal AndAlso Answer IsNot Nothing AndAlso Answer(f) Then Continue For
+            If f.Modal Then
                 Dim text = TryCast(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f), String)
                 Dialogs.Add(f.Name & ": " & f.Text & " " & text)
-                If Answers.ContainsKey(f.Name) Then
-                    Answered.Add(f)
-                    Answers(f.Name)(f)
-                Else
-                    f.DialogResult = DialogResult.Cancel
-                    f.Close()
-                End If
+                f.DialogResult = DialogResult.Cancel
+                f.Close()
             End If
         Next
     End Sub
