@@ -326,6 +326,9 @@ Partial Public Class frmAlbum
                 Call cAlbum1.AlbumToolStripEnabled(False)
                 Me.Refresh()
                 cPrinterSetting.PrintPreviewForm.Show(Me)
+                ' Mono without a window manager raises no Activated for the shown form, so its handler,
+                ' which shows the tool strip and report hidden on close, is run here then.
+                If ActiveForm IsNot cPrinterSetting.PrintPreviewForm Then cPrinterSetting.PrintPreviewForm.frmPreview_Activated(cPrinterSetting.PrintPreviewForm, System.EventArgs.Empty)
             End If
         End If
 

@@ -17,7 +17,7 @@ Public Class frmPreview
     Dim FlagFormShown As Boolean = False
     Dim FlagProgress As Boolean
     '------------------------------------------------------------------------------------------------------------------------------
-    Private Sub frmPreview_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Friend Sub frmPreview_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' Any failing step is skipped and the rest of the handler still runs.
         On Error Resume Next
 

@@ -73,6 +73,19 @@ Public Class PrintJobTests
     End Sub
 
     <Fact>
+    Public Sub PreviewShownAgainAfterCloseHasItsToolbarAndPage()
+        ShowPreview()
+        Preview.btn閉じる.PerformClick()
+        ShowPreview()
+
+        Assert.Equal({"frmPrintSetting", "frmPrintSetting"}, Answered)
+        Assert.Empty(Dialogs)
+        Assert.True(Preview.ToolStrip1.Visible)
+        Assert.True(Preview.XlsxReport1.Visible)
+        Assert.Equal({"1/1", "1"}, {Preview.txtPageNum.Text, CStr(Preview.XlsxReport1.Page.TotalCount)})
+    End Sub
+
+    <Fact>
     Public Sub PreviewWindowPrintsEachCollatedCopyAsItsOwnJobAndCloses()
         ShowPreview()
         Answers("frmPrint") = Sub(d)
