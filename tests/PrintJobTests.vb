@@ -159,4 +159,59 @@ Public Class PrintJobTests
         Assert.Null(Application.OpenForms("frmProgressBar"))
     End Sub
 
+    ' The width of the paper drawn in the preview as a zoom percent (A4's 210 mm at 100 % and 96 dpi: 793.7 pixels)
+    Private Function PaperPercent() As Double
+        Using bmp As New Bitmap(Preview.XlsxReport1.Width, Preview.XlsxReport1.Height)
+            Preview.XlsxReport1.DrawToBitmap(bmp, New Rectangle(Point.Empty, bmp.Size))
+            Dim white = Enumerable.Range(0, bmp.Width).Where(Function(x) bmp.GetPixel(x, bmp.Height \ 2).ToArgb() = Color.White.ToArgb()).ToList()
+            Return (white.Max() - white.Min() + 1) / 7.937
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ZoomStepsTenPercentFromThePageAsDrawnInTheWholePageView()
+        ShowPreview()
+        Dim whole = PaperPercent()
+
+        Preview.btn拡大.PerformClick()
+        Dim up = CInt(Preview.cbxZoom.Text), larger = PaperPercent()
+        ' back to 全体の表示 from the list (the box still holds it as its item, so another one first)
+        Preview.cbxZoom.SelectedIndex = 1
+        Preview.cbxZoom.SelectedIndex = 0
+        Preview.btn縮小.PerformClick()
+
+        Assert.InRange(whole, up - 11, up - 9)
+        Assert.InRange(larger, up - 1, up + 1)
+        Assert.Equal(CStr(up - 20), Preview.cbxZoom.Text)
+    End Sub
+
+    ' Prints from the toolbar with the layout and colour chosen in the print settings
+    Private Sub PrintWith(ByVal spread As Boolean, ByVal colour As String, ByVal print As Boolean)
+        Answers("frmPrintSetting") = Sub(d)
+                                         Dim s = DirectCast(d, frmPrintSetting), layout = If(spread, s.OptPrint1, s.OptPrint0)
+                                         layout.Checked = True
+                                         s.ComboColorMode.Text = colour
+                                         s.btnOK.PerformClick()
+                                     End Sub
+        Answers("frmPrint") = Sub(d)
+                                  Dim p = DirectCast(d, frmPrint), button = If(print, p.btnPrint, p.btnCancel)
+                                  button.PerformClick()
+                              End Sub
+        Form.印刷ToolStripButton1.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub PrintSendsTheColourModeAndDuplexOfThePrintSettings()
+        Try
+            PrintWith(True, "モノクロ", True)
+
+            Assert.Equal({"frmPrintSetting", "frmPrint"}, Answered)
+            Dim job = Assert.Single(Jobs())
+            Assert.Contains(" ColorModel=Black ", job(3))
+            Assert.EndsWith(" Duplex=DuplexNoTumble", job(3))
+        Finally
+            PrintWith(False, "カラー", False)
+        End Try
+    End Sub
+
 End Class

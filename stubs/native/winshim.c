@@ -5,8 +5,8 @@
    interposes GdipGetDC, GdipReleaseDC, GdipCreateFromHDC, GdipCreateHBITMAPFromBitmap and
    GdipCreateBitmapFromHBITMAP (Mono maps "gdiplus" to this file), so that HDCs and HBITMAPs are small
    numbers from one table and survive the program's Integer handles on 64-bit Mono.
-   The host stand-ins: one A4 printer, a registry kept in a small text file, ShellExecute that opens
-   nothing, the X screen at 96 dpi. Strings arrive as UTF-8 (Mono's "ANSI"). */
+   The host stand-ins: one A4 printer, a registry kept in a small text file, ShellExecute that hands
+   the file to xdg-open, the X screen at 96 dpi. Strings arrive as UTF-8 (Mono's "ANSI"). */
 #define _GNU_SOURCE
 #include <dirent.h>
 #include <dlfcn.h>
@@ -18,6 +18,7 @@
 #include <string.h>
 #include <strings.h>
 #include <sys/stat.h>
+#include <sys/wait.h>
 #include <unistd.h>
 
 /* ---------------- libgdiplus ---------------- */
@@ -946,8 +947,13 @@ int FindNextFileA(int h, FINDDATA *fd) { Obj *f = hkind(h, K_FIND); return f ? f
 int FindClose(int h) { Obj *f = hkind(h, K_FIND); if (!f) return 0; free(f->cache); f->cache = NULL; obj_free(f); return 1; }
 
 /* ---------------- shell32 ---------------- */
+/* "open": the file goes to the desktop's xdg-open (started apart, so no child is left to reap); over 32 on success */
 int ShellExecuteA(void *hwnd, const char *op, const char *file, const char *par, const char *dir, int show) {
-    (void)hwnd; (void)op; (void)file; (void)par; (void)dir; (void)show; return 42;   /* success; nothing is opened */
+    (void)hwnd; (void)op; (void)par; (void)dir; (void)show;
+    char *p = unix_path(file); pid_t pid = fork();
+    if (pid == 0) { if (fork() == 0) { execlp("xdg-open", "xdg-open", p, (char *)NULL); _exit(127); } _exit(0); }
+    free(p); if (pid < 0) return 0;
+    waitpid(pid, NULL, 0); return 42;
 }
 static int copy_path(const char *from, const char *to) {
     struct stat st; if (stat(from, &st)) return 1;
@@ -1056,6 +1062,8 @@ int DeviceCapabilitiesA(const char *dev, const char *port, int idx, void *out, v
    and a PDF writer under the name the program looks for, both with the papers and resolutions of
    DeviceCapabilitiesA above. The PPD structures are laid out as Mono's System.Drawing reads them. */
 typedef struct { char *name, *instance; int is_default, num_options; void *options; } cups_dest_t;
+typedef struct { char *name, *value; } cups_option_t;
+static cups_option_t cups_duplex = {"Duplex", "None"};   /* the paper printer prints on both sides */
 typedef struct { unsigned char marked; char choice[41], text[81]; char *code; void *option; } ppd_choice_t;
 typedef struct { unsigned char conflicted; char keyword[41], defchoice[41], text[81]; int ui, section; float order; int num_choices; ppd_choice_t *choices; } ppd_option_t;
 typedef struct { int marked; char name[41]; float width, length, left, bottom, right, top; } ppd_size_t;
@@ -1072,6 +1080,7 @@ const char *cupsGetDefault(void) { return cups_names[0]; }
 int cupsGetDests(cups_dest_t **dests) {
     *dests = calloc(2, sizeof **dests);
     for (int i = 0; i < 2; i++) { (*dests)[i].name = strdup(cups_names[i]); (*dests)[i].is_default = i == 0; }
+    (*dests)[0].num_options = 1; (*dests)[0].options = &cups_duplex;
     return 2;
 }
 void cupsFreeDests(int n, cups_dest_t *dests) { for (int i = 0; i < n; i++) free(dests[i].name); free(dests); }
@@ -1085,7 +1094,6 @@ void ppdClose(ppd_file_t *p) { (void)p; }
 /* A print job: Mono writes it (PostScript) to the file from cupsTempFd and hands it over with its
    options ("copies=2 Collate=True ..."). The printer keeps it as $HOME/printer/<n>.ps and adds the line
    "<n>.ps <TAB> printer <TAB> title <TAB> options" to $HOME/printer/jobs.txt. */
-typedef struct { char *name, *value; } cups_option_t;
 int cupsTempFd(char *buf, int len) {
     char t[] = "/tmp/winshim-job-XXXXXX"; int fd = mkstemp(t);
     snprintf(buf, len, "%s", t); return fd;

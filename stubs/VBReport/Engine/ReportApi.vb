@@ -470,9 +470,10 @@ Namespace XlsxReportLib
             End Set
         End Property
 
+        ''' <summary>% で読む: 合わせ方（20 未満）の間は、ページを画面に描いている %</summary>
         Public Property ViewZoom As Integer
             Get
-                Return Book.ViewZoom
+                Return If(Book.ViewZoom < 20 AndAlso Book.ShownZoom IsNot Nothing, Book.ShownZoom(), Book.ViewZoom)
             End Get
             Set(ByVal value As Integer)
                 Book.ViewZoom = value
@@ -513,10 +514,18 @@ Namespace XlsxReportLib
             End Set
         End Property
 
-        ''' <summary>出力先のプリンター。ダイアログは出せない（その装置がない）ので showDialog なら False。
-        ''' そうでなければ、入っているプリンターの名前なら選んで True。</summary>
+        ''' <summary>出力先のプリンター。showDialog なら printerName と部数を入れた印刷のダイアログを出し、OK で選ばれた
+        ''' プリンターと部数を取って True（キャンセルは False）。そうでなければ、入っているプリンターの名前なら選んで True。</summary>
         Public Function SetPrinter(ByVal showDialog As Boolean, ByVal printerName As String) As Boolean
-            If showDialog Then Return False
+            If showDialog Then
+                Using dlg As New PrintDialog
+                    dlg.PrinterSettings = New Printing.PrinterSettings With {.PrinterName = printerName, .Copies = CShort(Math.Max(1, Book.Copies))}
+                    If dlg.ShowDialog() <> DialogResult.OK Then Return False
+                    Book.PrinterName = dlg.PrinterSettings.PrinterName
+                    Book.Copies = dlg.PrinterSettings.Copies
+                    Return True
+                End Using
+            End If
             For Each p As String In Printing.PrinterSettings.InstalledPrinters
                 If p = printerName Then
                     Book.PrinterName = p
@@ -545,7 +554,7 @@ Namespace XlsxReportLib
             book.RaiseChanged()
         End Sub
 
-        ''' <summary>印刷: ページ範囲（"1-3,5" の形）のページを、選ばれたプリンターへ部数を付けて System.Drawing.Printing で送る。
+        ''' <summary>印刷: ページ範囲（"1-3,5" の形）のページを、選ばれたプリンターへ部数・色（ColorMode 1 でモノクロ）・両面（Duplex）を付けて System.Drawing.Printing で送る。
         ''' ページはプレビューと同じに描き、1 ページごとに進み具合（Progress）を知らせる。範囲が読めないかページがなければ ErrorNo 5。</summary>
         Public Sub DoPrint(ByVal docName As String, ByVal pageRange As String, Optional ByVal copies As Object = Nothing)
             book.ClearError()
@@ -566,6 +575,8 @@ Namespace XlsxReportLib
                 doc.DocumentName = docName
                 doc.PrinterSettings.PrinterName = book.PrinterName
                 doc.PrinterSettings.Copies = CShort(Math.Max(1, n))
+                doc.PrinterSettings.Duplex = CType(book.Duplex, Printing.Duplex)
+                doc.DefaultPageSettings.Color = book.ColorMode <> 1
                 ' 紙と向きは最初のページのもの
                 Dim first As RptPageSetup = all(pages(0) - 1).Sheet.Setup, paper As SizeF = first.PaperMm()
                 If first.Landscape Then paper = New SizeF(paper.Height, paper.Width)

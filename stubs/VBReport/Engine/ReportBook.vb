@@ -227,6 +227,7 @@ Namespace XlsxReportLib
         Public CanvasUnit As Integer = 1          ' VB の ScaleMode の番号: 1 twip, 2 pt, 3 ピクセル, 5 インチ, 6 mm, 7 cm
         Public ViewPage As Integer = 1
         Public ViewZoom As Integer = -1           ' 20～600 は %、-1 以下と 0 は全体、-2 横に合わせる、-3 縦に合わせる
+        Public ShownZoom As Func(Of Integer)      ' 合わせ方の間、表示しているページを画面に描いている %（プレビューの画面が教える）
         Public DspMarginArea, ViewSaveButtonHide As Boolean
         Public ProgressDialog As Boolean = True   ' False の間は自前の進み具合の画面の代わりに Progress を起こす
         Public ViewCaption As String = ""

@@ -18,6 +18,11 @@ Namespace XlsxReportLib
             AutoScroll = True
             BackColor = SystemColors.AppWorkspace
             AddHandler Book.Changed, AddressOf BookChanged
+            Book.ShownZoom = Function()
+                                 Dim pages = Book.Pages()
+                                 Dim setup = If(pages.Count = 0, Book.Defaults, pages(Math.Max(1, Math.Min(pages.Count, Book.ViewPage)) - 1).Sheet.Setup)
+                                 Return CInt(Scale(setup.PaperMm()) * 2540 / 96)
+                             End Function
         End Sub
 
         ''' <summary>デザイナーが入れる ActiveX の保存状態。覚えておくだけ。</summary>

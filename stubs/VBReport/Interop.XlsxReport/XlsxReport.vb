@@ -347,7 +347,7 @@ Namespace XlsxReport
         End Property
     End Class
 
-    ''' <summary>出力先のプリンターの設定（覚えておくだけ。プリンターは Option.SetPrinter で選ぶ）</summary>
+    ''' <summary>出力先のプリンターの設定（色と両面は Out.DoPrint が印刷に付け、品質は覚えておくだけ。プリンターは Option.SetPrinter で選ぶ）</summary>
     Public Class XlsPrinter
         Private ReadOnly book As RptBook
 
