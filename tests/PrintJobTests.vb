@@ -153,17 +153,10 @@ Public Class PrintJobTests
 
     <Fact>
     Public Sub AbortOnTheProgressBarStopsThePreview()
-        Dim abort As New Timer With {.Interval = 10}
-        AddHandler abort.Tick, Sub()
-                                   Dim bar = TryCast(Application.OpenForms("frmProgressBar"), frmProgressBar)
-                                   If bar IsNot Nothing AndAlso bar.Visible Then bar.btnAbort.PerformClick()
-                               End Sub
-        abort.Start()
-        Try
-            ShowPreview()
-        Finally
-            abort.Dispose()
-        End Try
+        ' 中止 once the bar (the default instance that DoPreview shows) counts the pages
+        Dim bar = IxvoRia.My.MyProject.Forms.frmProgressBar
+        AddHandler bar.Label1.TextChanged, Sub() If bar.Visible Then bar.btnAbort.PerformClick()
+        ShowPreview()
 
         Assert.Equal({"frmPrintSetting"}, Answered)
         Assert.Empty(Dialogs)
