@@ -5,7 +5,7 @@
    interposes GdipGetDC, GdipReleaseDC, GdipCreateFromHDC, GdipCreateHBITMAPFromBitmap and
    GdipCreateBitmapFromHBITMAP (Mono maps "gdiplus" to this file), so that HDCs and HBITMAPs are small
    numbers from one table and survive the program's Integer handles on 64-bit Mono.
-   The host stand-ins: one A4 printer, a registry kept in a small text file, ShellExecute that hands
+   The host stand-ins: the printers (below), a registry kept in a small text file, ShellExecute that hands
    the file to xdg-open, the X screen at 96 dpi. Strings arrive as UTF-8 (Mono's "ANSI"). */
 #define _GNU_SOURCE
 #include <dirent.h>
