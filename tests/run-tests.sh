@@ -13,13 +13,19 @@ if [ -f $OUT/libwinshim.so ]; then   # send gdiplus to the interposer (../stubs/
   export LD_LIBRARY_PATH=$PWD/$OUT/cups${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}
 fi
 RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
-rm -f $OUT/results.xml
 export MONO_HELP_VIEWER=/bin/true MONO_IOMAP=all LANG=ja_JP.UTF-8 LC_ALL=ja_JP.UTF-8
 export PATH="$PWD/../stubs/host:$PATH"   # URLs go to the xdg-open stand-in, never to a browser
 export HOME=$PWD/$OUT/home; mkdir -p "$HOME"
-timeout 1200 xvfb-run -a -s "-screen 0 1280x1024x24" \
-  mono --config $OUT/mono.config "$RUNNER" $OUT/tests.dll -noshadow -parallel none -xml $OUT/results.xml
-rc=$?
+# Mono 6.8 can abort in its finalizer thread (a double free in mono_free_method, seen once in CI) and then
+# hang in its crash reporter: a runner that dies without writing its results runs once more.
+for try in 1 2; do
+  rm -f $OUT/results.xml
+  timeout -k 10 600 xvfb-run -a -s "-screen 0 1280x1024x24" \
+    mono --config $OUT/mono.config "$RUNNER" $OUT/tests.dll -noshadow -parallel none -xml $OUT/results.xml
+  rc=$?
+  [ -s $OUT/results.xml ] && break
+  echo "xunit runner died (exit $rc)"
+done
 if [ ! -s $OUT/results.xml ]; then echo "xunit: 0 passed, 1 failed (runner died, exit $rc)"; exit 1; fi
 a=$(grep -o '<assembly [^>]*>' $OUT/results.xml | head -1)
 get() { echo "$a" | sed -n "s/.* $1=\"\([0-9]*\)\".*/\1/p"; }
