@@ -693,15 +693,12 @@ WheelScroll:
         lblMessage.AllowDrop = True
         Me.BackPanel3.AllowDrop = True
         Me.PageBackPanel.AllowDrop = True
-        AddHandler lblMessage.DragDrop, AddressOf DropTarget_DragDrop
-        AddHandler lblMessage.DragEnter, AddressOf DropTarget_DragEnter
-        AddHandler lblMessage.GiveFeedback, AddressOf DropTarget_GiveFeedback
-        AddHandler BackPanel3.DragDrop, AddressOf DropTarget_DragDrop
-        AddHandler BackPanel3.DragEnter, AddressOf DropTarget_DragEnter
-        AddHandler BackPanel3.GiveFeedback, AddressOf DropTarget_GiveFeedback
-        AddHandler PageBackPanel.DragDrop, AddressOf DropTarget_DragDrop
-        AddHandler PageBackPanel.DragEnter, AddressOf DropTarget_DragEnter
-        AddHandler PageBackPanel.GiveFeedback, AddressOf DropTarget_GiveFeedback
+        AddHandler lblMessage.DragDrop, AddressOf ExComment_DragDrop
+        AddHandler lblMessage.DragEnter, AddressOf ExComment_DragEnter
+        AddHandler BackPanel3.DragDrop, AddressOf ExComment_DragDrop
+        AddHandler BackPanel3.DragEnter, AddressOf ExComment_DragEnter
+        AddHandler PageBackPanel.DragDrop, AddressOf ExComment_DragDrop
+        AddHandler PageBackPanel.DragEnter, AddressOf ExComment_DragEnter
 
         '##2010/11/04追加-修正 =====ここから=====
         If IsLocationValid(cPublicVar.m_AlbumLeft, _
@@ -927,17 +924,6 @@ WheelScroll:
             Return String.Empty
         End If
     End Function
-
-    ' lblMessage, BackPanel3, PageBackPanel（アルバムを開く前のドロップ先）
-    Private Sub DropTarget_GiveFeedback(ByVal sender As Object, ByVal e As System.Windows.Forms.GiveFeedbackEventArgs)
-
-    End Sub
-    Private Sub DropTarget_DragDrop(ByVal sender As Object, ByVal e As DragEventArgs)
-        OpenDragDropAlbumFile(e)
-    End Sub
-    Private Sub DropTarget_DragEnter(ByVal sender As Object, ByVal e As DragEventArgs)
-        SetDragDropEffect(e)
-    End Sub
 
     Private Sub SetDragDropEffect(ByVal e As System.Windows.Forms.DragEventArgs)
         Dim Path As String
