@@ -31,12 +31,7 @@ Public Class ExcelJobTests
                          options.btnOK.PerformClick()
                          Return True
                      End If
-                     Dim dlg = TryCast(d.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(d), SaveFileDialog)
-                     If dlg Is Nothing Then Return False
-                     Dim field = Function(n As String) GetType(FileDialog).GetField(n, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dlg)
-                     CType(field("fileNameComboBox"), ComboBox).Text = path
-                     CType(field("openSaveButton"), Button).PerformClick()
-                     Return True
+                     Return FillFileDialog(Of SaveFileDialog)(d, path)
                  End Function
         Try
             Main.Excel保存ToolStripButton1.PerformClick()

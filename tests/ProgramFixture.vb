@@ -56,6 +56,17 @@ Public Module ProgramFixture
         End Using
     End Sub
 
+    ' Answers Mono's file dialog of type T: types the path into it and presses its open/save button.
+    ' False when d is not such a dialog.
+    Public Function FillFileDialog(Of T As FileDialog)(ByVal d As Form, ByVal path As String) As Boolean
+        Dim dlg = TryCast(d.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(d), T)
+        If dlg Is Nothing Then Return False
+        Dim field = Function(n As String) GetType(FileDialog).GetField(n, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dlg)
+        CType(field("fileNameComboBox"), ComboBox).Text = path
+        CType(field("openSaveButton"), Button).PerformClick()
+        Return True
+    End Function
+
     ' Opens an album through the main form as the command line and drag & drop do.
     Public Sub OpenAlbum(ByVal almPath As String)
         Main.ReadAlbumFile(almPath)

@@ -33,14 +33,7 @@ Public Class StartJobTests
         Dim alm = MakeTestAlbum()
         Dialogs.Clear()
         ' the watchdog types the path into Mono's file dialog and presses its open button
-        Answer = Function(d)
-                     Dim dlg = TryCast(d.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(d), OpenFileDialog)
-                     If dlg Is Nothing Then Return False
-                     Dim field = Function(n As String) GetType(FileDialog).GetField(n, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dlg)
-                     CType(field("fileNameComboBox"), ComboBox).Text = alm
-                     CType(field("openSaveButton"), Button).PerformClick()
-                     Return True
-                 End Function
+        Answer = Function(d) FillFileDialog(Of OpenFileDialog)(d, alm)
         Try
             f.開くToolStripButton1.PerformClick()
         Finally
