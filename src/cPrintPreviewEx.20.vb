@@ -4,7 +4,8 @@ Partial Module cPrintPreviewEx
     '   機能：写真 PicNum の付箋の絵を ExCopyPicTag に作り、写真枠（PictW×PictH mm）の右上に置く
     '         位置と大きさ（PL, pT, pw, ph mm）を返す
     '   備考：大きさは画面（cPictureShow.SetPicTagPos）と同じく枠の短い辺の 2/3（小さい付箋はその 1/3）、
-    '         10～60mm。付箋を表示しない写真では ExCopyPicTag は Nothing
+    '         10～60mm。付箋を表示しない写真と、付箋を印刷・保存しない（m_FlagPrintTag が False）ときは
+    '         ExCopyPicTag は Nothing
     '-------------------------------------------------------------------------------
     Public Sub ExCopyPicTagDraw(ByRef PL As Single, ByRef pT As Single, ByRef pw As Single, ByRef ph As Single, _
                                 ByVal PictW As Single, ByVal PictH As Single, ByVal PicNum As Integer, ByVal CP As cPrinterSetting.vbReportOutPut)
@@ -19,7 +20,7 @@ Partial Module cPrintPreviewEx
         End If
         ExCopyPicTag = Nothing
 
-        If GetUbound(m_AlbumPicInfo, 0) < PicNum Then Exit Sub
+        If Not m_FlagPrintTag OrElse GetUbound(m_AlbumPicInfo, 0) < PicNum Then Exit Sub
         If Not m_AlbumPicInfo(PicNum).tmpTagIndexInfo.tmpFlagTagShow Then Exit Sub
 
         TagSize = Math.Min(PictW, PictH) * 2 / 3

@@ -695,10 +695,13 @@ WheelScroll:
         Me.PageBackPanel.AllowDrop = True
         AddHandler lblMessage.DragDrop, AddressOf ExComment_DragDrop
         AddHandler lblMessage.DragEnter, AddressOf ExComment_DragEnter
+        AddHandler lblMessage.GiveFeedback, AddressOf ExComment_GiveFeedback
         AddHandler BackPanel3.DragDrop, AddressOf ExComment_DragDrop
         AddHandler BackPanel3.DragEnter, AddressOf ExComment_DragEnter
+        AddHandler BackPanel3.GiveFeedback, AddressOf ExComment_GiveFeedback
         AddHandler PageBackPanel.DragDrop, AddressOf ExComment_DragDrop
         AddHandler PageBackPanel.DragEnter, AddressOf ExComment_DragEnter
+        AddHandler PageBackPanel.GiveFeedback, AddressOf ExComment_GiveFeedback
 
         '##2010/11/04追加-修正 =====ここから=====
         If IsLocationValid(cPublicVar.m_AlbumLeft, _

@@ -15,8 +15,8 @@ Public Class ExcelJobTests
 
     ' Saves the open album under path with the Excel stand-in registered (2007 engine) or not
     ' (Excel 97 engine). The watchdog presses OK in frmExcelSave (without opening the file
-    ' afterwards) and types path into the save dialog. Returns the workbook written.
-    Private Function SaveAsExcel(ByVal excel2007 As Boolean, ByVal path As String) As IWorkbook
+    ' afterwards, 付箋を保存する as saveTag) and types path into the save dialog. Returns the workbook written.
+    Private Function SaveAsExcel(ByVal excel2007 As Boolean, ByVal path As String, Optional ByVal saveTag As Boolean = False) As IWorkbook
         Registry.CurrentUser.DeleteSubKeyTree(AppPaths, False)
         If excel2007 Then
             Using k = Registry.CurrentUser.CreateSubKey(AppPaths)
@@ -28,6 +28,7 @@ Public Class ExcelJobTests
                      If options IsNot Nothing Then
                          okShown = options.ClientRectangle.Contains(options.btnOK.Bounds)
                          options.chkExcelOpen.Checked = False
+                         options.CheckSaveTag.Checked = saveTag
                          options.btnOK.PerformClick()
                          Return True
                      End If
@@ -89,6 +90,30 @@ Public Class ExcelJobTests
         Assert.Contains("Excelへ保存しました", Assert.Single(Dialogs))
         Assert.IsType(Of HSSFWorkbook)(book)
         AssertAlbumPage(book)
+    End Sub
+
+    ' Two pages with a tag on picture 1, saved into one sheet (the default): page 2, below the first
+    ' row break, has every merged cell of page 1 (the photo and comment cells the pictures fill),
+    ' and the tag picture is saved only when 付箋を保存する is ticked.
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub PagesStackedOnOneSheetKeepTheMergesOfTheFirst_AndTheTagIsSavedOnlyWhenTicked(ByVal saveTag As Boolean)
+        Dim alm = ViewJobTests.MakeBigAlbum(2, Tagged:=True)
+        OpenAlbum(alm)
+        Dialogs.Clear()
+
+        Dim book = SaveAsExcel(True, IO.Path.Combine(IO.Path.GetDirectoryName(alm), "保存.xlsx"), saveTag)
+
+        Assert.Contains("Excelへ保存しました", Assert.Single(Dialogs))
+        Dim sheet = book.GetSheetAt(0)
+        Dim rows = sheet.RowBreaks.Min() + 1
+        Dim merges = Enumerable.Range(0, sheet.NumMergedRegions).Select(Function(i) sheet.GetMergedRegion(i))
+        Dim page = Function(p As Integer) merges.Where(Function(m) m.FirstRow \ rows = p).Select(
+            Function(m) (m.FirstRow - p * rows, m.LastRow - p * rows, m.FirstColumn, m.LastColumn)).OrderBy(Function(m) m).ToList()
+        Assert.NotEmpty(page(0))
+        Assert.Equal(page(0), page(1))
+        Assert.Equal(If(saveTag, 5, 4), book.GetAllPictures().Count)
     End Sub
 
 End Class

@@ -9,7 +9,7 @@ Public Class ViewJobTests
     ' The test album with its group spread over Pages pages of two pictures (p1.jpg.., titles
     ' タイトル1..), with Groups 2 a second group in its own folder (titles G2タイトル1..), and with
     ' Tagged a tag on picture 1.
-    Private Shared Function MakeBigAlbum(ByVal Pages As Integer, Optional ByVal Groups As Integer = 1, Optional ByVal Tagged As Boolean = False) As String
+    Friend Shared Function MakeBigAlbum(ByVal Pages As Integer, Optional ByVal Groups As Integer = 1, Optional ByVal Tagged As Boolean = False) As String
         Dim alm = MakeTestAlbum()
         Dim dir = IO.Path.GetDirectoryName(alm)
         Dim sjis = Text.Encoding.GetEncoding("shift_jis")

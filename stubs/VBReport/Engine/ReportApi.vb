@@ -426,14 +426,28 @@ Namespace XlsxReportLib
             End Set
         End Property
 
-        ''' <summary>rows 行のブロックを次の位置から始める。ブロックの行はシート先頭の rows 行の高さを受け継ぐ。</summary>
+        ''' <summary>rows 行のブロックを次の位置から始める。ブロックの行はシート先頭の rows 行の高さ、結合とセルの書式
+        ''' （フォント・配置・折り返し・罫線）を受け継ぐ。値と描いたものは受け継がない。</summary>
         Public Sub Start(ByVal count As Integer, ByVal rows As Integer)
             Dim sh As RptSheet = Book.Sheet()
             sh.Origin = sh.NextRow
             sh.BlockRows = Math.Max(0, rows)
+            If sh.Origin = 0 Then Exit Sub
             For r As Integer = 0 To sh.BlockRows - 1
                 Dim h As Single
-                If sh.Origin > 0 AndAlso Not sh.RowHeights.ContainsKey(sh.Origin + r) AndAlso sh.RowHeights.TryGetValue(r, h) Then sh.RowHeights(sh.Origin + r) = h
+                If Not sh.RowHeights.ContainsKey(sh.Origin + r) AndAlso sh.RowHeights.TryGetValue(r, h) Then sh.RowHeights(sh.Origin + r) = h
+            Next
+            For Each kv In sh.Cells.Where(Function(x) x.Key \ 65536 < sh.BlockRows).ToList()
+                Dim col As Integer = CInt(kv.Key Mod 65536), row As Integer = CInt(kv.Key \ 65536) + sh.Origin
+                If sh.Cells.ContainsKey(RptSheet.Key(col, row)) Then Continue For
+                Dim s As RptCell = kv.Value, c As RptCell = sh.Cell(col, row)
+                c.FontName = s.FontName : c.FontPoint = s.FontPoint : c.Bold = s.Bold : c.Underline = s.Underline : c.Wrap = s.Wrap
+                c.FontColor = s.FontColor : c.HAlign = s.HAlign : c.VAlign = s.VAlign
+                s.Borders.CopyTo(c.Borders, 0)
+            Next
+            For Each m In sh.Merges.Where(Function(x) x.Bottom <= sh.BlockRows).ToList()
+                m.Offset(0, sh.Origin)
+                If Not sh.Merges.Any(Function(x) x.IntersectsWith(m)) Then sh.Merges.Add(m)
             Next
         End Sub
 
