@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports IxvoRia
 Imports Microsoft.Win32
 Imports NPOI.HSSF.UserModel
