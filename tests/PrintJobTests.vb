@@ -72,6 +72,21 @@ Public Class PrintJobTests
         End Using
     End Sub
 
+    ' A photo large enough to fill its frame ends left of its title column: the program sizes both in
+    ' characters of 8 pixels (its ColFactor), and the page is drawn in the same unit.
+    <Fact>
+    Public Sub PreviewedPhotoEndsLeftOfItsTitleColumn()
+        Dim alm = MakeTestAlbum()
+        SavePicture(IO.Path.Combine(IO.Path.GetDirectoryName(alm), "a.jpg"), 1600, 1200, Color.Red)
+        OpenAlbum(alm)
+        ShowPreview()
+
+        Dim sh = Preview.XlsxReport1.Book.Pages()(0).Sheet
+        Dim photo = sh.Drawings.First(Function(d) d.Png IsNot Nothing)
+        Dim title = CInt(sh.Cells.First(Function(c) c.Value.Text = "タイトル1").Key Mod 65536)
+        Assert.InRange(sh.Bounds(photo).Right, sh.ColLeft(0), sh.ColLeft(title))
+    End Sub
+
     <Fact>
     Public Sub PreviewShownAgainAfterCloseHasItsToolbarAndPage()
         ShowPreview()

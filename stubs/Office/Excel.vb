@@ -308,9 +308,10 @@ Namespace Microsoft.Office.Interop.Excel
             Return New Range(Me, a.Row + 1, a.Col + 1, b.Row + 1, b.Col + 1)
         End Function
 
-        ' 列の幅と行の高さ（ポイント）。列幅は NPOI の既定の文字幅でピクセルに直し 96dpi でポイントにする。
+        ' 列の幅と行の高さ（ポイント）。列幅は 1 文字 8 ピクセル（ブックの既定のフォント ＭＳ Ｐゴシック 11 の数字の幅。プログラムの
+        ' ColFactor もこの単位）でピクセルに直し 96dpi でポイントにする。
         Friend Function ColWidth(ByVal col As Integer) As Double
-            Return Native.GetColumnWidthInPixels(col - 1) * 0.75
+            Return Math.Round(Native.GetColumnWidth(col - 1) / 256.0 * 8) * 0.75
         End Function
 
         Friend Function RowHeight(ByVal row As Integer) As Double

@@ -151,11 +151,11 @@ Namespace XlsxReportLib
             Return If(RowHeights.TryGetValue(row, h), h, DefaultRowPt)
         End Function
 
-        ''' <summary>列幅（pt）: Excel と同じく 1 文字 7 ピクセル、1 ピクセル 0.75 pt</summary>
+        ''' <summary>列幅（pt）: 1 文字 8 ピクセル（既定のフォント ＭＳ Ｐゴシック 11 の数字の幅。プログラムの ColFactor もこの単位）、1 ピクセル 0.75 pt</summary>
         Public Function ColPt(ByVal col As Integer) As Single
             Dim w As Single
             If Not ColWidths.TryGetValue(col, w) Then w = DefaultColChars
-            Return CSng(Math.Round(w * 7)) * 0.75F
+            Return CSng(Math.Round(w * 8)) * 0.75F
         End Function
 
         Public Function RowTop(ByVal row As Integer) As Single
@@ -351,6 +351,10 @@ Namespace XlsxReportLib
             Try
                 Dim xls As Boolean = Not Xlsx OrElse path.EndsWith(".xls", StringComparison.OrdinalIgnoreCase)
                 Dim wb As IWorkbook = If(xls, New HSSFWorkbook(), CType(New XSSFWorkbook(), IWorkbook))
+                Dim normal As IFont = wb.GetFontAt(0)    ' 標準スタイルのフォント: 列幅の 1 文字の幅がこれで決まる
+                normal.FontName = "ＭＳ Ｐゴシック"
+                normal.FontHeightInPoints = 11
+                If TypeOf normal Is XSSFFont Then DirectCast(normal, XSSFFont).SetScheme(FontScheme.NONE)    ' テーマのフォントに置き換えさせない
                 If Sheets.Count = 0 Then BeginSheet("sheet1") : EndSheet()
                 Dim w As New RptWriter(wb)
                 For i As Integer = 0 To Sheets.Count - 1
