@@ -127,6 +127,7 @@ Namespace XlsxReportLib
 
         Public Const DefaultRowPt As Single = 15
         Public Const DefaultColChars As Single = 8.43F
+        Public Const DefaultFontName As String = "ＭＳ Ｐゴシック", DefaultFontPoint As Single = 11   ' 標準スタイルのフォント
 
         Public Sub New(ByVal name As String, ByVal setup As RptPageSetup)
             Me.Name = name
@@ -352,8 +353,8 @@ Namespace XlsxReportLib
                 Dim xls As Boolean = Not Xlsx OrElse path.EndsWith(".xls", StringComparison.OrdinalIgnoreCase)
                 Dim wb As IWorkbook = If(xls, New HSSFWorkbook(), CType(New XSSFWorkbook(), IWorkbook))
                 Dim normal As IFont = wb.GetFontAt(0)    ' 標準スタイルのフォント: 列幅の 1 文字の幅がこれで決まる
-                normal.FontName = "ＭＳ Ｐゴシック"
-                normal.FontHeightInPoints = 11
+                normal.FontName = RptSheet.DefaultFontName
+                normal.FontHeightInPoints = RptSheet.DefaultFontPoint
                 If TypeOf normal Is XSSFFont Then DirectCast(normal, XSSFFont).SetScheme(FontScheme.NONE)    ' テーマのフォントに置き換えさせない
                 If Sheets.Count = 0 Then BeginSheet("sheet1") : EndSheet()
                 Dim w As New RptWriter(wb)

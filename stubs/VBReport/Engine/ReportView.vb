@@ -189,7 +189,7 @@ Namespace XlsxReportLib
         Private Shared Sub Text(ByVal g As Graphics, ByVal s As String, ByVal box As RectangleF, ByVal fontName As String, ByVal size As Single,
                                 ByVal bold As Boolean, ByVal uline As Boolean, ByVal col As Color, ByVal horz As Integer, ByVal vert As Integer, ByVal wrap As Boolean, ByVal turn As Integer)
             Dim st As FontStyle = If(bold, FontStyle.Bold, FontStyle.Regular) Or If(uline, FontStyle.Underline, FontStyle.Regular)
-            Using f As New Font(If(fontName, "ＭＳ Ｐゴシック"), If(size > 0, size, 11), st, GraphicsUnit.Point), br As New SolidBrush(col),
+            Using f As New Font(If(fontName, RptSheet.DefaultFontName), If(size > 0, size, RptSheet.DefaultFontPoint), st, GraphicsUnit.Point), br As New SolidBrush(col),
                   sf As New StringFormat
                 sf.Alignment = If(horz = 22, StringAlignment.Center, If(horz = 23, StringAlignment.Far, StringAlignment.Near))
                 sf.LineAlignment = If(vert = 1, StringAlignment.Near, If(vert = 2, StringAlignment.Center, StringAlignment.Far))
