@@ -148,6 +148,8 @@ Module GDIPLusmTateTextBoxDraw
 
         strFormat.Dispose()
         tmpFont.Dispose()
+        bshTextColor.Dispose()
+        Pen.Dispose()
 
     End Sub
 
