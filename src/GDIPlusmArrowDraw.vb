@@ -164,10 +164,10 @@ Module GDIPlusmArrowDraw
 
             End If
 
+        Catch
+        Finally
             pen.Dispose()
             sBrush.Dispose()
-
-        Catch
         End Try
 
     End Sub
@@ -208,7 +208,7 @@ Module GDIPlusmArrowDraw
                 x4 = X1 + x4
                 y4 = Y1 + y4
 
-                IsTrianglevalid = mArrowDraw.IsTriangleAreaValid(x3, y3, x4, y4, X2, Y2)
+                IsTrianglevalid = mArrowDraw.IsTriangleAreaValid(x3, y3, x4, y4, X1, Y1)
                 If IsTrianglevalid = False Then Exit Sub
 
                 pts(0).X = x3
@@ -228,11 +228,11 @@ Module GDIPlusmArrowDraw
                 g.FillEllipse(sBrush, X1 - circleRadius, Y1 - circleRadius, 2 * circleRadius, 2 * circleRadius)
             End If
 
-            pen.Dispose()
-            sBrush.Dispose()
-
         Catch
 
+        Finally
+            pen.Dispose()
+            sBrush.Dispose()
         End Try
 
     End Sub
