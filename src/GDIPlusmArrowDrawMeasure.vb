@@ -106,6 +106,7 @@ Module GDIPlusmArrowDrawMeasure
             ' text moves.
             tmpRectangleF.Y = tmpRectangleF.Y + 1 * tmpPageScale
             g.DrawString(tmpMeasure, tmpfont, fBrush, tmpRectangleF, sformat)
+            sformat.Dispose()
 
             tmpfont.Dispose()
             fBrush.Dispose()
@@ -169,6 +170,7 @@ Module GDIPlusmArrowDrawMeasure
 
             Dim tmpRectF As New RectangleF(0, 0, tmpRectangleF.Height, tmpRectangleF.Width)
             g.DrawString(tmpMeasure, tmpfont, fBrush, tmpRectF, sFormat)
+            sFormat.Dispose()
             ' This clears every transform on g, including one the caller may have set.
             g.ResetTransform()
 
@@ -275,6 +277,7 @@ Module GDIPlusmArrowDrawMeasure
         If emBackColor <> -1 Then
             bBrush = New SolidBrush(cAlbum2.ToColor(emBackColor))
             g.FillPolygon(bBrush, pts)
+            bBrush.Dispose()
         End If
 
         ' Draw the text.
@@ -293,6 +296,7 @@ Module GDIPlusmArrowDrawMeasure
         Dim tRectangleF As New RectangleF(0, 0, tmpRectangleF.Width, tmpRectangleF.Height)
 
         g.DrawString(tmpMeasure, tmpfont, fBrush, tRectangleF, sFormat)
+        sFormat.Dispose()
         g.ResetTransform()
 
         tmpfont.Dispose()
@@ -325,6 +329,7 @@ Module GDIPlusmArrowDrawMeasure
         y = cAPIFunctions.GetSystemMetrics(46) 'SM_CYEDGE
 
         tmpSizef = g.MeasureString(strMeasure, ff)
+        ff.Dispose()
         tmpSizef.Width = tmpSizef.Width + x
         tmpSizef.Height = tmpSizef.Height + y
 
