@@ -46,6 +46,8 @@ Module GDIPlusmDrawLine
 
         GDIPlusmArrowDraw.GDIPlusDrawArrowHead(g, tmparrowHead, emLineWeight, emLineColor, emPenStyle, tmpPageScale, X1, Y1, X2, Y2, False)
 
+        pen.Dispose()
+
     End Sub
 
 End Module
