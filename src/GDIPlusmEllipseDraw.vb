@@ -209,9 +209,12 @@ Module GDIPlusmEllipseDraw
                 pool2 = CSng(rd2 * Math.Sin(pi))
                 X = CenterPT.X + pool1 * cosA - pool2 * sinA
                 Y = CenterPT.Y + pool1 * sinA + pool2 * cosA
-                g.DrawLine(MyPen, X, Y, xo, yo)
+                If isDraw AndAlso emPenStyle <> mObjectCommon.cPenStyle.mm_PS_DOT Then
+                    g.DrawLine(MyPen, X, Y, xo, yo)
+                End If
             End If
         End While
+        If myBrush IsNot Nothing Then myBrush.Dispose()
     End Sub
     Public Sub FillGDIPlusRotatedEllipse(ByVal g As Graphics, ByVal MyBrush As SolidBrush, ByVal CenterPT As PointF, ByVal rd1 As Single, ByVal rd2 As Single, ByVal angle As Single)
         Dim ObjRegion As New Drawing2D.GraphicsPath
