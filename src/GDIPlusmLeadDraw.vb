@@ -86,6 +86,7 @@ Module GDIPlusmLeadDraw
             If tmpColor <> -1 Then
                 tmpSB = New System.Drawing.SolidBrush(cAlbum2.ToColor(tmpColor))
                 g.FillPolygon(tmpSB, ptsI, System.Drawing.Drawing2D.FillMode.Alternate)
+                tmpSB.Dispose()
             End If
             If tmpPenStyle <> mObjectCommon.cPenStyle.mm_PS_NULL Then
                 MyPen = New Pen(tmpTextColor, tmpSngRetValus)
@@ -93,6 +94,7 @@ Module GDIPlusmLeadDraw
                 Dim ptF As PointF = GDIPlusmLeadObject.GDIPlusGetEndPointF(g, cObject, Xorg, Yorg, tmpPageScale)
                 ' The underline runs from the lead end to the far corner of the rotated text box.
                 g.DrawLine(MyPen, X2, Y2, ptF.X, ptF.Y)
+                MyPen.Dispose()
             End If
         End If
 
