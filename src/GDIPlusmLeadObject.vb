@@ -127,6 +127,7 @@ Module GDIPlusmLeadObject
         Dim tmpW1 As Single, tmpW2 As Single, tmpT As Single, tPtX As Single, tPtY As Single
         tFont = New System.Drawing.Font(mFontName.GetFontNameArray(objClass.RectFontName), tmpHeight, tmpFontStyle)
         tSize = g.MeasureString(objClass.strText, tFont)
+        tFont.Dispose()
         tPtX = objClass.PX2 * tmpPageScale
         tPtY = objClass.PY2 * tmpPageScale
         tmpW1 = objClass.W1 * tmpPageScale
@@ -177,6 +178,7 @@ Module GDIPlusmLeadObject
         Dim tmpW1 As Single, tmpW2 As Single, tmpT As Single, tPtX As Single, tPtY As Single
         tFont = New System.Drawing.Font(mFontName.GetFontNameArray(objClass.RectFontName), tmpHeight, tmpFontStyle)
         tSize = g.MeasureString(objClass.strText, tFont)
+        tFont.Dispose()
         tPtX = objClass.PX2 * tmpPageScale
         tPtY = objClass.PY2 * tmpPageScale
         tmpW1 = objClass.W1 * tmpPageScale
