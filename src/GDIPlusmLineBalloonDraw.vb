@@ -297,6 +297,7 @@ Module GDIPlusmLineBalloonDraw
         End If
 
         bshfColor.Dispose()
+        objPen.Dispose()
 
         ' With blnDraw False only the leader is drawn and the text is left out.
         If blnDraw = True Then
