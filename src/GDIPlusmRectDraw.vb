@@ -166,6 +166,8 @@ Module GDIPlusmRectDraw
             End If
         End If
 
+        objPen.Dispose()
+
         If mObj.FlagTextBoxShow Then
             GDIPlusDrawYokoText(g, sngTBX2, sngTBY2, tmpPageScale, tmpPageScale, mObj, EnumObjectSelect.mm_Rect, Xorg, Yorg)
         End If
