@@ -239,7 +239,9 @@ Module GDIPlusmYokoTextBoxDraw
 
             BorderLineWeight = mObj.BorderWeight
             PenColor2 = cAlbum2.ToColor(retColor(mObj.RectFontBorderColorIndex))
+            If SolidBrush1 IsNot Nothing Then SolidBrush1.Dispose()
             SolidBrush1 = New Drawing.SolidBrush(TextColor)
+            If Pen1 IsNot Nothing Then Pen1.Dispose()
             Pen1 = New Drawing.Pen(PenColor2, BorderLineWeight)
 
             Dim GPath As New System.Drawing.Drawing2D.GraphicsPath()
@@ -329,6 +331,7 @@ Module GDIPlusmYokoTextBoxDraw
         SF.Dispose()
         If Font1 IsNot Nothing Then Font1.Dispose()
         If SolidBrush1 IsNot Nothing Then SolidBrush1.Dispose()
+        If Pen1 IsNot Nothing Then Pen1.Dispose()
     End Sub
 
 End Module
