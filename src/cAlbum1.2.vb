@@ -291,6 +291,7 @@ Partial Module cAlbum1
 
             'カンマ、－がない場合"1,3,5"のパターン（最終値）
             If commaPosition = -1 And barPosition = -1 Then
+                i = i + 1
                 ReDim Preserve StartPageArray(i)    ' 配列の領域を増やす
                 ReDim Preserve EndPageArray(i)      ' 配列の領域を増やす
                 StartPageArray(i) = Val(tmpstrPageRange)
