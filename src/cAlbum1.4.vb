@@ -21,6 +21,8 @@ Partial Module cAlbum1
         Dim emWK As Integer
         emWK = ExTitle.Handle.ToInt32
         g = System.Drawing.Graphics.FromHwnd(New System.IntPtr(emWK))
+        Dim tmpFont As Font = Nothing
+        Dim textBrush As System.Drawing.SolidBrush = Nothing
         Try
             If lpchText = String.Empty Then
                 g.Dispose()
@@ -46,11 +48,11 @@ Partial Module cAlbum1
             If emFlagUnderLine = True Then
                 tmpFontStyle = tmpFontStyle Or Drawing.FontStyle.Underline
             End If
-            Dim tmpFont As Font
             ExTitleWidth = ExTitle.Width
             ExTitleHeight = ExTitle.Height
             tmpFontSize = emFontSize
             tmpFont = New System.Drawing.Font(emFontName, tmpFontSize, tmpFontStyle)
+            textBrush = New System.Drawing.SolidBrush(ToColor(emFontColor))
             Dim strNumAfterDelLRText As String
             strNumAfterDelLRText = String.Empty
             Dim picNumFormatLeft As String
@@ -109,7 +111,7 @@ Partial Module cAlbum1
             If picNumFormatLeft <> String.Empty Then
                 xstart = SizeWk2
                 ystart = (ExTitleHeight - picNumLeftSize.Height) / 2
-                g.DrawString(picNumFormatLeft, tmpFont, New System.Drawing.SolidBrush(ToColor(emFontColor)), xstart, ystart)
+                g.DrawString(picNumFormatLeft, tmpFont, textBrush, xstart, ystart)
             End If
             SizeCount = 2
             If strNumAfterDelLRText <> String.Empty Then
@@ -211,8 +213,9 @@ Partial Module cAlbum1
                 ystart = EmCenterY - (picNumSize.Height / 2)
 
                 If BoolPicNumSizeLarge = False Then
-                    g.DrawString(strNumAfterDelLRText, tmpFont, New System.Drawing.SolidBrush(ToColor(emFontColor)), ellipseRect, StringFormat1)
+                    g.DrawString(strNumAfterDelLRText, tmpFont, textBrush, ellipseRect, StringFormat1)
                 End If
+                ellipsePen.Dispose()
                 tmpFont.Dispose()
                 ' From here the right text uses emFontSize scaled by CPointToPixelY, while the
                 ' left text used emFontSize as given. Without a number the right text keeps the
@@ -227,11 +230,15 @@ Partial Module cAlbum1
                 ' when there is no number.
                 xstart = SizeWk2 + picNumLeftSize.Width + CharSpace2 + SizeWk1
                 ystart = (ExTitleHeight - picNumRightSize.Height) / 2
-                g.DrawString(picNumFormatRight, tmpFont, New System.Drawing.SolidBrush(ToColor(emFontColor)), xstart, ystart)
+                g.DrawString(picNumFormatRight, tmpFont, textBrush, xstart, ystart)
             End If
             tmpFont.Dispose()
+            textBrush.Dispose()
             g.Dispose()
         Catch
+            If tmpFont IsNot Nothing Then tmpFont.Dispose()
+            If textBrush IsNot Nothing Then textBrush.Dispose()
+            g.Dispose()
         End Try
     End Sub
 
@@ -275,7 +282,7 @@ Partial Module cAlbum1
                 GetstrPicNum = Trim(strText.Substring(strFormatLeft.Length))
             End If
         End If
-        If strFormatRight <> String.Empty Then
+        If strFormatRight <> String.Empty AndAlso GetstrPicNum.Length >= strFormatRight.Length Then
             GetstrPicNum = GetstrPicNum.Substring(0, GetstrPicNum.Length - strFormatRight.Length)
         End If
     End Function
@@ -349,6 +356,8 @@ Partial Module cAlbum1
             Exit Sub
         End If
 
+        Dim g1 As System.Drawing.Graphics = Nothing
+        Dim myPen As Pen = Nothing
         Try
             Dim KosuPageL As Integer
             KosuPageL = GetKosu(m_PageNumL)
@@ -409,10 +418,9 @@ Partial Module cAlbum1
             ' ObjectTitleCommon1の全ての行に下線を引く
             SeparatesScale = 1
 
-            Dim g1 As System.Drawing.Graphics
             g1 = System.Drawing.Graphics.FromHwnd(New System.IntPtr(emWK))
 
-            Dim myPen As New Pen(ToColor(RGB(192, 192, 192)), tmpKeisenBorderWidth)
+            myPen = New Pen(ToColor(RGB(192, 192, 192)), tmpKeisenBorderWidth)
             SetGDIPlusDashStyle(myPen, album_Keisen)
             y1 = topMargine
             x1 = CInt(tmpMargine)
@@ -433,8 +441,11 @@ Partial Module cAlbum1
                     g1.DrawLine(myPen, CType(x1, Integer), CType(ygraph, Integer), CType(x2, Integer), CType(ygraph, Integer))
                 Next i
             End If
+            myPen.Dispose()
             g1.Dispose()
         Catch
+            If myPen IsNot Nothing Then myPen.Dispose()
+            If g1 IsNot Nothing Then g1.Dispose()
         End Try
 
 
