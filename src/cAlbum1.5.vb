@@ -661,7 +661,7 @@ Partial Module cAlbum1
     '---------------------------------------------------------------------------------------
     '
     Public Sub SetOrientation(ByVal Orientation As Integer, ByRef Width As Integer, ByRef Height As Integer)
-        ' Values 0, 1, 2 and 4 keep the stored size, and the other listed values swap width and
+        ' Values 0 to 4 keep the stored size, and the other listed values swap width and
         ' height. Any value outside 0 to 8 leaves both untouched.
         Select Case Orientation
             Case 0, 1
@@ -671,8 +671,7 @@ Partial Module cAlbum1
                 ' 変化なし
 
             Case 3
-                ' 幅と高さを入れ替え
-                Swap(Width, Height)
+                ' 変化なし
 
             Case 4
                 ' 変化なし
@@ -798,12 +797,14 @@ Partial Module cAlbum1
         Dim lngHeight As Integer
         Dim lngNum As Integer
 
-        ' Adding 0.5 before CInt rounds to the nearest whole percent. For example, 0.456 becomes
-        ' 46.1, which gives 46 and the text "46%".
-        lngText = CInt(100 * sngPercent + 0.5)
+        ' CInt rounds to the nearest whole percent. For example, 0.456 becomes
+        ' 45.6, which gives 46 and the text "46%".
+        lngText = CInt(100 * sngPercent)
 
         Dim s As String = lngText.ToString & "%"
-        Dim strSize As System.Drawing.SizeF = graph.MeasureString(s, New Font("ＭＳ Ｐゴシック", 9))
+        Dim strFont As New Font("ＭＳ Ｐゴシック", 9)
+        Dim strSize As System.Drawing.SizeF = graph.MeasureString(s, strFont)
+        strFont.Dispose()
         ' テキストの位置を中央に調整
         lngPos = CType((lngWidthEx - strSize.Width) / 2, Int32)
         lngHeight = CType((lng_HeightEx - strSize.Height) / 2, Int32)
@@ -893,6 +894,7 @@ Partial Module cAlbum1
         End If
 
         graph.ReleaseHdc(CType(oDC, IntPtr))
+        graph.Dispose()
 
     End Sub
 
@@ -945,7 +947,9 @@ Partial Module cAlbum1
         End With
         ' Drawing through CreateGraphics does not persist, so the outline disappears the next time
         ' PageBackPanel repaints.
-        DrawPrePage(PageBackPanel.CreateGraphics)
+        Dim gPre As System.Drawing.Graphics = PageBackPanel.CreateGraphics
+        DrawPrePage(gPre)
+        gPre.Dispose()
         
     End Sub
 
@@ -994,7 +998,9 @@ Partial Module cAlbum1
         
         ' This outlines the slot of the hidden right panel. Like DrawPrePage, the outline does not
         ' survive a repaint.
-        DrawEndPage(PageBackPanel.CreateGraphics)
+        Dim gEnd As System.Drawing.Graphics = PageBackPanel.CreateGraphics
+        DrawEndPage(gEnd)
+        gEnd.Dispose()
         
     End Sub
 
@@ -1129,6 +1135,7 @@ Partial Module cAlbum1
                 g.DrawRectangle(PW, .PagePanel(0).Left, .PagePanel(0).Top, .PagePanel(0).Width, .PagePanel(0).Height)
             End If
         End With
+        PW.Dispose()
        
     End Sub
 
@@ -1149,6 +1156,7 @@ Partial Module cAlbum1
                 g.DrawRectangle(PW, .PagePanel(1).Left, .PagePanel(1).Top, .PagePanel(1).Width, .PagePanel(1).Height)
             End If
         End With
+        PW.Dispose()
        
     End Sub
 
