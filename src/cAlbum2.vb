@@ -120,8 +120,8 @@ Module cAlbum2
 			If W < 3000 And H < 3000 Then
 				RetValue = StretchBlt(tmpHdc, 0, 0, W, H, MemDC, 0, 0, tmpW, tmpH, SRCCOPY)
 			Else
-				RetValue = StretchBlt(tmpHdc, 0, 0, W, H / 2, MemDC, 0, 0, tmpW, tmpH, SRCCOPY)
-				RetValue = StretchBlt(tmpHdc, 0, H / 2, W, H, MemDC, 0, 0, tmpW, tmpH, SRCCOPY)
+				RetValue = StretchBlt(tmpHdc, 0, 0, W, H \ 2, MemDC, 0, 0, tmpW, tmpH \ 2, SRCCOPY)
+				RetValue = StretchBlt(tmpHdc, 0, H \ 2, W, H - H \ 2, MemDC, 0, tmpH \ 2, tmpW, tmpH - tmpH \ 2, SRCCOPY)
 			End If
 			
 			Call SetStretchBltMode(tmpHdc, nOld)
@@ -290,6 +290,7 @@ Module cAlbum2
 			
 			' ノンブルを描画
 			g.DrawString(PageNum, m_NumFontTmp, System.Drawing.Brushes.Black, totalWidth, totalHeight)
+			m_NumFontTmp.Dispose()
 		End If
 	End Sub
 	
@@ -461,6 +462,7 @@ Module cAlbum2
 		
 		' ノンブルを描画
 		Call g.DrawString(PageNum, m_NumFontTmp, System.Drawing.Brushes.Black, totalWidth, totalHeight)
+		m_NumFontTmp.Dispose()
 		
 	End Sub
 	
