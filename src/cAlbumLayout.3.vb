@@ -130,8 +130,8 @@ Partial Module cAlbumLayout
             cAlbumObjectDraw.GetAlbumPictureSize(wPageNum, m_sPictureSize(0), m_FlagPaperSize, True)
         End If
         If frmAlbum.PagePanel(0) IsNot Nothing Then
-            ' Layout of the page panel is held while many child bounds change below; PerformLayout
-            ' is called at the end of the method.
+            ' Layout of the page panel is held while many child bounds change below; it is resumed
+            ' and PerformLayout is called at the end of the method.
             frmAlbum.PagePanel(0).SuspendLayout()
         End If
 
@@ -145,7 +145,7 @@ Partial Module cAlbumLayout
         m_FlagDraw = True
         frmAlbum.FlagScroll = True
         LP0.Refresh()
-        LP0.CreateGraphics()
+        LP0.CreateGraphics().Dispose()
         If frmAlbum.FlagLayoutChange = True Then
             If frmAlbum.PagePanel(0) IsNot Nothing Then
                 g = frmAlbum.PagePanel(0).CreateGraphics()
@@ -458,15 +458,16 @@ Partial Module cAlbumLayout
         Hh = Hh * CMillToPixelY
         ' Horizontal page margin is the stripe image width scaled by the zoom factor G1 / CnnOpx,
         ' plus 1 mm.
-        PageMarginH = My.Resources.ページ厚み2.Width * G1 / CnnOpx + CMillToPixelX
+        PicTmp = My.Resources.ページ厚み2
+        PageMarginH = PicTmp.Width * G1 / CnnOpx + CMillToPixelX
 
         If FpP = 1 Or HpP = 1 Then
             If frmAlbum.txtLeftPageNum IsNot Nothing Then
                 ' PagePanelTopFactor is in units of PageMarginV. A stripe 20 px wide at zoom 1, a
                 ' page-number box 24 px high and PageMarginV 16 give (20 + 24) / 16 + 0.5 = 3.25.
-                PagePanelTopFactor = (My.Resources.ページ厚み2.Width * G1 / CnnOpx + frmAlbum.txtLeftPageNum.Height) / PageMarginV + 0.5
+                PagePanelTopFactor = (PicTmp.Width * G1 / CnnOpx + frmAlbum.txtLeftPageNum.Height) / PageMarginV + 0.5
             Else
-                PagePanelTopFactor = My.Resources.ページ厚み2.Width * G1 / CnnOpx / PageMarginV
+                PagePanelTopFactor = PicTmp.Width * G1 / CnnOpx / PageMarginV
             End If
             PagePanelBottomFactor = 1 * G1 / CnnOpx
         Else
@@ -474,6 +475,7 @@ Partial Module cAlbumLayout
             PagePanelTopFactor = 3
             PagePanelBottomFactor = 1
         End If
+        PicTmp.Dispose()
         PicTmp = My.Resources.ページ厚み2
         PageStripeWidth = GetPageStripeWidth(PicTmp)
         PicTmp.Dispose()
@@ -656,7 +658,7 @@ Partial Module cAlbumLayout
             End If
         End If
         '-----------------------
-        Scr1 = CInt(cPageAttribute.GetHPV(wPageNum) * CMillToPixelX)
+        Scr1 = CInt(cPageAttribute.GetHPV(wPageNum) * CMillToPixelY)
         Scr2 = CInt(cPageAttribute.GetFPV(wPageNum) * CMillToPixelY)
         If Scr1 * pSCR < PageMinHP Then Scr1 = CInt(PageMinHP)
         If Scr2 * pSCR < PageMinHP Then Scr2 = CInt(PageMinHP)
@@ -1139,7 +1141,7 @@ Partial Module cAlbumLayout
                     ' TCVS equals the full ThPv computed here.
                     If CF = False And Flg6 = True Then
                         '字数0でタイトルがある場合
-                        ThPv = cPageAttribute.GetTitleH(wPageNum) * CMillToPixelX * pSCR - TCVS
+                        ThPv = cPageAttribute.GetTitleH(wPageNum) * CMillToPixelY * pSCR - TCVS
                         TCVS = 0
                     End If
                     If Flg6 = False And CF = False Then
@@ -1294,7 +1296,6 @@ Partial Module cAlbumLayout
                 frmAlbum.ExTitle(idx).SelectionFont = FmL_W
                 SetLineSpace(frmAlbum.ExTitle(idx), frmAlbum.PageScale, TextBoxType.TitleType)
             Next idx
-            FmL_W.Dispose()
         End If
 
         If CF = True Then
@@ -1311,7 +1312,6 @@ Partial Module cAlbumLayout
                 frmAlbum.ExComment(idx).SelectionFont = FmL1
                 SetLineSpace(frmAlbum.ExComment(idx), frmAlbum.PageScale, TextBoxType.CommentType)
             Next idx
-            FmL1.Dispose()
         End If
 
         ' OldKosuL stores the new cell count; the next call disposes and hides this many left-page
@@ -1466,6 +1466,7 @@ Partial Module cAlbumLayout
 
         frmAlbum.FlagScroll = False
 
+        frmAlbum.PagePanel(0).ResumeLayout(False)
         frmAlbum.PagePanel(0).PerformLayout()
         m_FlagDraw = False
 
