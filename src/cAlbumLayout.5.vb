@@ -165,6 +165,7 @@ Partial Module cAlbumLayout
 
 		Dim hbb1 As Integer
 		Dim hbb2 As Integer
+		Dim suspendCountR As Integer
 
 		' Any statement that throws is skipped and the next one runs, so the method always reaches
 		' its end, where the panel layout is performed and m_FlagDraw is cleared, even when a
@@ -214,13 +215,14 @@ Partial Module cAlbumLayout
 			FlagCommentR = cPageAttribute.GetFlagComment(PageNumL + 1)
 			FlagFooterR = cPageAttribute.GetFlagFooter(PageNumL + 1)
 
-			If frmAlbum.PagePanel(1) IsNot Nothing Then frmAlbum.PagePanel(1).SuspendLayout()
+			If frmAlbum.PagePanel(1) IsNot Nothing Then frmAlbum.PagePanel(1).SuspendLayout() : suspendCountR += 1
 
 			If .FlagLayoutChange = True Then
 
 				.CreatePagePanel(1)
 				.CreatePageStripe(1)
 				frmAlbum.PagePanel(1).SuspendLayout()
+				suspendCountR += 1
 				.CreateLabelPageNum()
 				.CreateHeader(1)
 				.CreateFooter(1)
@@ -985,7 +987,7 @@ Partial Module cAlbumLayout
 				If FlagTitleR = False And FlagCommentR = False Then
 					HL1_2 = 0
 				Else '= True
-					HL1_2 = cPageAttribute.GetPCV(PageNumL + 1) * PicWw
+					HL1_2 = cPageAttribute.GetPCV(PageNumL + 1) * CMillToPixelY * PicWw
 					If HL1_2 < MinimumW Then HL1_2 = MinimumW
 				End If
 
@@ -1142,11 +1144,11 @@ Partial Module cAlbumLayout
 
 			CheckFontSize(frmAlbum.ExTitle(0), FontSize)
 			FontName_Former = frmAlbum.ExTitle(StartKosu).Font
-			' One Font instance is shared by every title on the page.
+			' Every title on the page gets its own copy of one Font instance.
 			f1 = New Font(GetFontNameArray(cPageAttribute.GetTitleFontName(PageNumL + 1)), FontSize, FontName_Former.Style)
 			For i = StartKosu To kosu + StartKosu - 1
 				With frmAlbum.ExTitle(i)
-					.Font = f1
+					.Font = New Font(f1, f1.Style)
 					.SelectionFont = f1
 					SetLineSpace(frmAlbum.ExTitle(i), frmAlbum.PageScale, cPublicVar.TextBoxType.TitleType)
 				End With
@@ -1168,7 +1170,7 @@ Partial Module cAlbumLayout
 			f1 = New Font(GetFontNameArray(cPageAttribute.GetCommentFontName(PageNumL + 1)), FontSize, FontName_Former.Style)
 			For I = StartKosu To kosu + StartKosu - 1
 				With frmAlbum.ExComment(I)
-					.Font = f1
+					.Font = New Font(f1, f1.Style)
 					.SelectionFont = f1
 				End With
 				SetLineSpace(frmAlbum.ExComment(I), frmAlbum.PageScale, cPublicVar.TextBoxType.CommentType)
@@ -1251,6 +1253,9 @@ Partial Module cAlbumLayout
 		End If
 
 		' A layout pass runs after all bounds are set; m_FlagDraw is cleared only after that.
+		For k = 1 To suspendCountR
+			frmAlbum.PagePanel(1).ResumeLayout(False)
+		Next
 		frmAlbum.PagePanel(1).PerformLayout()
 		m_FlagDraw = False
 
