@@ -125,7 +125,7 @@ Partial Module cAlbumLayout
                     ' are swapped.
                     .Width = frmAlbum.PagePanel(0).Height
                     .Height = frmAlbum.PagePanel(0).Width
-                    .Top = CInt(PagePanelTopFactor * PageMarginV + Haba + .Width + .Height)
+                    .Top = CInt(PagePanelTopFactor * PageMarginV + Haba + .Width)
                     ' Shifting by half the size difference keeps both pages on one centre line.
                     ' With page 0 at (ScaleW - W)/2, this page lands at (ScaleW - H)/2.
                     .Left = CInt(frmAlbum.PagePanel(0).Left + (.Height - .Width) / 2)
