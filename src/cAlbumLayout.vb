@@ -140,6 +140,7 @@ Partial Module cAlbumLayout
             Dim sz As SizeF = TextRenderer.MeasureText(g, Str, TmpFont)
             takasa = sz.Height
             TmpFont.Dispose()
+            g.Dispose()
             myText.SelectionStart = sTmp
 
             ' Line height is the measured height of "A" plus a pad for the box type. Example: a 10
@@ -458,6 +459,7 @@ Partial Module cAlbumLayout
 
         GetTextWidthEx = Rect.intRight - Rect.intLeft
         TmpGraphics.ReleaseHdc(hDC)
+        TmpGraphics.Dispose()
 
     End Function
     Public Function GetTextCommentWidth(ByVal tmpPageNum As Integer, _
@@ -545,6 +547,7 @@ Partial Module cAlbumLayout
         GetTextWidth = (Rect.intRight - Rect.intLeft) / TWTOPO
 
         TmpGraphics.ReleaseHdc(hDC)
+        TmpGraphics.Dispose()
 
     End Function
 
@@ -1053,9 +1056,20 @@ Partial Module cAlbumLayout
 
 
             Case 2 'LayoutStyle_TypeB
+                If FlagTitle Then
+                    TitleH = TitleH + IGyou
+                End If
 
-                ' In this branch PCW and PCH are still 0, so the title spans the full photo
-                ' column.
+                If FlagAlbumComment = False Then
+                    PCH = 0
+                    CommentMinW = 0
+                Else
+                    PCH = GetPCH(tmpPageNum)
+                    CommentMinW = GetCommentMinW(tmpPageNum)
+                End If
+
+                ' The comment column is reserved as in GetAlbumCommentSize, so the title spans
+                ' the photo column.
                 TekiyoCH = (PageHeight - (TateNum - 1) * PPV - TateNum * TitleH - UMargin - DMargin - HeadH - FootH - TextHM2) / TateNum
                 TekiyoCWF = TekiyoCH * GetnRatio(tmpPageNum)
 
