@@ -349,6 +349,10 @@ Partial Module cAlbumMultiShow
 
             End If
         Catch
+            Try
+                If FileNum <> 0 Then FileClose(FileNum)
+            Catch
+            End Try
         End Try
 
     End Sub
