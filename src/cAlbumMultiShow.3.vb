@@ -306,12 +306,14 @@ Partial Module cAlbumMultiShow
 
         For i = 0 To cDrawPicture.GetUbound(tempAlbumThumbBitmap(SrcIndex), 0)
 
-            ' A zero handle means the source has no bitmap at that index. Such entries are
-            ' skipped, and the destination entry keeps the hBitmap it held before the resize.
+            ' A zero handle means the source has no bitmap at that index. For such entries the
+            ' destination hBitmap is set to zero as well.
             If tempAlbumThumbBitmap(SrcIndex)(i).hBitmap <> 0 Then
                 ' The destination stores the handle returned by mObjectCommon.CopyBitmap, not the
                 ' source's handle.
                 tempAlbumThumbBitmap(DestIndex)(i).hBitmap = mObjectCommon.CopyBitmap(tempAlbumThumbBitmap(SrcIndex)(i).hBitmap)
+            Else
+                tempAlbumThumbBitmap(DestIndex)(i).hBitmap = 0
             End If
         Next i
 
