@@ -76,8 +76,8 @@ Partial Module cAlbumMultiShow
     Public Sub SetTabPageText(ByVal tabcontrol As Windows.Forms.CustomTabControl, ByVal Index As Integer _
                               , Optional ByVal blnFlagRefresh As Boolean = True, Optional ByVal blnFlagDefault As Boolean = False)
         Dim intCutNum As Integer 'テキスト切り取り数
-        Dim g As Graphics 'タブコントロールのグラフィックス
-        Dim CurrentFont As Font 'タブコントロールのフォント
+        Dim g As Graphics = Nothing 'タブコントロールのグラフィックス
+        Dim CurrentFont As Font = Nothing 'タブコントロールのフォント
         Dim textPhotoNum As String
         Dim textGroupName As String
         If tabcontrol Is Nothing Then Exit Sub
@@ -128,6 +128,9 @@ Partial Module cAlbumMultiShow
             ' タブコントロールにタブページが追加されていないときに 
             ' TabPages に対するアクセスで範囲外の例外が発生する場合がある (.NET Framework 4 以降)
             Exit Sub
+        Finally
+            If CurrentFont IsNot Nothing Then CurrentFont.Dispose()
+            If g IsNot Nothing Then g.Dispose()
         End Try
     End Sub
     'デフォルトグループフォルダ名を取得
