@@ -328,16 +328,17 @@ Partial Module cAlbumMultiShow
 					Next ii
 				Else
 					' This is the saved copy of the same count row.
-					' tempAlbumYokoTextBoxArray(j)(0)(ii) is the box count for column ii of group
-					' j.
-					lPicInfoFlagArray = GetUbound(tempAlbumYokoTextBoxArray(j)(0), 0)
+					' tempAlbumYokoTextBoxArray(k)(0)(ii) is the box count for column ii of the
+					' group on tab j, whose album index is k.
+					k = GetAlbumIndex(j)
+					lPicInfoFlagArray = GetUbound(tempAlbumYokoTextBoxArray(k)(0), 0)
 					For ii = 1 To lPicInfoFlagArray
-						i = tempAlbumYokoTextBoxArray(j)(0)(ii)
+						i = tempAlbumYokoTextBoxArray(k)(0)(ii)
 						For jj = 0 To i - 1
 							' This uses the same key scheme as the current tab. Because Option
 							' Strict is Off, the Integer result becomes the String key implicitly.
 							myTag = (ii - 1) * 1000 + jj + 1
-							YokoTextBox = CType(tempAlbumcolYokoTextBox(j)(0)(CStr(myTag)), cTextBox)
+							YokoTextBox = CType(tempAlbumcolYokoTextBox(k)(0)(CStr(myTag)), cTextBox)
 							If YokoTextBox Is Nothing Then
 							Else
 								If YokoTextBox.PicInfo = True Then
