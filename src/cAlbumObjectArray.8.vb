@@ -45,6 +45,7 @@ Partial Module cAlbumObjectArray
                 .LineColorIndex = srcClipPic.LineColorIndex
                 .LineWeightIndex = srcClipPic.LineWeightIndex
                 .PenStyle = srcClipPic.PenStyle
+                .FlagTextBoxShow = srcClipPic.FlagTextBoxShow
                 .FlagGrouped = srcClipPic.FlagGrouped
                 .Zorder = srcClipPic.Zorder
                 tempnum = srcClipPic.MaxIndex
@@ -65,6 +66,7 @@ Partial Module cAlbumObjectArray
                 .Index = srcClipPic.Index
             End With
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     '========================================================================
