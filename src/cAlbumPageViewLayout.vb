@@ -293,6 +293,7 @@ Module cAlbumPageViewLayout
             End If
         End If
         tmpFont.Dispose()
+        tmpString.Dispose()
         If m_FlagHatchBrush Then
             ' Percent20 pattern, black over half-transparent white, across the full box. It is
             ' drawn last so it covers bitmaps and labels alike.
@@ -957,8 +958,9 @@ Module cAlbumPageViewLayout
                     If FlagComment Then 'コメントがセットされてれば、つっこんで処理
                         CommentX = (YokoKosu - 1) * ColumnW + LY
                         CommentY = PicY
-                        ' The right edge extends to the end of the comment column.
-                        myRight = (CommentX + tmpW) * cPublicVar.CMillToPixelX
+                        ' The rectangle widens to cover the comment column on whichever side of
+                        ' the photo it sits.
+                        If PicX > CommentX Then myLeft = CommentX * cPublicVar.CMillToPixelX Else myRight = (CommentX + tmpW) * cPublicVar.CMillToPixelX
                     End If
                     If jIndex >= 0 And jIndex <= cDrawPicture.GetUbound(WholeRect, 0) Then cAPIFunctions.SetRect(WholeRect(jIndex), myLeft, myTop, myRight, myBottom)
                 Next TateKosu
