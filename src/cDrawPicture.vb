@@ -527,7 +527,10 @@ Module cDrawPicture
         ' Example: 16-pixel lines and 3 lines give 48 + 2 * 2 = 52. With a client bottom of 100,
         ' nTopPos is 48, so centred text starts at 24 and bottom-aligned text at 48 minus the top
         ' inset.
-        amo = TextRenderer.MeasureText(lpg, "A", New Font(myText.SelectionFont.Name, myText.SelectionFont.Size))
+        Dim amoFont As New Font(myText.SelectionFont.Name, myText.SelectionFont.Size)
+        amo = TextRenderer.MeasureText(lpg, "A", amoFont)
+        amoFont.Dispose()
+        lpg.Dispose()
         vCenterNormal = amo.Height
         spacenormal = 2
         vCenterNormal = vCenterNormal * RCW
@@ -1080,7 +1083,6 @@ Module cDrawPicture
         Catch
 
         End Try
-        imgStream.Close()
 
         If Not mBitmap Is Nothing Then
             bW = mBitmap.Width
@@ -1103,17 +1105,21 @@ Module cDrawPicture
                     mBitmap.Dispose()
                     mBitmap = Nothing
                     bitCount = 48
+                    imgStream.Close()
                     Return hBitmap
                 Case PixelFormat.Format64bppArgb
                     hBitmap = mBitmap.GetHbitmap
                     mBitmap.Dispose()
                     mBitmap = Nothing
                     bitCount = 64
+                    imgStream.Close()
                     Return hBitmap
             End Select
             hBitmap = GetDrawPichBitmap(mBitmap, bitCount)
+            imgStream.Close()
             Return hBitmap
         End If
+        imgStream.Close()
         Return 0
     End Function
 
@@ -1140,8 +1146,11 @@ Module cDrawPicture
         Try
             Dim imgStream As New IO.FileStream(PicFile, IO.FileMode.Open, IO.FileAccess.Read)
 
-            mBitmap = New Bitmap(imgStream)
-            imgStream.Close()
+            Try
+                mBitmap = New Bitmap(imgStream)
+            Finally
+                imgStream.Close()
+            End Try
             If mBitmap Is Nothing Then
                 hBitmap = 0
                 AnimationImage = Nothing
@@ -1367,6 +1376,7 @@ Module cDrawPicture
         Catch ex As Exception
             If hBitmap Then DeleteObject(hBitmap)
             If dhdc Then lpg.ReleaseHdc(dhdc)
+            lpg.Dispose()
             Return 0
         End Try
     End Function
@@ -1987,6 +1997,7 @@ DirectChk:
         Catch
             nWidth = 0
             nHeight = 0
+            If imgStream IsNot Nothing Then imgStream.Close()
 
         End Try
 
