@@ -1291,11 +1291,11 @@ Step02:
 
                             ' TempL is the length of the first band, before the regular intervals
                             ' start. Example: interval 50 with excluded 20 gives 30. With excluded
-                            ' 130, Int(2.6 + 0.5) gives 3 intervals, so 150 - 130 = 20.
+                            ' 130, Ceiling(2.6) gives 3 intervals, so 150 - 130 = 20.
                             If ScalePoleExcludedDistance < ScalePoleInterval Then
                                 TempL = ScalePoleInterval - ScalePoleExcludedDistance
                             Else
-                                TempL = Int(ScalePoleExcludedDistance / ScalePoleInterval + 0.5) * ScalePoleInterval - ScalePoleExcludedDistance
+                                TempL = CSng(Ceiling(ScalePoleExcludedDistance / ScalePoleInterval)) * ScalePoleInterval - ScalePoleExcludedDistance
                             End If
 
                             ' This is the number of full-interval bands after the first one; the
@@ -1898,7 +1898,7 @@ Step02:
                             PAx1 = OutPutPoint.X
                             Pay1 = OutPutPoint.Y
 
-                            Call ExcelSaveObjectPositioning(Index, PageSize, PAx1, Pay1, PY2, PX2, ColObjectWidth, RowObjectHeight, False)
+                            Call ExcelSaveObjectPositioning(Index, PageSize, PAx1, Pay1, 0, 0, ColObjectWidth, RowObjectHeight, False)
                             PAx1 = Xorg + PAx1 / ExcelRowFactor
                             Pay1 = Yorg + Pay1 / ExcelRowFactor
 
