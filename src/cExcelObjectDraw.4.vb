@@ -268,6 +268,7 @@ Partial Module cExcelObjectDraw
                                 End With
                             End If
 
+                            MRComObject(SelRangeObj, False)
                             MRComObject(SelObj, False)
                             MRComObject(Drawobj, False)
                             ojbRange = Nothing
@@ -1095,12 +1096,12 @@ NOTPOLYGON2:
                             ' NewDistance is the length of the first band. An excluded distance
                             ' shorter than one interval leaves the rest of that interval: interval
                             ' 20 with 5 excluded gives 15. Otherwise the excluded distance is
-                            ' rounded half up to a whole number of intervals and the difference is
+                            ' rounded up to a whole number of intervals and the difference is
                             ' taken: 55 excluded gives 3 × 20 − 55 = 5.
                             If ExDistance < PoleW2 Then
                                 NewDistance = PoleW2 - ExDistance
                             Else
-                                NewDistance = Int(ExDistance / PoleW2 + 0.5) * PoleW2 - ExDistance
+                                NewDistance = Math.Ceiling(ExDistance / PoleW2) * PoleW2 - ExDistance
                             End If
                             ' Pidx counts the full bands that fit after the first one. For
                             ' example, length 200, first band 15 and interval 20 give 9. If the
@@ -1616,7 +1617,7 @@ NOTPOLYGON2:
                             SpacerPoint = mLeadObject.GetOutPutEndPointF(ojbRange, 0.0!, 0.0!, CPixelToMillX, CPixelToMillY)
                             EndX = SpacerPoint.X
                             EndY = SpacerPoint.Y
-                            ExcelSaveObjectPositioning(Index, m_OrgFrameSize, EndX, EndY, Width, Height, ColObjectWidth, RowObjectHeight, False)
+                            ExcelSaveObjectPositioning(Index, m_OrgFrameSize, EndX, EndY, pX_P1, pY_P1, ColObjectWidth, RowObjectHeight, False)
                             EndX = Xorg + (EndX) / ExcelRowFactor
                             EndY = Yorg + (EndY) / ExcelRowFactor
 
