@@ -215,6 +215,8 @@ Partial Module cExcelObjectDraw
 		'ˆø”—]”’‚Í•¶š‚Ìdbl‚ÆŒˆ‚ß‚Æ‚«A•¶š‡‚í‚¹8.4‚Ì‰Â•Wn‚©‚çŒˆ‚ß‚é
 		If PicNumTextFormatLeft <> String.Empty Then
 			TextPosLeft = CellLeftMargin + imgSize.Width * CPixelToMillX / ExcelRowFactor + TextwidthHalf
+		Else
+			TextPosLeft = CellLeftMargin + TextwidthHalf
 		End If
 		TextPosTop = CellTopMargin + OneCellHeight / 2
 		
