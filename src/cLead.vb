@@ -476,6 +476,7 @@ Friend Class cLead
         Size = mLeadDraw.GetCharacterSize(pDevice, CInt(fSize), mFontName.GetFontNameArray(m_FontName), m_FontBold)
 
         pGr.ReleaseHdc(New System.IntPtr(pDevice))
+        pGr.Dispose()
 
         fX2 = m_pX2 * tmpPageScale
         fY2 = m_pY2 * tmpPageScale
@@ -551,6 +552,7 @@ Friend Class cLead
         Size = mLeadDraw.GetCharacterSize(pDevice, CInt(fSize), mFontName.GetFontNameArray(m_FontName), m_FontBold)
 
         pGr.ReleaseHdc(New System.IntPtr(pDevice))
+        pGr.Dispose()
 
         eX2 = m_pX2 * tmpPageScale
         eY2 = m_pY2 * tmpPageScale
