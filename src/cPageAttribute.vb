@@ -2204,7 +2204,7 @@ Module cPageAttribute
                 End If
             Next i
             For i = startPageNum + 1 To startPageNum + AddPageNum
-                tmPageInfo(i) = tmAddPageInfo
+                tmPageInfo(i) = tmpAddPageInfo
             Next i
 
 
