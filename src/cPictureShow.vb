@@ -138,7 +138,10 @@ Module cPictureShow
         Dim FontSize As Single
         Dim Tagtmpr As Single
         Dim Rect2 As RECTEx
-        Dim TagImageWidth As Integer = My.Resources.付箋_黄色_1.Width
+        Dim TagImageWidth As Integer
+        Using TagImage As Bitmap = My.Resources.付箋_黄色_1
+            TagImageWidth = TagImage.Width
+        End Using
 
         ' Layout constants are in pixels of the resource tag image, and Tagtmpr scales them to the
         ' drawn size. For example, a 120-wide tag over a 60-wide image gives 2.
@@ -400,9 +403,8 @@ Module cPictureShow
             Exit Sub
         End If
 
-        ' This checks tmpFlagIndexShow, while DrawTagImage checks tmpFlagTagShow. With only this
-        ' flag set, the box is shown plain black.
-        If Not m_AlbumPicInfo(PicNum).tmpTagIndexInfo.tmpFlagIndexShow Then
+        ' This checks tmpFlagTagShow, the same flag that DrawTagImage checks.
+        If Not m_AlbumPicInfo(PicNum).tmpTagIndexInfo.tmpFlagTagShow Then
             Exit Sub
         End If
 
@@ -524,6 +526,7 @@ Module cPictureShow
             ' values are skipped.
             If IsExPichBitmapValid(ExPichBitmap(picNo).Handle) Then
                 Call DeleteObject(ExPichBitmap(picNo).Handle)
+                ExPichBitmap(picNo).Handle = hBitmapNULL
             End If
 
             '表示する画像ファイルがないとき
@@ -581,6 +584,8 @@ Module cPictureShow
                         End With
                         Graphic.Clear(Color.Black)
                         hL = Graphic.GetHdc()
+                        Graphic.ReleaseHdc(hL)
+                        Graphic.Dispose()
 
                         pL = 0
                         pT = 0
@@ -766,6 +771,7 @@ Module cPictureShow
 
         ' PictBoxのGraphicsオブジェクトのデバイスコンテキストを解放
         Graphics.ReleaseHdc(hdc)
+        Graphics.Dispose()
         Return RetGetResizedhBitmap
     End Function
 
@@ -889,7 +895,9 @@ Module cPictureShow
                         Format = g.MeasureString("余白", YohakuFont)
                         ' The text is centred by halving the leftover space. For example, a
                         ' 200-wide box and 40-wide text give x = 80.
-                        g.DrawString("余白", YohakuFont, New SolidBrush(ToColor(RGB(130, 130, 130))), (ms.Width - Format.Width) / 2, (ms.Height - Format.Height) / 2)
+                        Using YohakuBrush As New SolidBrush(ToColor(RGB(130, 130, 130)))
+                            g.DrawString("余白", YohakuFont, YohakuBrush, (ms.Width - Format.Width) / 2, (ms.Height - Format.Height) / 2)
+                        End Using
                         YohakuFont.Dispose()
                     End If
 
@@ -923,7 +931,9 @@ Module cPictureShow
                 ms = New Size(RbW, RbH)
 
                 Format = g.MeasureString("画像を表示できません", ErrorFont)
-                g.DrawString("画像を表示できません", ErrorFont, New SolidBrush(ToColor(RGB(130, 130, 130))), ((ms.Width - Format.Width) / 2), ((ms.Height - Format.Height) / 2))
+                Using ErrorBrush As New SolidBrush(ToColor(RGB(130, 130, 130)))
+                    g.DrawString("画像を表示できません", ErrorFont, ErrorBrush, ((ms.Width - Format.Width) / 2), ((ms.Height - Format.Height) / 2))
+                End Using
                 ErrorFont.Dispose()
             End If
 
@@ -1103,8 +1113,8 @@ Module cPictureShow
                 End If
             Else
                 '小さいけど倍率１倍に表示はできない時
-                ph = bH
-                pw = bW
+                ph = bH * PageScale
+                pw = bW * PageScale
                 '中央寄せする為左上座標を取得
                 pL = (PicW - pw) / 2
                 pT = (PicH - ph) / 2
