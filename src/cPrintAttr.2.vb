@@ -78,10 +78,10 @@ Partial Module cPrintAttr
             nIndex = cPublicVar.CoverContentsWidthIndex
 
             For nI As Integer = nIndex To 5 Step -1
-                COL5 = nIndex + 5
+                COL5 = (nI + 5) * 10
 
                 If (m_uWid - nLeft - COL4 - COL3 - COL5 - nRight) / 2 >= 1 Then
-                    cPublicVar.CoverContentsWidthIndex = nIndex - 5
+                    cPublicVar.CoverContentsWidthIndex = nI
                     Exit For
                 End If
             Next
@@ -396,6 +396,7 @@ Partial Module cPrintAttr
         sF = objGraphics.MeasureString("あ", mdcFont)
         'メモリを解放しておく
         objGraphics.Dispose()
+        mdcFont.Dispose()
 
         With cPrinterSetting.PrintPreviewForm.XlsxReport1
 
@@ -617,6 +618,7 @@ Partial Module cPrintAttr
         sF = objGraphics.MeasureString("あ", mdcFont)
         'メモリを解放しておく
         objGraphics.Dispose()
+        mdcFont.Dispose()
 
         With cPrinterSetting.PrintPreviewForm.XlsReport1
 
