@@ -48,12 +48,12 @@ Partial Module cPrintAttr
                 ' "#" の後ろを取り出し
                 TmpPageNumLast = cPublicVar.m_PageNumFormat.Substring(PageNumFLPos + 1)
 
-                ' Val of the first suffix character is nonzero only for the digits 1 to 9. Such a
-                ' digit is preceded by a space so it does not run into the offset number; for
-                ' example, "&P+2" followed by "1" would become "&P+21".
+                ' A suffix that begins with one of the digits 0 to 9 is preceded by a space so it
+                ' does not run into the offset number; for example, "&P+2" followed by "1" would
+                ' become "&P+21".
                 tmpPageY = Val(TmpPageNumLast.Substring(0, 1))
 
-                If tmpPageY <> 0 Then
+                If TmpPageNumLast.Substring(0, 1) Like "[0-9]" Then
                     TmpPageNumLast = Space(1) & TmpPageNumLast
                 End If
 
