@@ -30,11 +30,12 @@ Partial Module cPrintAttr
             strPrefix = cPublicVar.m_PageNumFormat.Substring(0, intPos)
             If intPos < cPublicVar.m_PageNumFormat.Length - 1 Then
                 strSuffix = cPublicVar.m_PageNumFormat.Substring(intPos + 1)
-                ' Val returns 0 for a non-digit, so only a suffix that starts with 1 to 9 gets a
+                ' Val returns 0 for a non-digit and for "0", so "0" is checked on its own and a
+                ' suffix that starts with 0 to 9 gets a
                 ' leading space. Without that space the digit would join the offset after "&P+".
                 ' For example, offset 4 with suffix "2" would read as "&P+42".
                 intFirstNum = CInt(Val(strSuffix.Substring(0, 1)))
-                If intFirstNum <> 0 Then
+                If intFirstNum <> 0 OrElse strSuffix.Substring(0, 1) = "0" Then
                     strSuffix = Space(1) & strSuffix
                 End If
             End If
