@@ -159,9 +159,9 @@ Partial Module cPrintAttr
             Dim tmpCoverContentsWidthIndex As Integer = CoverContentsWidthIndex
             Dim tmpj As Integer
             For tmpj = CoverContentsWidthIndex To 5 Step -1
-                CoverContentsWidth = tmpCoverContentsWidthIndex + 5
+                CoverContentsWidth = (tmpj + 5) * 10
                 If (PaperWidth - m_paperLeftMargin - CoverItemWidth - 5 - CoverContentsWidth - m_paperRightMargin) / 2 >= 1 Then
-                    CoverContentsWidthIndex = tmpCoverContentsWidthIndex - 5
+                    CoverContentsWidthIndex = tmpj
                     Exit For
                 End If
             Next
