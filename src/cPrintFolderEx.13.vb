@@ -81,8 +81,15 @@ Partial Module cPrintFolderEx
         Dim gwb As Excel.Workbook
         Dim gwbs As Excel.Workbooks = crApp.Workbooks
         ' The Excel instance and the template are opened before the Try, so a failure here goes to
-        ' the caller instead of the handler below.
-        gwb = gwbs.Open(tmpPath)
+        ' the caller instead of the handler below, after Excel is quit.
+        Try
+            gwb = gwbs.Open(tmpPath)
+        Catch
+            MRComObject(gwbs)
+            crApp.Quit()
+            MRComObject(crApp)
+            Throw
+        End Try
 
         Dim Cells As Excel.Range
         Dim XX As Object, pg As Object, hPB As Object, pgSetup As Object
@@ -108,14 +115,14 @@ Partial Module cPrintFolderEx
         ' it to startTotalKosu for a group they do not draw, so the sheet index stays aligned.
         Dim AlbumTabNumCount(cAlbumMultiShow.m_AlbumTabNum - 1) As Integer
 
-        ' GazouTouhyouBai is passed here before any other use; later it multiplies the sketch
-        ' scale.
-        cPrintPreviewEx.SetExcelRowFactor(crApp, GazouTouhyouBai)
-
         Try
             ' Stays True until all passes finish. While it is True, the handler closes the
             ' workbook unsaved and quits Excel.
             bForceExit = True
+
+            ' GazouTouhyouBai is passed here before any other use; later it multiplies the sketch
+            ' scale.
+            cPrintPreviewEx.SetExcelRowFactor(crApp, GazouTouhyouBai)
 
             cPrintPreviewEx.SetCoverAndGroupCover(cPrinterSetting.vbReportOutPut.MM_ExcelSave, bCoverOK, bGroupCoverOK)
 
@@ -809,6 +816,10 @@ Partial Module cPrintFolderEx
                                         ssRowTmp = ssRowTmp1
                                         ssColTmp = ssColTmp1
 
+                                        yokoMojiColumnTmp = YH
+                                        yokoMojiRowTmp = yokoMojiRow1Tmp + ii * TotalRow
+                                        footerRowTmp = yokoMojiRow2Tmp + ii * TotalRow
+
                                         '1枚単位の格子処理
                                         For ii1 = 0 To TateKosu1
                                             ' Visits the two halves of the pair: ii1 runs 0..1 for
@@ -1071,8 +1082,8 @@ Partial Module cPrintFolderEx
                                                     xL = xHLP
                                                     ssRowTmp = ssRowTmp1
 
-                                                    yokoMojiRowTmp = yokoMojiRow1Tmp
-                                                    footerRowTmp = yokoMojiRow2Tmp
+                                                    yokoMojiRowTmp = yokoMojiRow1Tmp + ii * TotalRow
+                                                    footerRowTmp = yokoMojiRow2Tmp + ii * TotalRow
                                                 End If
                                             Next
                                             ' Side-by-side halves: jump to the right half. Outside
@@ -1099,8 +1110,8 @@ Partial Module cPrintFolderEx
 
                                                 ' Header and footer rows go back to the top half's
                                                 ' rows for the right half.
-                                                yokoMojiRowTmp = yokoMojiRow1Tmp
-                                                footerRowTmp = yokoMojiRow2Tmp
+                                                yokoMojiRowTmp = yokoMojiRow1Tmp + ii * TotalRow
+                                                footerRowTmp = yokoMojiRow2Tmp + ii * TotalRow
                                             End If
 
                                         Next '１ページ分の縦写真数
@@ -1118,6 +1129,8 @@ Partial Module cPrintFolderEx
                                     Else
                                         ' The same sheet-ending check, for a pair that had nothing
                                         ' to draw.
+                                        TotalKosu = TotalKosu + 2 * tateKosu * yokoKosu
+
                                         If pageLP + ii < endNum AndAlso _
                                             cPageAttribute.IsLayoutDifferent(curPage, curPage + 2) = True Then
                                             curPage = curPage + 2
@@ -1165,6 +1178,10 @@ Partial Module cPrintFolderEx
 
                                         ssRowTmp = ssRowTmp1
                                         ssColTmp = ssColTmp1
+
+                                        yokoMojiColumnTmp = YH
+                                        yokoMojiRowTmp = yokoMojiRow1Tmp + ii * TotalRow
+                                        footerRowTmp = yokoMojiRow2Tmp + ii * TotalRow
 
                                         '1枚単位の格子処理
                                         If FlagHeader = True AndAlso _
@@ -1380,6 +1397,8 @@ Partial Module cPrintFolderEx
                                             yokoMojiRowTmp = yokoMojiRow1Tmp
                                             footerRowTmp = yokoMojiRow2Tmp
                                         End If
+                                    Else
+                                        TotalKosu = TotalKosu + tateKosu * yokoKosu
                                     End If
 
                                     curPage = curPage + 1
