@@ -106,7 +106,14 @@ Partial Module cPrintFolderEx
         Dim xlBook As Excel.Workbook
         Dim xlBooks As Excel.Workbooks
         xlBooks = xlApp.Workbooks
-        xlBook = xlBooks.Open(tmpPath)
+        Try
+            xlBook = xlBooks.Open(tmpPath)
+        Catch
+            MRComObject(xlBooks, False)
+            xlApp.Quit()
+            MRComObject(xlApp, False)
+            Throw
+        End Try
         Dim xlCells As Excel.Range
         Dim xlhPageBreak As Object
         Dim xlhPageBreaks As Object
@@ -699,6 +706,7 @@ Partial Module cPrintFolderEx
                                                         xlBook, _
                                                         xlBooks, _
                                                         xlApp)
+                                                    AlbumMultiShowSetData(m_AlbumTabIndex)
                                                     Exit Sub
                                                 End If
 
@@ -966,7 +974,8 @@ Partial Module cPrintFolderEx
                                         SStartTitleColN1 = SStartTitleColN1 + SStartTitleColN
                                     End If
                                 Next
-
+                            Else
+                                TotalKosu = TotalKosu + 2 * (lngTateNum * lngYokoNum)
                             End If
 
                             ' FolderNum moves by 2 even when the page had nothing to draw, so
@@ -1011,6 +1020,7 @@ Partial Module cPrintFolderEx
                                                 xlBook, _
                                                 xlBooks, _
                                                 xlApp)
+                                            AlbumMultiShowSetData(m_AlbumTabIndex)
                                             Exit Sub
                                         End If
 
@@ -1209,6 +1219,8 @@ Partial Module cPrintFolderEx
                                     rowXEnd1_2 = rowXEnd1
                                 End If
 
+                            Else
+                                TotalKosu = TotalKosu + (lngTateNum * lngYokoNum)
                             End If
 
                             FolderNum = FolderNum + 1
@@ -1507,6 +1519,7 @@ Partial Module cPrintFolderEx
                                                     m_FlagPrePrint = False
                                                     frmProgressBar.Hide()
                                                     ExcelFileSave(tmpPath, CoverExcelSheet, xlSheets, xlBook, xlBooks, xlApp)
+                                                    AlbumMultiShowSetData(m_AlbumTabIndex)
                                                     Exit Sub
                                                 End If
 
@@ -1591,7 +1604,7 @@ Partial Module cPrintFolderEx
                                                 Case 3, 4
                                                     SStartColN = SStartColN + 2
                                             End Select
-                                            SStartRowN = UnderHeaderTitleCommentTop
+                                            SStartRowN = XStep1
 
                                         Next
                                     Else
@@ -1614,6 +1627,7 @@ Partial Module cPrintFolderEx
                                                     m_FlagPrePrint = False
                                                     frmProgressBar.Hide()
                                                     ExcelFileSave(tmpPath, CoverExcelSheet, xlSheets, xlBook, xlBooks, xlApp)
+                                                    AlbumMultiShowSetData(m_AlbumTabIndex)
                                                     Exit Sub
                                                 End If
 
@@ -1747,6 +1761,7 @@ Partial Module cPrintFolderEx
                                             m_FlagPrePrint = False
                                             frmProgressBar.Hide()
                                             ExcelFileSave(tmpPath, CoverExcelSheet, xlSheets, xlBook, xlBooks, xlApp)
+                                            AlbumMultiShowSetData(m_AlbumTabIndex)
                                             Exit Sub
                                         End If
 
@@ -1842,6 +1857,7 @@ Partial Module cPrintFolderEx
                                             m_FlagPrePrint = False
                                             frmProgressBar.Hide()
                                             ExcelFileSave(tmpPath, CoverExcelSheet, xlSheets, xlBook, xlBooks, xlApp)
+                                            AlbumMultiShowSetData(m_AlbumTabIndex)
                                             Exit Sub
                                         End If
 
