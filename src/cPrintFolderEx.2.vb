@@ -151,6 +151,7 @@ Partial Module cPrintFolderEx
             tmP = tmGraphics.MeasureString("あ", tmFont)
 
             tmGraphics.Dispose()
+            tmFont.Dispose()
 
             '--段組み-----------------------------------------------------------------------------
             'グループ名称を含む２００字に設定
@@ -804,7 +805,7 @@ Partial Module cPrintFolderEx
             Return False
         End If
 
-        Return False
+        Return True
     End Function
 
 
