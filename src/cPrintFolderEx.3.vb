@@ -661,6 +661,7 @@ Partial Module cPrintFolderEx
                             ' adds one. When the inner loop ran past endPageNumOriginal, this
                             ' lands beyond it and the For ends.
                             intJ = intJ + intTmpEndPageNum
+                            If intJ > endPageNumOriginal Then intTmpEndPageNum = intTmpEndPageNum - 1
 
                             ''Excel保存時、もしも奇数ページだったら最後は空白ページになっている。その処理
                             ''奇数ページだったら次のシートへは移動しない
