@@ -605,6 +605,9 @@ NEXT_GROUP:
             ' エクセル保存　終了
             cPrintPreviewEx.EraseExcelVar()   ' クリアー後コピーを再び行うまでオブジェクトの操作ができない
 
+            ' PageInfoの再呼び出し
+            ReDim Preserve tmPageInfo(cPublicVar.m_TotalpageNum)
+
             cPrintPreviewEx.DeleteHeaderFooterLogoPicture()
 
             cAlbumMultiShow.AlbumMultiShowSetData(cAlbumMultiShow.m_AlbumTabIndex)
