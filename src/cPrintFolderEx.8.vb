@@ -184,7 +184,7 @@ Partial Module cPrintFolderEx
 
                                 If fl = True Then
                                     If Not IsCommentEmpty(klen) Then
-                                        DrawCommentRTFText(x + th(y), a, emtmpRows(Index)(SheetNo), klen, PageNum, sKeisen, TCW, CmH, CP)
+                                        DrawCommentRTFText(x + th(y) + 2, a, emtmpRows(Index)(SheetNo), klen, PageNum, sKeisen, TCW, CmH, CP)
                                     ElseIf sKeisen And CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
                                         DrawLine(PageNum, klen, x + th(y) + 2, a, CmH, TCW)
                                     End If
