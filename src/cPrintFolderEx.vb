@@ -155,9 +155,9 @@ Partial Module cPrintFolderEx
         If m_Width < 1 Then
             temp = cPublicVar.CoverContentsWidthIndex
             For i = temp To 5 Step -1
-                mpicWidth = temp + 5
+                mpicWidth = (i + 5) * 10
                 If (mMaxPageSize - itemWidth - 5 - mpicWidth - vLeft - vRight) / 2 >= 1 Then
-                    cPublicVar.CoverContentsWidthIndex = temp - 5
+                    cPublicVar.CoverContentsWidthIndex = i
                     Exit For
                 End If
             Next
