@@ -138,6 +138,7 @@ Partial Module cPrintFolderExExcel97
         gr = frmAlbum.CreateGraphics()
         sz = gr.MeasureString("あ", tmpFont)
         gr.Dispose()
+        tmpFont.Dispose()
 
         ' Despite the name, this is the width of each of the five equal columns across the
         ' printable width, e.g. (210 - 20 - 2 - 15) / 5 = 34.6.
