@@ -174,7 +174,7 @@ Partial Module cPrintFolderExExcel97
                                 tmPastRowCol1 = ExStartRow
                                 If tmComment Then
                                     If Not IsCommentEmpty(SectionI) Then
-                                        Call DrawCommentRTFTextExcel97(ExStartCol + iPosXT(m), ExStartRow, emtmpRows(Index)(SheetNo), SectionI, PageNum, tmWari, TCW, CmH, CP) 'InnerLineよりも後ろにしないとだめかも
+                                        Call DrawCommentRTFTextExcel97(ExStartCol + iPosXT(m) + 2, ExStartRow, emtmpRows(Index)(SheetNo), SectionI, PageNum, tmWari, TCW, CmH, CP) 'InnerLineよりも後ろにしないとだめかも
                                     ElseIf tmWari = True And CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
                                         Call DrawLineExcel97(PageNum, SectionI, ExStartCol + iPosXT(m) + 2, ExStartRow, CmH, TCW)
                                     End If
