@@ -107,10 +107,10 @@ Partial Module cPrintFolderExExcel97
             'スペース作成でならなければ枠幅を小さくする
             ContentsIdx = cPublicVar.CoverContentsWidthIndex
             For LpY = ContentsIdx To 5 Step -1
-                CDrawSp = ContentsIdx + 5
+                CDrawSp = (LpY + 5) * 10
                 f1 = (Points - wid - 5 - CDrawSp - lp - rp) / 2
                 If f1 >= 1 Then
-                    cPublicVar.CoverContentsWidthIndex = ContentsIdx - 5
+                    cPublicVar.CoverContentsWidthIndex = LpY
                     Exit For
                 End If
             Next LpY
