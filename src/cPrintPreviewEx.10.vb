@@ -775,6 +775,8 @@ Partial Module cPrintPreviewEx
                 If TextBox Is Nothing = False Then
                     If TextBox.PicInfo = True Then
                         Return TextBox
+                    Else
+                        TextBox = Nothing
                     End If
                 End If
             Next n
