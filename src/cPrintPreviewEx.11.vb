@@ -99,7 +99,7 @@ Partial Module cPrintPreviewEx
                 Else
                     GetPicRect(PicL, picW2, picT, PicH2, BmpW * CorrectRatio, BmpH, FixedPicH, FixedPicW)
                     ScaleX = FixedPicW / CellWidth
-                    ScaleY = FixedPicW / CellHeight
+                    ScaleY = FixedPicH / CellHeight
                 End If
                 Left = PicL
                 Top = picT
@@ -253,8 +253,10 @@ Partial Module cPrintPreviewEx
                         gr1.Dispose()
                         gr1 = Nothing
                     End If
-                    gBufferBMP.Dispose()
-                    gBufferBMP = Nothing
+                    If gBufferBMP IsNot Nothing Then
+                        gBufferBMP.Dispose()
+                        gBufferBMP = Nothing
+                    End If
                     DeleteObject(MakePrintPictureWithFontBorderedSATUEIBI) : MakePrintPictureWithFontBorderedSATUEIBI = 0
                     DeleteDC(TmpPic)
                     DeleteDC(DestDC)
@@ -364,7 +366,7 @@ Partial Module cPrintPreviewEx
         End If
 
         PicRectPictureShow(picL, picW, picT, PicH, PictureWidth, PictureHeigth, PictH, PictW, 1)
-        GetPicSizeRateLocation(picL, picT, picW, PicH, PictW, PictH, tempAlbumPicSizeRates(GroupIndex)(PicNum), tempAlbumPicAlignH(GroupIndex)(PicNum), tempAlbumPicAlignH(GroupIndex)(PicNum))
+        GetPicSizeRateLocation(picL, picT, picW, PicH, PictW, PictH, tempAlbumPicSizeRates(GroupIndex)(PicNum), tempAlbumPicAlignH(GroupIndex)(PicNum), GetAlbumPicAlignV(GroupIndex, PicNum))
 
         GetPicAlignedRect = New RectangleF(picL, picT, picW, PicH)
     End Function
