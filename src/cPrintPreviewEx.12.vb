@@ -132,6 +132,7 @@ Partial Module cPrintPreviewEx
                 ' An entry whose album index is out of range is skipped without advancing the
                 ' progress bar or the counter.
                 If tmpAlbumIndex < 0 Or tmpAlbumIndex > cDrawPicture.GetUbound(cAlbumMultiShow.tempAlbumTempDataFolderPath, 0) Then
+                    MRComObject(xlRange, False)
                     GoTo NextNext
                 End If
 
@@ -160,6 +161,12 @@ Partial Module cPrintPreviewEx
                         ' export with False before any logos are added.
                         tmpExcelSaveFolder = MakeExcelSaveTempFolder()
                         If tmpExcelSaveFolder = String.Empty Then
+                            MRComObject(tmpPastRange, False)
+                            MRComObject(tmpPastArea, False)
+                            MRComObject(xlShapes, False)
+                            MRComObject(xlSheetSelection, False)
+                            MRComObject(xlWorksheet, False)
+                            MRComObject(xlSheets, False)
                             MakeBitmapAndPasteAsJpeg = False
                             Exit Function
                         End If
@@ -279,6 +286,8 @@ Ketenta:
                                     xlShapeRange = xlSelection.ShapeRange
                                     ' This jump skips the reselect of the original, which has just
                                     ' been deleted.
+                                    MRComObject(xlObject, False)
+                                    MRComObject(xlBufPicture, False)
                                     GoTo NextPic0
                                 End If
                                 xlObject.Delete()
@@ -362,6 +371,8 @@ NextPic:
                         MakeBitmapAndPasteAsJpeg = False
                         Exit Function
                     End If
+                Else
+                    MRComObject(xlRange, False)
                 End If
 NextNext:
             Next tmpKosu
