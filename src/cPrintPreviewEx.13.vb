@@ -164,8 +164,8 @@ Partial Module cPrintPreviewEx
                 End Select
 
                 ' Once a logo has been copied, later logos on the same sheet are pasted from the
-                ' clipboard instead of loading the file again. Pasted copies keep the size of the
-                ' first copied shape, and only Left and Top are set on them.
+                ' clipboard instead of loading the file again. Pasted copies are resized to this
+                ' logo's height, and then Left and Top are set on them.
                 If tmpCutCopyMode Then GoTo ShapeRangePaste
 PicturePaste:
 
@@ -198,7 +198,8 @@ PicturePaste:
                     End With
                     GoTo ReleaseObj
 
-                Catch
+                Catch ex As Exception
+                    MessageBox.Show(ex.Message, "IxvoRia", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     GoTo ReleaseObj
                 End Try
 
@@ -229,6 +230,7 @@ ShapeRangePaste:
                 End If
                 With xlShapeRnage
                     .LockAspectRatio = Office.MsoTriState.msoTrue
+                    .Height = dHeight
                     .Left = sLeft1 + TmpLeft
                     .Top = sTop1 + TmpTop
                     .Zorder(Office.MsoZOrderCmd.msoSendToBack)
@@ -333,7 +335,7 @@ ReleaseObj:
 
     ''' <summary>
     ''' Title start cell. Styles 1 to 3 share the same row rule, and style 3 differs only in using
-    ''' columns 1 and 2. Style 4 adds tmpRows, and a nonzero sTop1 gives the same row as a header.
+    ''' columns 1 and 2. Style 4 adds tmpRows, and a nonzero sTop1 adds 1 row when there is no header.
     ''' Example: style 4, tmpRows 4, no header, sTop1 = 0, StartCellRow 10 gives row 17.
     ''' </summary>
     Public Sub SetStartTitleRowCol(ByVal tmpStyle As Integer, _
@@ -399,7 +401,7 @@ ReleaseObj:
                     If sTop1 = 0 Then
                         TitleRow = tmpRows + 3 + StartCellRow
                     Else
-                        TitleRow = tmpRows + 5 + StartCellRow
+                        TitleRow = tmpRows + 4 + StartCellRow
                     End If
                 End If
 
