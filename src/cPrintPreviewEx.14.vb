@@ -345,6 +345,7 @@ Partial Module cPrintPreviewEx
                     End If
                     cPrintAttr.MRComObject(mGdp, False)
                     cPrintAttr.MRComObject(xlMamezuRange, False)
+                    cPrintAttr.MRComObject(RectWk, False)
                     cPrintAttr.MRComObject(RangeCellsWk, False)
 
                     cPrintAttr.MRComObject(xlShapesWk, False)
