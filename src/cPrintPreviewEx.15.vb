@@ -4,9 +4,9 @@ Option Explicit On
 Partial Module cPrintPreviewEx
 
     ''' <summary>
-    ''' Builds an Excel page-number header from m_PageNumFormat. Text before the first "#" comes
-    ''' before the page number and text after it comes after. The header goes in the left, centre or
-    ''' right slot set by m_FlagPosition.
+    ''' Builds an Excel page-number header or footer from m_PageNumFormat. Text before the first "#" comes
+    ''' before the page number and text after it comes after. The text goes in the left, centre or
+    ''' right slot set by m_FlagPosition, in the header or footer as set by m_FlagTBSelect.
     ''' </summary>
     Private Sub aSetExcelPageNumSetting(ByVal xlPageSetUp As Object, ByVal PageNum As Integer, ByVal tmpTotalPageNum As Integer)
 
@@ -119,41 +119,41 @@ Partial Module cPrintPreviewEx
                 Case 1      'LEFT
                     Select Case cPublicVar.m_NumFontName
                         Case 0      'MS 明朝
-                            xlPageSetUp.LeftHeader = "&""ＭＳ 明朝,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
+                            xlPageSetUp.LeftFooter = "&""ＭＳ 明朝,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
                         Case 1      'MS P明朝
-                            xlPageSetUp.LeftHeader = "&""ＭＳ Ｐ明朝,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
+                            xlPageSetUp.LeftFooter = "&""ＭＳ Ｐ明朝,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
                         Case 2      'MS ゴシック
-                            xlPageSetUp.LeftHeader = "&""ＭＳ ゴシック,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
+                            xlPageSetUp.LeftFooter = "&""ＭＳ ゴシック,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
                         Case 3      'MS Pゴシック
-                            xlPageSetUp.LeftHeader = "&""ＭＳ Ｐゴシック,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
+                            xlPageSetUp.LeftFooter = "&""ＭＳ Ｐゴシック,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
                         Case 4      'HG丸
-                            xlPageSetUp.LeftHeader = "&""HG丸ｺﾞｼｯｸM-PRO,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
+                            xlPageSetUp.LeftFooter = "&""HG丸ｺﾞｼｯｸM-PRO,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
                     End Select
                 Case 2      'CENTER
                     Select Case cPublicVar.m_NumFontName
                         Case 0      'MS 明朝
-                            xlPageSetUp.CenterHeader = "&""ＭＳ 明朝,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
+                            xlPageSetUp.CenterFooter = "&""ＭＳ 明朝,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
                         Case 1      'MS P明朝
-                            xlPageSetUp.CenterHeader = "&""ＭＳ Ｐ明朝,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
+                            xlPageSetUp.CenterFooter = "&""ＭＳ Ｐ明朝,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
                         Case 2      'MS ゴシック
-                            xlPageSetUp.CenterHeader = "&""ＭＳ ゴシック,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
+                            xlPageSetUp.CenterFooter = "&""ＭＳ ゴシック,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
                         Case 3      'MS Pゴシック
-                            xlPageSetUp.CenterHeader = "&""ＭＳ Ｐゴシック,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
+                            xlPageSetUp.CenterFooter = "&""ＭＳ Ｐゴシック,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
                         Case 4      'HG丸
-                            xlPageSetUp.CenterHeader = "&""HG丸ｺﾞｼｯｸM-PRO,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
+                            xlPageSetUp.CenterFooter = "&""HG丸ｺﾞｼｯｸM-PRO,標準""&" & cPublicVar.m_NumFontSize & Space(cPublicVar.m_LRSpace) & Space(SpaceNumSide) & tmpLeftHead
                     End Select
                 Case 3      'RIGHT
                     Select Case cPublicVar.m_NumFontName
                         Case 0      'MS 明朝
-                            xlPageSetUp.RightHeader = "&""ＭＳ 明朝,標準""&" & cPublicVar.m_NumFontSize & Space(FirstCharFlag) & tmpLeftHead & Space(cPublicVar.m_LRSpace)
+                            xlPageSetUp.RightFooter = "&""ＭＳ 明朝,標準""&" & cPublicVar.m_NumFontSize & Space(FirstCharFlag) & tmpLeftHead & Space(cPublicVar.m_LRSpace)
                         Case 1      'MS P明朝
-                            xlPageSetUp.RightHeader = "&""ＭＳ Ｐ明朝,標準""&" & cPublicVar.m_NumFontSize & Space(FirstCharFlag) & tmpLeftHead & Space(cPublicVar.m_LRSpace)
+                            xlPageSetUp.RightFooter = "&""ＭＳ Ｐ明朝,標準""&" & cPublicVar.m_NumFontSize & Space(FirstCharFlag) & tmpLeftHead & Space(cPublicVar.m_LRSpace)
                         Case 2      'MS ゴシック
-                            xlPageSetUp.RightHeader = "&""ＭＳ ゴシック,標準""&" & cPublicVar.m_NumFontSize & Space(FirstCharFlag) & tmpLeftHead & Space(cPublicVar.m_LRSpace)
+                            xlPageSetUp.RightFooter = "&""ＭＳ ゴシック,標準""&" & cPublicVar.m_NumFontSize & Space(FirstCharFlag) & tmpLeftHead & Space(cPublicVar.m_LRSpace)
                         Case 3      'MS Pゴシック
-                            xlPageSetUp.RightHeader = "&""ＭＳ Ｐゴシック,標準""&" & cPublicVar.m_NumFontSize & Space(FirstCharFlag) & tmpLeftHead & Space(cPublicVar.m_LRSpace)
+                            xlPageSetUp.RightFooter = "&""ＭＳ Ｐゴシック,標準""&" & cPublicVar.m_NumFontSize & Space(FirstCharFlag) & tmpLeftHead & Space(cPublicVar.m_LRSpace)
                         Case 4      'HG丸
-                            xlPageSetUp.RightHeader = "&""HG丸ｺﾞｼｯｸM-PRO,標準""&" & cPublicVar.m_NumFontSize & Space(FirstCharFlag) & tmpLeftHead & Space(cPublicVar.m_LRSpace)
+                            xlPageSetUp.RightFooter = "&""HG丸ｺﾞｼｯｸM-PRO,標準""&" & cPublicVar.m_NumFontSize & Space(FirstCharFlag) & tmpLeftHead & Space(cPublicVar.m_LRSpace)
                     End Select
             End Select
         End If
