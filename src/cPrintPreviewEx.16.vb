@@ -46,7 +46,7 @@ Partial Module cPrintPreviewEx
             Return
         End If
 
-        Dim xlMamezuPasteFlag As Boolean
+        Static xlMamezuPasteFlag As Boolean
 
         '   作図を行う場合
         Dim _xlAf As Single '2009.12.10
