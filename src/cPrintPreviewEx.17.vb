@@ -78,12 +78,12 @@ Partial Module cPrintPreviewEx
         Dim oExcel As Excel.Application = New Excel.Application
 
         Dim objBooks As Excel.Workbooks = oExcel.Workbooks
-        Dim oBook As Excel.Workbook = objBooks.Open(tmpPath)
+        Dim oBook As Excel.Workbook = Nothing
 
         Dim HBreaks As Object = Nothing
         Dim PageBreak As Object = Nothing
         Dim oTmpWindow As Object = Nothing
-        Dim oSheets As Excel.Sheets = oBook.Worksheets
+        Dim oSheets As Excel.Sheets = Nothing
         Dim oSheet As Excel.Worksheet = Nothing
         Dim oShape As Object = Nothing
         Dim oTmpSheet As Excel.Range = Nothing
@@ -113,9 +113,12 @@ Partial Module cPrintPreviewEx
         Dim CountOfKeisenPageBreak As Integer
 
         Try
-            SetCoverAndGroupCover(cPrinterSetting.vbReportOutPut.MM_ExcelSave, FlgSingleCover, FlgGroupCover)
-
             FlagGetSizeInfo = True
+
+            oBook = objBooks.Open(tmpPath)
+            oSheets = oBook.Worksheets
+
+            SetCoverAndGroupCover(cPrinterSetting.vbReportOutPut.MM_ExcelSave, FlgSingleCover, FlgGroupCover)
 
             MSOVersion = CSng(oExcel.Version)
 
@@ -395,6 +398,7 @@ Partial Module cPrintPreviewEx
             If MakeBitmapAndPasteAsJpeg(oExcel, oBook, PicTotalKosu, FlgStartPage) = False Then
                 Beep()
                 cAlbumLayout.m_FlagPrePrint = False
+                ReleaseMamezuObjectArrayList()
                 frmProgressBar.Hide()
 
                 ExcelFileSave(tmpPath, oSheet, oSheets, oBook, objBooks, oExcel)
@@ -574,6 +578,9 @@ Partial Module cPrintPreviewEx
                                             Beep()
                                             cAlbumLayout.m_FlagPrePrint = False
 
+                                            ReleaseMamezuObjectArrayList()
+                                            cAlbumMultiShow.AlbumMultiShowSetData(cAlbumMultiShow.m_AlbumTabIndex)
+
                                             frmProgressBar.Hide()
 
                                             ExcelFileSave(tmpPath, oSheet, oSheets, oBook, objBooks, oExcel)
@@ -738,8 +745,14 @@ Partial Module cPrintPreviewEx
                                 If iPNum + RowIns < endNum AndAlso cPageAttribute.IsLayoutDifferent(iPNum + RowIns, iPNum + RowIns + 1) Then
                                     Exit Do
                                 End If
-                            ElseIf iPNum + RowIns < endNum AndAlso cPageAttribute.IsLayoutDifferent(iPNum + RowIns, iPNum + RowIns + 1) Then
-                                Exit Do
+                            Else
+                                OffsetActualPicNum += tatenum * yokonum
+                                RowAbs = RowAbs + lngRowIns
+                                YokoRowIns = YokoRowIns + lngRowIns
+                                Rowcounter = Rowcounter + lngRowIns
+                                If iPNum + RowIns < endNum AndAlso cPageAttribute.IsLayoutDifferent(iPNum + RowIns, iPNum + RowIns + 1) Then
+                                    Exit Do
+                                End If
                             End If
                             RowIns += 1             '１行分の処理が終わってカウンターを一つ増やす
                         Loop While iPNum + RowIns <= endNum
@@ -973,6 +986,9 @@ Partial Module cPrintPreviewEx
                                             Beep()
                                             cAlbumLayout.m_FlagPrePrint = False
 
+                                            ReleaseMamezuObjectArrayList()
+                                            cAlbumMultiShow.AlbumMultiShowSetData(cAlbumMultiShow.m_AlbumTabIndex)
+
                                             frmProgressBar.Hide()
 
                                             ExcelFileSave(tmpPath, oSheet, oSheets, oBook, objBooks, oExcel)
@@ -1075,6 +1091,9 @@ Partial Module cPrintPreviewEx
                                         If cPublicVar.m_FlagBreak = True Then
                                             Beep()
                                             cAlbumLayout.m_FlagPrePrint = False
+
+                                            ReleaseMamezuObjectArrayList()
+                                            cAlbumMultiShow.AlbumMultiShowSetData(cAlbumMultiShow.m_AlbumTabIndex)
 
                                             frmProgressBar.Hide()
 
@@ -1228,7 +1247,9 @@ Partial Module cPrintPreviewEx
                 cPrintAttr.MRComObject(oSheet, False)
                 cPrintAttr.MRComObject(oSheets, False)
 
-                oBook.Close(False)
+                If oBook IsNot Nothing Then
+                    oBook.Close(False)
+                End If
                 cPrintAttr.MRComObject(oBook, False)
                 cPrintAttr.MRComObject(objBooks, False)
 
