@@ -121,9 +121,9 @@ Partial Module cPrintPreviewEx
                     MessageBox.Show(tmpStr, "〈Excelへの保存〉", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
 
-                TimeInterval(1000)      'windowが開ききるのを待つ
                 LOpStatus = cAPIFunctions.ShellExecute(cAlbum1.GetAlbumHandle, "open", _
                             tmpPath, vbNullString, vbNullString, WindowStateDiv.SW_SHOWNORMAL)
+                TimeInterval(1000)      'windowが開ききるのを待つ
 
                 ' Only the first window of class XLMAIN is found. If Excel has not created it yet,
                 ' the handle is 0 and the window is left where it is.
@@ -269,6 +269,7 @@ Partial Module cPrintPreviewEx
         ' Ranges this tall or taller are measured in equal chunks that are each below the limit,
         ' and the chunk heights are added together.
         If hig < MaxPicHeigth Then
+            xlRepAttr.MRComObject(xlcells, False)
             GetTotalRowHeight = hig
         Else
             wlp = 2
