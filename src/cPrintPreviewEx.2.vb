@@ -81,9 +81,9 @@ Partial Module cPrintPreviewEx
             ' converted width.
             sBottom = CmH * CMillToTwipY
 
-            ' t is the height the rule count is taken from. It is scaled by RowFactor / RowPoint
-            ' again, on top of the scaling already applied to CmH.
-            t = sBottom / RowPoint * RowFactor
+            ' t is the height the rule count is taken from, in twips, with the scaling already
+            ' applied to CmH.
+            t = sBottom
 
             Dim xlsx As IXlsCanvas = cPrinterSetting.PrintPreviewForm.XlsxReport1.Pos(CellCol, CellRow, CellCol, CellRow).Canvas
 
@@ -501,6 +501,8 @@ Partial Module cPrintPreviewEx
             ' Advances past the number so the right format string follows it.
             KeisenX = KeisenX + RoundNumberSize.Width * CPixelToTwipX + paddingX
 
+        Else
+            gr.Dispose()
         End If
         If strPicNumFormatRightEx <> String.Empty Then
             xlsx.Canvas.TextOut(KeisenX, KeisenY, strPicNumFormatRightEx, FontName, PrintFontSize, _
@@ -544,6 +546,7 @@ Partial Module cPrintPreviewEx
         If strPicNumFormatRight <> String.Empty Then
             ' Val turns text that is not a number into 0, so in that case the width is measured
             ' for "0".
+            If strPicNumFormatLeft = String.Empty Then strPicNum = strText
             strPicNum = Val(Trim(strPicNum.Replace(strPicNumFormatRight, String.Empty))).ToString
         End If
 
@@ -591,12 +594,13 @@ Partial Module cPrintPreviewEx
             Else
                 DrawTitleRoundNumber(CellCol, CellRow, IntWk, PageNum, TCW, TcH)
             End If
+            rtf.Dispose()
             Exit Sub
         End If
 
         ' Any RTF title also overwrites the plain TitleArray entry with its text, so later
         ' plain-text use sees the same content.
-        If cPublicVar.RTFTitleArray(IntWk) <> String.Empty Then
+        If GetUbound(cPublicVar.RTFTitleArray, 0) >= IntWk AndAlso cPublicVar.RTFTitleArray(IntWk) <> String.Empty Then
             rtf.Rtf = cPublicVar.RTFTitleArray(IntWk)
             cPublicVar.TitleArray(IntWk) = rtf.Text
         End If
@@ -686,7 +690,7 @@ Partial Module cPrintPreviewEx
     Public Sub DrawCommentRTFText(ByVal CellCol As Integer, ByVal CellRow As Integer, ByVal tmpRows As Integer, ByVal IntWk As Integer, ByVal PageNum As Integer, ByVal tmpFlagKeisenShow As Boolean, ByVal TCW As Single, ByVal TcH As Single, ByVal CP As cPrinterSetting.vbReportOutPut)
         Dim rtf As New RichTextBoxEx
 
-        If cPublicVar.RTFCommentArray(IntWk) <> String.Empty Then
+        If GetUbound(cPublicVar.RTFCommentArray, 0) >= IntWk AndAlso cPublicVar.RTFCommentArray(IntWk) <> String.Empty Then
 
             rtf.Rtf = cPublicVar.RTFCommentArray(IntWk)
 
