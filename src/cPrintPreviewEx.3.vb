@@ -577,6 +577,7 @@ Partial Module cPrintPreviewEx
                                     ' own. Otherwise, stacking stops at the first page whose
                                     ' layout differs from the next.
                                     If (cPrinterSetting.m_FlagPrintFolderSelect = False) AndAlso (LayoutStyle = 2) Then
+                                        FlagChangeLayout = True
                                         Exit Do
                                     Else
                                         '次のページのレイアウトスタイルが違う場合、Trueを返す
@@ -760,7 +761,9 @@ Partial Module cPrintPreviewEx
                 Dim ps As Process() = Process.GetProcessesByName("excel")
                 Dim p As Process
                 For Each p In ps
-                    p.Kill()
+                    If p.MainWindowHandle = IntPtr.Zero Then
+                        p.Kill()
+                    End If
                 Next
             Else
                 MessageBox.Show(strMessage, "Excelへの保存エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
