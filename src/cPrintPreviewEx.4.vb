@@ -25,14 +25,14 @@ Partial Module cPrintPreviewEx
         Next
         If MdCount > 0 Then
             If SheetNo > 0 Then
-                tmstr = fStrCut(tmstr, 30 - MdCount.ToString.Length - 2 - SheetNo.ToString.Length)
+                tmstr = fStrCut(tmstr, 30 - MdCount.ToString.Length - 2 - SheetNo.ToString.Length - 2)
             Else
                 tmstr = fStrCut(tmstr, 30 - MdCount.ToString.Length - 2)
             End If
             tmstr = tmstr & "(" & MdCount.ToString & ")"
         Else
             If SheetNo > 0 Then
-                tmstr = fStrCut(tmstr, 30 - SheetNo.ToString.Length)
+                tmstr = fStrCut(tmstr, 30 - SheetNo.ToString.Length - 2)
             Else
                 tmstr = fStrCut(tmstr, 30)
             End If
