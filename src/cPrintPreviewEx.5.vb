@@ -388,7 +388,7 @@ Partial Module cPrintPreviewEx
                 IntI = IntI + 1
                 celcunt = celcunt + 1
                 If TFlag Or CmFlag Then
-                    .Pos(IntI, 0, IntI, 0).ColWidth = wkC0
+                    .Pos(IntI, 0, IntI, 0).ColWidth = cPrintAttr.retColWidth(wkC0, CP)
                     .Pos(IntI + PicBox1coloum + 1, 0, IntI + PicBox1coloum + 1, 0).ColWidth = cPrintAttr.retColWidth(TCW / ColPoint, CP)
                     IntI = IntI + 2
                     celcunt = celcunt + 2
@@ -561,6 +561,9 @@ Partial Module cPrintPreviewEx
                     .Pos(0, IntJ, 0, IntJ).RowHeight = (TitleH - TCV) / RowPoint
                     .Pos(0, IntJ + 1, 0, IntJ + 1).RowHeight = TCV / RowPoint
                     CmRowNum = CInt(Int((emPicH - TitleH) / (CommentFontH * RowPoint)))
+                    If CmRowNum < 0 Then
+                        CmRowNum = 0
+                    End If
                     For IntS = 1 To CmRowNum
                         .Pos(0, IntJ + IntS + 1, 0, IntJ + IntS + 1).RowHeight = CommentFontH
                     Next
