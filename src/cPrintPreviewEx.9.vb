@@ -208,7 +208,7 @@ Partial Module cPrintPreviewEx
                                                                                              CInt(tmpPicL * CMillToTwipX), _
                                                                                              CInt(tmpPicT * CMillToTwipY), _
                                                                                              CInt(tmpPicW * CMillToTwipX), _
-                                                                                             CInt(tmpPicH * CMillToTwipY))
+                                                                                             CInt(tmpPicH * CMillToTwipY), True)
                             End If
 
                             'タイトルの描画
