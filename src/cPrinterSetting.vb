@@ -54,7 +54,7 @@ Module cPrinterSetting
 
 #Region "Windows API Functions"
     'Printer Setting
-    Declare Function OpenPrinter Lib "winspool.drv" Alias "OpenPrinterA" (ByVal pPrinterName As String, ByRef phPrinter As Integer, ByVal pDefault As PRINTER_DEFAULTS) As Integer
+    Declare Function OpenPrinter Lib "winspool.drv" Alias "OpenPrinterA" (ByVal pPrinterName As String, ByRef phPrinter As Integer, ByRef pDefault As PRINTER_DEFAULTS) As Integer
     ''' <summary>
     ''' Handles and pointers are declared as Integer, so these declarations fit only a 32-bit
     ''' process. The Int variant passes 0 as the buffer to query the needed size; the Byte variant
@@ -443,7 +443,7 @@ Module cPrinterSetting
             ' slots, indexes 0 to 5.
             ReDim intArray(intQty * 2 - 1)
             result = DeviceCapabilitiesIntbyRef(emPrinterDeviceName, strPort, DC_ENUMRESOLUTIONS, intArray(0), 0)
-            If result <> 0 Then
+            If result > 0 Then
                 'Make sure to arrange intArray() by growth value.
                 ArraySorting(intArray)
                 'Compare the intPrintQuality size with intArray Max .. 0 
@@ -707,7 +707,7 @@ Module cPrinterSetting
         result = GetPrinter(lngPrinterHandle, 2, bytPrinterInfo(0), lngBufSize, lngBufSize)
         If result = 0 Then
             ClosePrinter(lngPrinterHandle)
-            GetPrinterPortName = String.Empty
+            Return String.Empty
         End If
         ' Only the fixed part is copied into PI2. Its pointer fields still point at strings inside
         ' bytPrinterInfo.
@@ -730,8 +730,8 @@ Module cPrinterSetting
     Public Function IsPrinterForDuplex(ByVal PrinterName As String, ByVal PortName As String) As Boolean
         Dim intQty As Integer
         intQty = DeviceCapabilitiesIntbyVal(PrinterName, PortName, DC_DUPLEX, 0, 0)
-        ' Any nonzero result counts as duplex support.
-        If intQty Then
+        ' Any positive result counts as duplex support.
+        If intQty > 0 Then
             Return True
         Else
             Return False
@@ -742,6 +742,7 @@ Module cPrinterSetting
         Dim intQty As Integer
         IsPrinterForB4 = False
         intQty = DeviceCapabilitiesIntbyVal(PrinterName, PortName, DC_PAPERS, 0, 0)
+        If intQty <= 0 Then Return False
         ' The first call returns the count of paper IDs. Each ID is a 16-bit WORD, so the array is
         ' Short.
         Dim intArray(intQty - 1) As Short
@@ -760,6 +761,7 @@ Module cPrinterSetting
         Dim intQty As Integer
         IsPrinterForA3 = False 'Initialize the Function type.
         intQty = DeviceCapabilitiesIntbyVal(PrinterName, PortName, DC_PAPERS, 0, 0)
+        If intQty <= 0 Then Return False
         ' The first call returns the count of paper IDs. Each ID is a 16-bit WORD, so the array is
         ' Short.
         Dim intArray(intQty - 1) As Short
@@ -835,8 +837,8 @@ Module cPrinterSetting
     Public Function IsPrinterForColor(ByVal PrinterName As String, ByVal PortName As String) As Boolean
         Dim intQty As Integer
         intQty = DeviceCapabilitiesIntbyVal(PrinterName, PortName, DC_COLORDEVICE, 0, 0)
-        ' Any nonzero result counts as colour support.
-        If intQty Then
+        ' Any positive result counts as colour support.
+        If intQty > 0 Then
             Return True
         Else
             Return False
