@@ -143,12 +143,12 @@ Module cRegisterAlbum
 
         If (lngOpenReturnCode = ERROR_SUCCESS) Then
 
-            ' Only the number of values is requested. The zero arguments tell the API that the
-            ' other fields are not wanted.
-            lngInfoReturnCode = RegQueryInfoKeyV3(lngRegSubKeyHandle, vbNullString, 0, 0, 0, 0, 0, cDrawPicture.PointerOfInteger(lngNumberOfValueNames), 0, 0, 0, 0)
+            ' Only the number of values and the longest data size are requested. The zero
+            ' arguments tell the API that the other fields are not wanted.
+            lngInfoReturnCode = RegQueryInfoKeyV3(lngRegSubKeyHandle, vbNullString, 0, 0, 0, 0, 0, cDrawPicture.PointerOfInteger(lngNumberOfValueNames), 0, cDrawPicture.PointerOfInteger(intValueSize), 0, 0)
 
-            ' Values longer than 256 bytes make RegEnumValue fail, and that entry is then skipped.
-            intValueSize = 256
+            ' The buffer holds the longest value in the key, and at least 256 bytes.
+            intValueSize = Math.Max(intValueSize, 256)
             ReDim intuData(intValueSize - 1)
 
             For j = 0 To lngNumberOfValueNames - 1
@@ -157,7 +157,7 @@ Module cRegisterAlbum
                 ' actual lengths.
                 intMaxKeyLen = 256
                 strName2 = New String(Chr(0), intMaxKeyLen)
-                intValueSize = 256
+                intValueSize = intuData.Length
                 lngInfoReturnCode = RegEnumValue(lngRegSubKeyHandle, iDataIndex, strName2, intMaxKeyLen, lngData, lngType, intuData(0), intValueSize)
 
                 If (lngInfoReturnCode = ERROR_SUCCESS) Then
@@ -316,22 +316,20 @@ Module cRegisterAlbum
 
         If (lngOpenReturnCode = ERROR_SUCCESS) Then
 
-            lngInfoReturnCode2 = RegQueryInfoKeyV3(lngRegSubKeyHandle2, vbNullString, 0, 0, 0, 0, 0, cDrawPicture.PointerOfInteger(lngNumberOfValueNames2), 0, 0, 0, 0)
+            lngInfoReturnCode2 = RegQueryInfoKeyV3(lngRegSubKeyHandle2, vbNullString, 0, 0, 0, 0, 0, cDrawPicture.PointerOfInteger(lngNumberOfValueNames2), 0, cDrawPicture.PointerOfInteger(intValueSize2), 0, 0)
             Dim iDataIndex2 As Integer = 0
             Dim lngType3 As Integer = 0
             Dim lngData4 As Integer = 0
 
-            Dim intDataSize As Integer = 256
-
-            ' This array has 257 bytes (indexes 0 to 256), while 256 is the size passed to
-            ' RegEnumValue.
-            Dim intuData2(intDataSize) As Byte
+            ' The buffer holds the longest value in the key, and at least 256 bytes.
+            Dim intDataSize As Integer = Math.Max(intValueSize2, 256)
+            Dim intuData2(intDataSize - 1) As Byte
             For j2 As Integer = 0 To lngNumberOfValueNames2 - 1
 
                 Dim intstrName2Size As Integer = 256
 
                 strName3 = New String(Chr(0), intstrName2Size)
-                intDataSize = 256
+                intDataSize = intuData2.Length
                 lngInfoReturnCode2 = RegEnumValue(lngRegSubKeyHandle2, iDataIndex2, strName3, intstrName2Size, lngData4, lngType3, intuData2(0), intDataSize)
                 If (lngInfoReturnCode2 = ERROR_SUCCESS) Then
                     Select Case lngType3
@@ -614,14 +612,14 @@ Module cRegisterAlbum
         lngType = 0
         iIndex = -1
         If (lngOpenReturnCode = ERROR_SUCCESS) Then
-            lngInfoReturnCode = RegQueryInfoKeyV3(lngRegSubKeyHandle, vbNullString, 0, 0, 0, 0, 0, cDrawPicture.PointerOfInteger(lngNumberOfValueNames), 0, 0, 0, 0)
-            intValueSize = 256
+            lngInfoReturnCode = RegQueryInfoKeyV3(lngRegSubKeyHandle, vbNullString, 0, 0, 0, 0, 0, cDrawPicture.PointerOfInteger(lngNumberOfValueNames), 0, cDrawPicture.PointerOfInteger(intValueSize), 0, 0)
+            intValueSize = Math.Max(intValueSize, 256)
             ReDim intuData(intValueSize - 1)
 
             For j = 0 To lngNumberOfValueNames - 1
                 intMaxKeyLen = 256
                 strName2 = New String(Chr(0), intMaxKeyLen)
-                intValueSize = 256
+                intValueSize = intuData.Length
                 lngInfoReturnCode = RegEnumValue(lngRegSubKeyHandle, iDataIndex, strName2, intMaxKeyLen, lngData, lngType, intuData(0), intValueSize)
                 If (lngInfoReturnCode = ERROR_SUCCESS) Then
                     strOpenedEntryNum = gGetStrFromBuffer(strName2)
