@@ -333,7 +333,7 @@ Partial Module cVB_ReportObject
                 ' overlaps the bracket and leaves no gap.
                 X = Xorg + (cObject.PX2 - 2) * CPixelToMillX
                 Y = Yorg + (cObject.PY1) * CPixelToMillY
-                Width = (cObject.TX2 - cObject.PX2) * CPixelToMillX
+                Width = (cObject.TX2 - (cObject.PX2 - 2)) * CPixelToMillX
                 Height = (cObject.PY2 - cObject.PY1) * CPixelToMillY
 
                 PreviewObjectPositioning(Index, X, Y, Width, Height, True, PicNum)
