@@ -74,11 +74,11 @@ Partial Module cVB_ReportObject
         End If
         ' DivideNum is the length of the first band. It is chosen so that ExcludedDistance plus
         ' the first band lands on a multiple of the pitch. With pitch 10 and excluded 3, the first
-        ' band is 7. With excluded 27, Int(3.2)=3 gives 30-27 = 3.
+        ' band is 7. With excluded 27, rounding 2.7 up to 3 gives 30-27 = 3.
         If ObjectWidth < DividePitch Then
             DivideNum = DividePitch - ObjectWidth
         Else
-            DivideNum = Int(ObjectWidth / DividePitch + 0.5) * DividePitch - ObjectWidth
+            DivideNum = -Int(-ObjectWidth / DividePitch) * DividePitch - ObjectWidth
         End If
         ' This counts the full-pitch bands after the first one, and what is left over becomes the
         ' final band. With length 100, first band 7 and pitch 10, i = 9, so the bands end at 97
