@@ -168,6 +168,7 @@ Partial Module cVB_ReportObject
             If i = 0 Then
                 ShapeFillSize = CreateSolidBrush(RGB(255, 255, 255))
                 oldmode = SelectObject(hDC2, ShapeFillSize)
+                SetRect(rectP, 0, 0, CInt(tmpScaleX), CInt(tmpScaleY))
                 FillRect(CType(hDC2, IntPtr), rectP, ShapeFillSize)
                 SelectObject(hDC2, oldmode)
                 DeleteObject(ShapeFillSize)
@@ -256,13 +257,16 @@ Partial Module cVB_ReportObject
                 m_AlphaBlendObjectTarget = EnumAlphaBlendObjectTarget.MM_Print
 
                 Dim nn As Integer
-                For nn = 0 To objectnumber - 1
-                    cAlbumObjectDraw.GDIPlusDrawAlbumObjectByZorder(0, PicNum, oGr, hDC2, xRate, PicNum - 1, _
-                                                            ObjectDrawOrderNum(nn), ObjectDrawKind(nn), rectP, 0, 0, True)
-                Next nn
-                m_PrintAlphaBlendObjectOrNot = EnumPrintAlphaBlendObjectOrNot.MM_NormalObject   '全てのオブジェクトを描画する
-                m_AlphaBlendAdjust = 100
-                m_AlphaBlendObjectTarget = EnumAlphaBlendObjectTarget.MM_Album
+                Try
+                    For nn = 0 To objectnumber - 1
+                        cAlbumObjectDraw.GDIPlusDrawAlbumObjectByZorder(0, PicNum, oGr, hDC2, xRate, PicNum - 1, _
+                                                                ObjectDrawOrderNum(nn), ObjectDrawKind(nn), rectP, 0, 0, True)
+                    Next nn
+                Finally
+                    m_PrintAlphaBlendObjectOrNot = EnumPrintAlphaBlendObjectOrNot.MM_NormalObject   '全てのオブジェクトを描画する
+                    m_AlphaBlendAdjust = 100
+                    m_AlphaBlendObjectTarget = EnumAlphaBlendObjectTarget.MM_Album
+                End Try
             End If
 
             ' This is a 24-bit uncompressed DIB, and the positive height makes it bottom-up. It
@@ -302,8 +306,8 @@ Partial Module cVB_ReportObject
             newBitmap.Dispose()
             newBitmap = Nothing
             If hBitmap = 0 Then
-                oGr.ReleaseHdc(CType(hDC2, IntPtr))
-                newBitmap.Dispose()
+                If oGr IsNot Nothing AndAlso hDC2 <> 0 Then oGr.ReleaseHdc(CType(hDC2, IntPtr))
+                If newBitmap IsNot Nothing Then newBitmap.Dispose()
                 newBitmap = Nothing
                 DeleteObject(hBitmapDest)
                 hBitmapDest = 0
