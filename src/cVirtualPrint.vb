@@ -257,7 +257,7 @@ Module cVirtualPrint
 
             TmpIndex = GetAlbumIndex(i)
 
-            If GetFlagGroupTitleOrientationDifferent(TmpIndex) = True Then
+            If GetFlagGroupTitleOrientationDifferent(i) = True Then
                 Return False
             End If
 
@@ -685,8 +685,8 @@ Module cVirtualPrint
 
         End If
 
-        ' Counts the cover and title pages of the first album. The offsets in the preview split
-        ' loops rely on it.
+        ' Counts the cover and title pages of the first album. It is counted again for each album
+        ' in the loop, and the offsets in the split loops rely on that count.
         tmpCoverAndGroupTitlePageNum = GetCoverAndGroupTitlePageNum(tmpFlagShowCover, tmpFlagShowGroupTitle)
 
         PrintedTotalPageNum = 0
@@ -750,6 +750,7 @@ Module cVirtualPrint
 
             End If
 
+            tmpCoverAndGroupTitlePageNum = GetCoverAndGroupTitlePageNum(tmpFlagShowCover, tmpFlagShowGroupTitle)
 
             ' Preview numbers include cover and title pages and must be converted first; print
             ' numbers are used as given.
@@ -872,7 +873,7 @@ Module cVirtualPrint
                                 ' becomes 7. A search result of 0 sends the rest up to endPageNum
                                 ' and leaves the loop.
                                 tmpPrintStr = (cnt3 + PrintedTotalPageNum) & "-" & (endpagenum2 - 1 + tmpCoverAndGroupTitlePageNum + PrintedTotalPageNum)
-                                cnt3 = endpagenum2 + tmpCoverAndGroupTitlePageNum + PrintedTotalPageNum
+                                cnt3 = endpagenum2 + tmpCoverAndGroupTitlePageNum
                                 ' Nothing for an Integer is 0, so a copy count of 0 sends
                                 ' Missing.Value instead of a number.
                                 If nCopies <> Nothing Then
@@ -900,7 +901,7 @@ Module cVirtualPrint
                             endpagenum2 = NextDifferentOrientationPageNumFor見開き(PrintStartPageNum, endpagenum2, PrintEndPageNum)
                             If endpagenum2 <> 0 Then
                                 tmpPrintStr = (cnt3 + PrintedTotalPageNum) & "-" & (endpagenum2 - 1 + tmpCoverAndGroupTitlePageNum + PrintedTotalPageNum)
-                                cnt3 = endpagenum2 + tmpCoverAndGroupTitlePageNum + PrintedTotalPageNum
+                                cnt3 = endpagenum2 + tmpCoverAndGroupTitlePageNum
                                 If nCopies <> Nothing Then
                                     PrintPreviewForm.XlsxReport1.Out.DoPrint(tmpGroupName & cnt2, tmpPrintStr, nCopies)
                                 Else
@@ -923,7 +924,7 @@ Module cVirtualPrint
                             endpagenum2 = NextDifferentOrientationPageNumFor袋とじ(PrintStartPageNum, endpagenum2, PrintEndPageNum)
                             If endpagenum2 <> 0 Then
                                 tmpPrintStr = (cnt3 + PrintedTotalPageNum) & "-" & (endpagenum2 - 1 + tmpCoverAndGroupTitlePageNum + PrintedTotalPageNum)
-                                cnt3 = endpagenum2 + tmpCoverAndGroupTitlePageNum + PrintedTotalPageNum
+                                cnt3 = endpagenum2 + tmpCoverAndGroupTitlePageNum
                                 If nCopies <> Nothing Then
                                     PrintPreviewForm.XlsxReport1.Out.DoPrint(tmpGroupName & cnt2, tmpPrintStr, nCopies)
                                 Else
