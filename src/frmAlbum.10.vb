@@ -303,6 +303,13 @@ LblConfirmPrintOrientation:
 LblConfirmPrinterType:
                 If cVirtualPrint.emVirtualPrinterType = cVirtualPrint.VirtualPrinterType.mm_AdobePDF Then
                     If cVirtualPrint.frmPDFNoticeShow = False Then
+                        If cPrinterSetting.m_FlagPrintFolderSelect AndAlso cPrinterSetting.m_PrintPageSelect = cPrinterSetting.PageSelect.MM_AllPage AndAlso cPrinterSetting.m_PrintLayoutType = cPrinterSetting.PrintType.SinglePrint Then
+                            For i As Integer = 0 To cAlbumMultiShow.m_AlbumTabNum - 1
+                                cAlbumMultiShow.tempAlbumTotalpageNum(i) = SaveBeforeChangedAlbumPage(i)
+                            Next
+                            cPublicVar.m_TotalpageNum = iTotalpageNum
+                        End If
+                        cPrinterSetting.m_FlagfrmPreviewNoActivate = False
                         Me.Cursor = Cursors.Default
                         Exit Sub
                     End If
