@@ -443,7 +443,11 @@ Partial Public Class frmAlbum
                LeftX - 1, Top1, Leftposition2 - 1, Page2Top)
 
             ' A single page in single layout gets only the "1" label.
-            If LayoutType = LayoutPage.SinglePage And m_TotalpageNum = 1 Then Exit Sub
+            If LayoutType = LayoutPage.SinglePage And m_TotalpageNum = 1 Then
+                g.Dispose()
+                rFont.Dispose()
+                Exit Sub
+            End If
 
             For j = 1 To Repeat Step 1
 
@@ -460,7 +464,7 @@ Partial Public Class frmAlbum
                     VScrollOffset = Math.Floor(sPerLine * (m_TotalpageNum - 1))
                     g.DrawLine(New Pen(Color.White, 1),
                                LeftX - 1, Top1 + VScrollOffset, LeftX - 10, Top1 + VScrollOffset)
-                    size = TextRenderer.MeasureText(g, (j * Move + 1).ToString, rFont)
+                    size = TextRenderer.MeasureText(g, m_TotalpageNum.ToString, rFont)
                     g.DrawString(m_TotalpageNum.ToString, rFont, Brushes.White,
                                LeftX - 2 - size.Width + 2, Top1 + VScrollOffset - size.Height - 2)
                 End If
@@ -586,28 +590,35 @@ Partial Public Class frmAlbum
 
         With DirectCast(sender, System.Windows.Forms.PictureBox)
 
-            e.Graphics.FillRectangle(
-                New SolidBrush(ClaimCaptionColor),
-                New Rectangle(0, 0, .Width, 25))
+            Using captionBrush As New SolidBrush(ClaimCaptionColor)
+                e.Graphics.FillRectangle(
+                    captionBrush,
+                    New Rectangle(0, 0, .Width, 25))
+            End Using
 
             '文字列描画
             e.Graphics.DrawString(strClaimCaption, rFont, Brushes.White,
                        New Rectangle(0, 0, .Width, 25), sf)
-            e.Graphics.DrawLine(New Pen(Color.Black, 1), 0, 0, 0, .ClientRectangle.Height)
+            e.Graphics.DrawLine(Pens.Black, 0, 0, 0, .ClientRectangle.Height)
             '外枠描画
-            e.Graphics.DrawLine(New Pen(Color.Black, 3), .ClientRectangle.Width - 2, 0,
-                .ClientRectangle.Width - 2, .ClientRectangle.Height)
+            Using blackPen3 As New Pen(Color.Black, 3)
+                e.Graphics.DrawLine(blackPen3, .ClientRectangle.Width - 2, 0,
+                    .ClientRectangle.Width - 2, .ClientRectangle.Height)
 
-            e.Graphics.DrawLine(New Pen(Color.Black, 3), 0, .ClientRectangle.Height - 2,
-                .ClientRectangle.Width, .ClientRectangle.Height - 2)
+                e.Graphics.DrawLine(blackPen3, 0, .ClientRectangle.Height - 2,
+                    .ClientRectangle.Width, .ClientRectangle.Height - 2)
+            End Using
 
-            e.Graphics.DrawLine(New Pen(Color.White, 1), .ClientRectangle.Width - 4, 25,
+            e.Graphics.DrawLine(Pens.White, .ClientRectangle.Width - 4, 25,
                 .ClientRectangle.Width - 4, .ClientRectangle.Height - 4)
 
-            e.Graphics.DrawLine(New Pen(Color.White, 1), 1, .ClientRectangle.Height - 4,
+            e.Graphics.DrawLine(Pens.White, 1, .ClientRectangle.Height - 4,
                 .ClientRectangle.Width - 4, .ClientRectangle.Height - 4)
 
         End With
+
+        sf.Dispose()
+        rFont.Dispose()
 
     End Sub
 
@@ -624,6 +635,7 @@ Partial Public Class frmAlbum
         e.Graphics.DrawIcon(My.Resources.ビュー, 3, 4)
         ' The caption is skipped when it would run under the row combo.
         If ComboPicPageViewRow.Left < My.Resources.ビュー.Width + tmpSize.Width Then
+            rFont.Dispose()
             Exit Sub
         Else
             e.Graphics.DrawString("Page-View", rFont, Brushes.Black, 25 - 2, (26 - 14) / 2)
@@ -666,10 +678,12 @@ Partial Public Class frmAlbum
                     With PicPageView(i)
                         ' Frames are drawn on the slide bar using each thumbnail's Left and Top,
                         ' so the thumbnails share its coordinates.
-                        e.Graphics.DrawLine(New Pen(Color.White, 1), .Left - 1, .Top, .Left - 1, .Top + .Height)
-                        e.Graphics.DrawLine(New Pen(Color.White, 1), .Left, .Top - 1, .Left + .Width, .Top - 1)
-                        e.Graphics.DrawLine(New Pen(Color.Black, 2), .Left + .Width + 2, .Top, .Left + .Width + 2, .Top + .Height + 2)
-                        e.Graphics.DrawLine(New Pen(Color.Black, 2), .Left, .Top + .Height + 2, .Left + .Width + 2, .Top + .Height + 2)
+                        e.Graphics.DrawLine(Pens.White, .Left - 1, .Top, .Left - 1, .Top + .Height)
+                        e.Graphics.DrawLine(Pens.White, .Left, .Top - 1, .Left + .Width, .Top - 1)
+                        Using blackPen2 As New Pen(Color.Black, 2)
+                            e.Graphics.DrawLine(blackPen2, .Left + .Width + 2, .Top, .Left + .Width + 2, .Top + .Height + 2)
+                            e.Graphics.DrawLine(blackPen2, .Left, .Top + .Height + 2, .Left + .Width + 2, .Top + .Height + 2)
+                        End Using
                     End With
 
                 End If
