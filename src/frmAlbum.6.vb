@@ -607,8 +607,9 @@ WheelScroll:
             End If
             MessageBox.Show(BMSG, "IxvoRia", _
             MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            ' Application.Exit returns to this method, and the rest of Load still runs after it.
+            ' Application.Exit returns to this method, so Load stops here.
             Application.Exit()
+            Exit Sub
         End If
         '##2010/03/04追加-修正 =====ここまで=====
 
