@@ -750,7 +750,9 @@ Partial Public Class frmAlbum
                     Exit For
                 End If
             Next strPrinter
-            SetDefaultPrinter(strPrinter)
+            If strPrinter.ToLower = PrinterName.ToLower Then
+                SetDefaultPrinter(strPrinter)
+            End If
 
         Catch exp As NotImplementedException
             ' WMI（System.Management）のない環境では既定のプリンタをそのままにする
