@@ -66,6 +66,7 @@ Partial Public Class frmAlbum
                 FlagVBReportDLLExist = False
                 MessageBox.Show(str, "IxvoRia", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Application.Exit()
+                Exit Sub
             End Try
 
             Try
@@ -461,6 +462,14 @@ Partial Public Class frmAlbum
 
             Application.DoEvents()
 
+            Dim strDefaultExcelSaveFileName As String = String.Empty
+
+            If cPublicVar.m_AlbumName <> String.Empty Then
+                strDefaultExcelSaveFileName = cPublicVar.m_AlbumName
+            Else
+                strDefaultExcelSaveFileName = String.Empty
+            End If
+
             ' This loop runs more than once only when the user answers No to the .xls warning
             ' below; every other path leaves through Exit Sub or Exit Do.
             Do While (True)
@@ -510,15 +519,8 @@ Partial Public Class frmAlbum
                         Exit Sub
                     End If
                 Else
-                    Dim SaveFileDialog1 As New SaveFileDialog
+                    Using SaveFileDialog1 As New SaveFileDialog
 
-                    Dim strDefaultExcelSaveFileName As String = String.Empty
-
-                    If cPublicVar.m_AlbumName <> String.Empty Then
-                        strDefaultExcelSaveFileName = cPublicVar.m_AlbumName
-                    Else
-                        strDefaultExcelSaveFileName = String.Empty
-                    End If
                     With SaveFileDialog1
                         'Default Excel Save Dir
                         .InitialDirectory = cPublicVar.m_ExcelSaveFolderPath
@@ -601,6 +603,7 @@ Partial Public Class frmAlbum
                         cPublicVar.m_ExcelVersion = cPublicVar.EnumExcelVersion.mm_Excel2007
                     End If
                     SaveFileDialog1.Dispose()
+                    End Using
                 End If
 
                 Exit Do
@@ -693,6 +696,7 @@ Partial Public Class frmAlbum
 
         Catch
             ' Any exception counts as "none found", so the save goes on without the warning.
+            cAlbumMultiShow.SetObject(cAlbumMultiShow.GetAlbumIndex(cAlbumMultiShow.m_AlbumTabIndex))
             Return False
         End Try
     End Function
