@@ -264,8 +264,10 @@ Partial Public Class frmAlbum
                 tmpPathName = tmpPathName & cPublicVar.m_strPathSeparatorChar
             End If
 
+            Dim tmpGroupFileName(cAlbumMultiShow.m_AlbumTabNum - 1) As String
             For tmpLoop = 0 To cAlbumMultiShow.m_AlbumTabNum - 1
                 tmpoutPutArray(tmpLoop) = IIf(cPublicVar.m_GroupTabOutPut(tmpLoop) = True, -1, 0)
+                tmpGroupFileName(tmpLoop) = GetExcelFileName(tmpLoop)
             Next
 
             If cPublicVar.m_FlagPageFolderExcelSave = False And cPublicVar.m_FlagPageRollExcelSave = False Then
@@ -291,12 +293,12 @@ Partial Public Class frmAlbum
 
                         If cPublicVar.m_ExcelVersion = cPublicVar.EnumExcelVersion.mm_Excel2007 Then
 
-                            tmpFileName = GetExcelFileName(tmpLoop2) & ".xlsx"
+                            tmpFileName = tmpGroupFileName(tmpLoop2) & ".xlsx"
                             tmpSavePathName = tmpPathName & tmpFileName
                             cPrintPreviewEx.Print_Preview_ExcelSavePerOneSheet(cPrinterSetting.vbReportOutPut.MM_ExcelSave, tmpSavePathName, tmpStartNum, tmpEndNum, 0)
                         Else
 
-                            tmpFileName = GetExcelFileName(tmpLoop2) & ".xls"
+                            tmpFileName = tmpGroupFileName(tmpLoop2) & ".xls"
                             tmpSavePathName = tmpPathName & tmpFileName
                             cPrintPreviewExExcel97.Print_Preview_ExcelSavePerOneSheetExcel97(cPrinterSetting.vbReportOutPut.MM_ExcelSave, tmpSavePathName, tmpStartNum, tmpEndNum, 0)
 
@@ -309,9 +311,9 @@ Partial Public Class frmAlbum
                         If cPublicVar.m_ExcelVersion = cPublicVar.EnumExcelVersion.mm_Excel2007 Then
                             ' A failed file ends the whole save at once. Files already written
                             ' stay on disk, and nothing is opened or reported.
-                            If cPrinterSetting.PrintPreviewForm.XlsxReport1.ErrorNo <> 0 Then Exit Sub
+                            If cPrinterSetting.PrintPreviewForm.XlsxReport1.ErrorNo <> 0 Then GoTo ExcelSaveRestore
                         Else
-                            If cPrinterSetting.PrintPreviewForm.XlsReport1.ErrorNo <> 0 Then Exit Sub
+                            If cPrinterSetting.PrintPreviewForm.XlsReport1.ErrorNo <> 0 Then GoTo ExcelSaveRestore
                         End If
 
                         ' The array grows by one slot per saved file. It stays Nothing if no tab
@@ -339,6 +341,9 @@ Partial Public Class frmAlbum
                             cPublicVar.m_GroupTabOutPut(tmpLoop) = False
                         Next
 
+                        tmpStartNum = 1
+                        tmpEndNum = cPrintPreviewEx.GetGroupPageNum(tmpLoop2, cPrinterSetting.vbReportOutPut.MM_ExcelSave)
+
                         ' The same one-tab-at-a-time marking as the single layout loop, followed
                         ' by the paper size swap for the folded form.
                         cPublicVar.m_GroupTabOutPut(tmpLoop2) = True
@@ -350,12 +355,12 @@ Partial Public Class frmAlbum
 
                         If cPublicVar.m_ExcelVersion = cPublicVar.EnumExcelVersion.mm_Excel2007 Then
 
-                            tmpFileName = GetExcelFileName(tmpLoop2) & ".xlsx"
+                            tmpFileName = tmpGroupFileName(tmpLoop2) & ".xlsx"
                             tmpSavePathName = tmpPathName & tmpFileName
                             cPrintFolderEx.Print_Preview_ExcelSaveFor袋とじPerOneSheet(cPrinterSetting.vbReportOutPut.MM_ExcelSave, tmpSavePathName, tmpStartNum, tmpEndNum, 0)
                         Else
 
-                            tmpFileName = GetExcelFileName(tmpLoop2) & ".xls"
+                            tmpFileName = tmpGroupFileName(tmpLoop2) & ".xls"
                             tmpSavePathName = tmpPathName & tmpFileName
                             cPrintFolderExExcel97.Print_Preview_ExcelSaveFor袋とじPerOneSheetExcel97(cPrinterSetting.vbReportOutPut.MM_ExcelSave, tmpSavePathName, tmpStartNum, tmpEndNum, 0)
 
@@ -366,9 +371,9 @@ Partial Public Class frmAlbum
                         cAlbum1.AlbumToolStripEnabled(True)
 
                         If cPublicVar.m_ExcelVersion = cPublicVar.EnumExcelVersion.mm_Excel2007 Then
-                            If cPrinterSetting.PrintPreviewForm.XlsxReport1.ErrorNo <> 0 Then Exit Sub
+                            If cPrinterSetting.PrintPreviewForm.XlsxReport1.ErrorNo <> 0 Then GoTo ExcelSaveRestore
                         Else
-                            If cPrinterSetting.PrintPreviewForm.XlsReport1.ErrorNo <> 0 Then Exit Sub
+                            If cPrinterSetting.PrintPreviewForm.XlsReport1.ErrorNo <> 0 Then GoTo ExcelSaveRestore
                         End If
 
                         ReDim Preserve tmpFileNameArray(tmpIndex)
@@ -394,6 +399,8 @@ Partial Public Class frmAlbum
                             cPublicVar.m_GroupTabOutPut(tmpLoop) = False
                         Next
 
+                        tmpStartNum = 1
+                        tmpEndNum = cPrintPreviewEx.GetGroupPageNum(tmpLoop2, cPrinterSetting.vbReportOutPut.MM_ExcelSave)
                         cPublicVar.m_GroupTabOutPut(tmpLoop2) = True
 
                         Call cAlbum1.GetGroupPaperSize(tmpP4, tmpAddedCount)
@@ -403,12 +410,12 @@ Partial Public Class frmAlbum
 
                         If cPublicVar.m_ExcelVersion = cPublicVar.EnumExcelVersion.mm_Excel2007 Then
 
-                            tmpFileName = GetExcelFileName(tmpLoop2) & ".xlsx"
+                            tmpFileName = tmpGroupFileName(tmpLoop2) & ".xlsx"
                             tmpSavePathName = tmpPathName & tmpFileName
                             cPrintFolderEx.Print_Preview_ExcelSaveFor袋とじPerOneSheet(cPrinterSetting.vbReportOutPut.MM_ExcelSave, tmpSavePathName, tmpStartNum, tmpEndNum, 0)
                         Else
 
-                            tmpFileName = GetExcelFileName(tmpLoop2) & ".xls"
+                            tmpFileName = tmpGroupFileName(tmpLoop2) & ".xls"
                             tmpSavePathName = tmpPathName & tmpFileName
                             cPrintFolderExExcel97.Print_Preview_ExcelSaveFor袋とじPerOneSheetExcel97(cPrinterSetting.vbReportOutPut.MM_ExcelSave, tmpSavePathName, tmpStartNum, tmpEndNum, 0)
 
@@ -419,9 +426,9 @@ Partial Public Class frmAlbum
                         cAlbum1.AlbumToolStripEnabled(True)
 
                         If cPublicVar.m_ExcelVersion = cPublicVar.EnumExcelVersion.mm_Excel2007 Then
-                            If cPrinterSetting.PrintPreviewForm.XlsxReport1.ErrorNo <> 0 Then Exit Sub
+                            If cPrinterSetting.PrintPreviewForm.XlsxReport1.ErrorNo <> 0 Then GoTo ExcelSaveRestore
                         Else
-                            If cPrinterSetting.PrintPreviewForm.XlsReport1.ErrorNo <> 0 Then Exit Sub
+                            If cPrinterSetting.PrintPreviewForm.XlsReport1.ErrorNo <> 0 Then GoTo ExcelSaveRestore
                         End If
 
                         ReDim Preserve tmpFileNameArray(tmpIndex)
@@ -500,6 +507,7 @@ Partial Public Class frmAlbum
 
         ' This must run after every writer, because the writers read the page start numbers as
         ' they were while exporting.
+ExcelSaveRestore:
         Call ResetPageStartNum(tmpPageStartNum)
 
         ' The progress dialog was switched off for the export and is switched back on here for
