@@ -407,13 +407,13 @@ Partial Public Class frmExcelSave
 
         ' From is set first; UpDownPageFrom_ValueChanged may raise To, and To is then overwritten
         ' with PageTo, which is not below PageStart. A value outside the allowed range throws, and
-        ' the catch puts both boxes at 1.
+        ' the catch puts both boxes at their minimum.
         Try
             UpDownPageFrom.Value = PageStart
             UpDownPageTo.Value = PageTo
         Catch
-            UpDownPageFrom.Value = 1
-            UpDownPageTo.Value = 1
+            UpDownPageFrom.Value = UpDownPageFrom.Minimum
+            UpDownPageTo.Value = UpDownPageTo.Minimum
 
         End Try
 
@@ -574,8 +574,8 @@ Partial Public Class frmExcelSave
             Case "0"c To "9"c
                 ' BackSpace と 0 から 9 までの数以外の文字を破棄する
             Case "`"c To "i"c
-                ' テンキーの 0 から 9 までの文字は、Keys列挙体で定義されている
-                '  Chr関数で変換する
+                ' テンキーの 0 から 9 も e.KeyChar では "0" から "9" なので、この文字は破棄する
+                e.Handled = True
             Case Else
                 e.Handled = True
         End Select
@@ -592,8 +592,8 @@ Partial Public Class frmExcelSave
             Case "0"c To "9"c
                 ' BackSpace と 0 から 9 までの数以外の文字を破棄する
             Case "`"c To "i"c
-                ' テンキーの 0 から 9 までの文字は、Keys列挙体で定義されている
-                '  Chr関数で変換する
+                ' テンキーの 0 から 9 も e.KeyChar では "0" から "9" なので、この文字は破棄する
+                e.Handled = True
             Case Else
                 e.Handled = True
         End Select
@@ -660,8 +660,8 @@ Partial Public Class frmExcelSave
             Case "0"c To "9"c
                 ' BackSpace と 0 から 9 までの数以外の文字を破棄する
             Case "`"c To "i"c
-                ' テンキーの 0 から 9 までの文字は、Keys列挙体で定義されている
-                '  Chr関数で変換する
+                ' テンキーの 0 から 9 も e.KeyChar では "0" から "9" なので、この文字は破棄する
+                e.Handled = True
             Case Else
                 e.Handled = True
         End Select
@@ -740,6 +740,7 @@ Partial Public Class frmExcelSave
 
 
         End If
+        Pen1.Dispose()
 
     End Sub
 
@@ -799,6 +800,8 @@ Partial Public Class frmExcelSave
         Xline = CheckMargin.Left - 5
         YEnd = CheckMargin.Top + (CheckMargin.Height / 2)
         e.Graphics.DrawLine(Pen1, xEnd, yline, Xline, YEnd)
+        Pen1.Dispose()
+        Font1.Dispose()
 
 
     End Sub
