@@ -275,6 +275,7 @@ Public Class frmGroupTarget
         Dim bound As Rectangle = e.Bounds
         bound.Offset(20, -1)
         e.Graphics.DrawString(e.Header.Text, FontNew, Brushes.Black, bound, G)
+        G.Dispose()
     End Sub
 
     Private Sub ListView1_ItemCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles ListView1.ItemCheck
