@@ -36,8 +36,8 @@ Public Class frmPDFnotice
             ' Centred horizontally, with 40% of the spare height above the dialog. For example, a
             ' parent 600 high and a dialog 144 high give a top offset of (600-144)*0.4 = 182.
             Me.Location = New System.Drawing.Point( _
-               ((cPrinterSetting.PrintPreviewForm.Width - Me.Width) / 2), _
-               ((cPrinterSetting.PrintPreviewForm.Height - Me.Height) * 0.4))
+               ((cPrinterSetting.PrintPreviewForm.Left + ((cPrinterSetting.PrintPreviewForm.Width - Me.Width) / 2))), _
+               ((cPrinterSetting.PrintPreviewForm.Top + ((cPrinterSetting.PrintPreviewForm.Height - Me.Height) * 0.4))))
         Else
             Me.Location = New System.Drawing.Point( _
                ((frmAlbum.Left + ((frmAlbum.Width - Me.Width) / 2))), _
