@@ -59,6 +59,7 @@ Public Class frmPreview
         'コンボの初期値
         ComboPrinter.Text = PrinterDeviceName
         cbxZoom.SelectedIndex = 0
+        XlsxReport1.Option.ViewZoom = XLSX_ZOOMMODE.XLSX_ZOOMMODE_BEST
         FlagCombo = False
 
         ' Opacity runs from 0 to 1, and larger values are clamped to 1, so this makes the form
@@ -382,10 +383,11 @@ Public Class frmPreview
                         e.Handled = True
                     End If
                 End If
-            ' Digits and the characters from "`" to "i" are allowed through; every other key is
-            ' dropped.
+            ' Digits are allowed through; every other key, including the characters from "`" to
+            ' "i", is dropped.
             Case "0"c To "9"c
             Case "`"c To "i"c
+                e.Handled = True
             Case Else
                 e.Handled = True
         End Select
@@ -558,8 +560,14 @@ Public Class frmPreview
         End If
         System.Windows.Forms.Application.DoEvents()
         With XlsxReport1
+            flagResult = .Option.SetPrinter(False, newPrinterName)
+            If flagResult = False Then
+                FlagCombo = True
+                ComboPrinter.Text = PrinterDeviceName
+                FlagCombo = False
+                Exit Sub
+            End If
             PrinterDeviceName = newPrinterName
-            flagResult = .Option.SetPrinter(False, PrinterDeviceName)
             lngAdobePrintQuality = GetDefaultPrintQuality(Me.Handle.ToInt32, PrinterDeviceName)
             lngRetQuality = GetPrintQuality(Me.Handle.ToInt32, PrinterDeviceName, cPrintSet)
             ' With a positive default quality and a printer that is not a paper printer, the
@@ -703,9 +711,10 @@ Public Class frmPreview
                 e.Handled = True
             Case ControlChars.Back, "0"c To "9"c
             Case "`"c To "i"c
-                ' For these characters the selection length is cleared before the character is
-                ' entered.
+                ' For these characters the selection length is cleared and the character is
+                ' dropped.
                 CType(sender, ToolStripTextBox).SelectionLength = 0
+                e.Handled = True
             Case Else
                 e.Handled = True
         End Select
