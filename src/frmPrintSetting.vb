@@ -996,6 +996,7 @@ Friend Class frmPrintSetting
         frmPrinterSetUP.ShowDialog(Me)	
 	
         If m_ReturnDialog = DialogResult.Cancel Then Exit Sub
+        m_ReturnDialog = DialogResult.Cancel
         Application.DoEvents()
 
         Label3.Text = emPrinterDeviceName
@@ -1047,7 +1048,7 @@ Friend Class frmPrintSetting
 			ImageColor.Location = tmpPosition
 			ImageColor.Visible = True
 			ImageMonocrome.Visible = False
-			emPrintSet.emColorMode = -1 'color
+			emPrintSet.emColorMode = XLSX_COLORMODE.XLSX_COLORMODE_COLOR 'color
 			
 			FlagImageColor = True
 		ElseIf ComboColorMode.Text = "モノクロ" Then 
@@ -1055,7 +1056,7 @@ Friend Class frmPrintSetting
 			ImageMonocrome.Location = tmpPosition
 			ImageMonocrome.Visible = True
 			ImageColor.Visible = False
-			emPrintSet.emColorMode = 0 'mono
+			emPrintSet.emColorMode = XLSX_COLORMODE.XLSX_COLORMODE_MONO 'mono
 			
 			FlagImageColor = False
 		End If
@@ -1570,10 +1571,10 @@ Friend Class frmPrintSetting
                     intPageTo = intPageNum
                 End If
 
-                If intPageFrom > m_TotalpageNum Then
+                If intPageFrom > m_TotalpageNum + (m_PageStartNum - 1) Then
                     intPageFrom = m_TotalpageNum + (m_PageStartNum - 1)
                 End If
-                If intPageTo > m_TotalpageNum Then
+                If intPageTo > m_TotalpageNum + (m_PageStartNum - 1) Then
                     intPageTo = m_TotalpageNum + (m_PageStartNum - 1)
                 End If
                 ' After clamping, From is never above To.
@@ -1726,7 +1727,9 @@ Friend Class frmPrintSetting
         ' The separator sits halfway between the bottom of LabelPaper and the top of
         ' CheckTCAlternated, one pixel up. With the designer positions: 108 + 16 = 124, the gap is
         ' 13, 124 + 6.5 = 130.5 rounds to 130, and minus 1 gives 129.
-        e.Graphics.DrawLine(New Pen(Color.Gray), CheckTCAlternated.Left, CInt(LabelPaper.Top + LabelPaper.Height + (CheckTCAlternated.Top - (LabelPaper.Top + LabelPaper.Height)) / 2) - 1, Frame2.Left + Frame2.Width, CInt(LabelPaper.Top + LabelPaper.Height + (CheckTCAlternated.Top - (LabelPaper.Top + LabelPaper.Height)) / 2) - 1)
+        Using grayPen As New Pen(Color.Gray)
+            e.Graphics.DrawLine(grayPen, CheckTCAlternated.Left, CInt(LabelPaper.Top + LabelPaper.Height + (CheckTCAlternated.Top - (LabelPaper.Top + LabelPaper.Height)) / 2) - 1, Frame2.Left + Frame2.Width, CInt(LabelPaper.Top + LabelPaper.Height + (CheckTCAlternated.Top - (LabelPaper.Top + LabelPaper.Height)) / 2) - 1)
+        End Using
 
     End Sub
 
