@@ -8,7 +8,7 @@ Friend Class frmProgressBar
     ''' </summary>
     Dim FlagfrmProgressBarOnceLoad As Boolean = False
 
-    Private MyHeight As Integer
+    Private MyHeight, MyWidth As Integer
     Private Label1Point, lblUnitPoint, btnAbortPoint, lblPercentPoint As System.Drawing.Point
     Private ProgressBar1Point, ProgressBar2Point As System.Drawing.Point
     Private lblFullStagePoint As System.Drawing.Point
@@ -19,6 +19,7 @@ Friend Class frmProgressBar
         '2017.5.26追加
         With Me
             MyHeight = .Height
+            MyWidth = .Width
         End With
         Label1Point = Label1.Location
         lblUnitPoint = lblUnit.Location
@@ -37,6 +38,7 @@ Friend Class frmProgressBar
         '2017.5.26追加
         With Me
             .Height = MyHeight
+            .Width = MyWidth
         End With
         Label1.Location = Label1Point
         lblUnit.Location = lblUnitPoint
