@@ -770,7 +770,7 @@ Module mArrowObject
     ''' instead of dividing by a zero cosine.
     ''' </summary>
     Private Function Seth(ByVal h As Single, ByVal Theta As Single) As Single
-        If Theta <> System.Math.PI / 2 Then
+        If Theta <> CSng(System.Math.PI / 2) Then
             Seth = System.Math.Abs(h / System.Math.Cos(Theta))
         Else
             Seth = h
@@ -977,6 +977,7 @@ Module mArrowObject
         If tmpArrowLine Is Nothing Then Exit Function
         Dim tmpMeasure As cMeasure
         tmpMeasure = colMeasure(Index)(tmpArrowLine.MeasureObjNum.ToString)
+        If tmpMeasure Is Nothing Then Exit Function
         Dim RowLength As Single = 0
         Dim emExtendLength As Single
         emExtendLength = tmpMeasure.ExtendLength * cPublicVar.CMillToPixelY * tmpPageScale
