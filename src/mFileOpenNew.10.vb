@@ -16,6 +16,7 @@ Partial Module mFileOpenNew
 			Return strRtf
 			
 		Else
+			ctmpRichTextBox.Dispose()
 			Return strText
 			
 		End If
