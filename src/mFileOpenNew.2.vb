@@ -262,7 +262,7 @@ Partial Module mFileOpenNew
                         m_FlagReadAlbumDataBusy = False
                         Return (0)
                     End If
-                    m_FlagReadAlbumDataBusy = False
+                    m_FlagAlbumSaveOrOpenBusy = False
                     '=================================================================================
                 ElseIf IsVersionNameOver(intAlbumVersion, "ProVer2.04.02", "ProVer2.08.22") = True Then
                     '============== タスクファイル解析部<<作成中>>(ProVer.2.4.2) =====================
