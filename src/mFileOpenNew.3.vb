@@ -237,13 +237,13 @@ Partial Module mFileOpenNew
 
             Dim CoverTitleCandidateNum As Integer = Val(strXData(LineCount))
             LineCount += 1
-            ' The array is resized only for a positive count; the loop below then reads UBound + 1
-            ' entries.
+            ' The array is resized only for a positive count; the loop below then reads exactly
+            ' the stored count of entries.
             If CoverTitleCandidateNum > 0 Then
                 ReDim CoverTitleCandidates(CoverTitleCandidateNum - 1)
             End If
 
-            For i = 0 To UBound(CoverTitleCandidates)
+            For i = 0 To CoverTitleCandidateNum - 1
                 CoverTitleCandidates(i) = GetstrText(LineCount)
             Next
 
@@ -254,7 +254,7 @@ Partial Module mFileOpenNew
                 ReDim CoverItemCandidates(CoverTitleCandidateNum - 1)
             End If
 
-            For i = 0 To UBound(CoverItemCandidates)
+            For i = 0 To CoverTitleCandidateNum - 1
                 CoverItemCandidates(i) = GetstrText(LineCount)
             Next
 
