@@ -305,6 +305,7 @@ Partial Module mFileOpenNew
                             emFlagFound = True
                             emstrSubFolderPath = strSubFolderPath
 
+                            rc = FindClose(hDir)
                             Exit Sub
 
                         End If
@@ -314,6 +315,7 @@ Partial Module mFileOpenNew
                     If ((WFD.dwFileAttributes And FILE_ATTRIBUTE_HIDDEN) <> FILE_ATTRIBUTE_HIDDEN) AndAlso ((WFD.dwFileAttributes And FILE_ATTRIBUTE_SYSTEM) <> FILE_ATTRIBUTE_SYSTEM) AndAlso ((SubFolderName <> ".") And (SubFolderName <> "..")) Then
                         Directory(strFolderPath & SubFolderName & m_strPathSeparatorChar, PicFileName)
                         If emFlagFound Then
+                            rc = FindClose(hDir)
                             Exit Sub
                         End If
                     End If
@@ -362,6 +364,7 @@ Partial Module mFileOpenNew
             GetstrData = tmpString
         Catch
             GetstrData = String.Empty
+            k = strData.Length
         End Try
 
     End Function
@@ -721,6 +724,7 @@ Partial Module mFileOpenNew
             ' by more than 10. For example, an album of 50 accepts catalog counts from 40 to 60.
             If (SelectedAlbumPicNum > catalogTotalKosu + 10) Or _
             (SelectedAlbumPicNum < catalogTotalKosu - 10) Then
+                GraObj.Dispose()
                 Try
                     File.Delete(strFileName)
                 Catch
@@ -732,6 +736,7 @@ Partial Module mFileOpenNew
             ' A catalog built at a different thumbnail height is discarded. Delete errors are
             ' ignored so the rebuild still runs.
             If Height <> cAlbum1.ThumbNailHeight Then
+                GraObj.Dispose()
                 Try
                     File.Delete(strFileName)
                 Catch
@@ -746,6 +751,7 @@ Partial Module mFileOpenNew
                 ' deletion and then rebuilt.
                 If retInteger = 0 Then
                     'カタログファイル読み取りエラー
+                    GraObj.Dispose()
                     Call CatalogFileUnMap()
                     Try
                         File.Delete(strFileName)
@@ -758,6 +764,7 @@ Partial Module mFileOpenNew
                 End If
             Else
                 'カタログファイルが存在しなかった
+                GraObj.Dispose()
                 Call MakeAlbumThumbNailWhenOpenFile()
                 Exit Sub
 
