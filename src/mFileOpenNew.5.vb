@@ -126,6 +126,7 @@ Partial Module mFileOpenNew
             Else
                 ' With no pictures the old handles are already freed and nulled, and the array
                 ' keeps its old size.
+                g.Dispose()
                 Exit Sub
             End If
 
