@@ -24,7 +24,7 @@ Partial Module mFileOpenNew
             tmpStrXData = CType(mFileOpenNewestByBlock.m_strXDataArrayList.ToArray(GetType(String)), String())
         End If
         '----------2.03.18で変更
-        If VerName.ToLower >= "ProVer2.03.18".ToLower Then
+        If IsVersionNameOver(VerName, "ProVer2.03.18", String.Empty) = True Then
             v = 9
         Else
             v = 3
