@@ -460,6 +460,7 @@ Module mFileOpenNewest
                     Return 0
                 End Try
 
+                Dim tmpRichTextBox As RichTextBoxEx = Nothing
                 Try
                     i = 2
 
@@ -489,7 +490,7 @@ Module mFileOpenNewest
                     ReDim m_PicAlignV(iPage)
 
                     k = i + 8
-                    Dim tmpRichTextBox As New RichTextBoxEx
+                    tmpRichTextBox = New RichTextBoxEx
 
                     'RTF文字列を通常文字列として変数に読み込む
                     For i = 1 To iPage
@@ -676,6 +677,8 @@ Module mFileOpenNewest
                     k = k + 1
                     If CandidateNum > 0 Then
                         ReDim CoverTitleCandidates(CandidateNum - 1)
+                    Else
+                        ReDim CoverTitleCandidates(-1)
                     End If
                     For i = 0 To UBound(CoverTitleCandidates)
                         CoverTitleCandidates(i) = ChangeRichTextFormat(GetstrTextNew(k))
@@ -684,6 +687,8 @@ Module mFileOpenNewest
                     k = k + 1
                     If CandidateNum > 0 Then
                         ReDim CoverItemCandidates(CandidateNum - 1)
+                    Else
+                        ReDim CoverItemCandidates(-1)
                     End If
                     For i = 0 To UBound(CoverItemCandidates)
                         CoverItemCandidates(i) = ChangeRichTextFormat(GetstrTextNew(k))
@@ -949,6 +954,9 @@ Module mFileOpenNewest
                     m_FlagCommentKeisenDraw = m_FlagKeisenShow
 
                 Catch
+                    If tmpRichTextBox IsNot Nothing Then
+                        tmpRichTextBox.Dispose()
+                    End If
 
                     ' When m_Flag続行 is True, a group that fails to parse is reset without showing
                     ' a dialog.
