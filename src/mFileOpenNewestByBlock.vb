@@ -24,7 +24,7 @@ Module mFileOpenNewestByBlock
                fstr = GetAlbumData(k + i)
             End If
             i += 1
-         Loop Until GetAlbumData(k + i) = "###############"
+         Loop Until GetAlbumData(k + i) = "###############" OrElse k + i > cDrawPicture.GetUboundArrayList(m_strXDataArrayList)
          k += i + 1
          Return fstr
       Catch
@@ -989,7 +989,7 @@ Jump:
                ReadcRectObjectData(strKosu, ro, VerName, True)
                cAlbumObjectDraw.m_colLeftBracket(Index).Add(CStr((i - 1) * 1000 + k), ro)
             Catch
-               Call MakeAutoShapeErrorMessage(i, Index, "矩形")
+               Call MakeAutoShapeErrorMessage(i, Index, "左大括弧")
             End Try
             ro = Nothing
          Next
@@ -2062,7 +2062,7 @@ Jump:
             Throw New ArgumentOutOfRangeException("UB")
          End If
          ' UB candidates fill indexes 0 to UB - 1; for example UB 3 reads three texts.
-         If UB > 0 Then
+         If UB >= 0 Then
             ReDim CoverTitleCandidates(UB - 1)
          End If
          For tmp = 0 To UBound(CoverTitleCandidates)
@@ -2073,7 +2073,7 @@ Jump:
          If UB > m_strXDataArrayList.Count Then
             Throw New ArgumentOutOfRangeException("UB")
          End If
-         If UB > 0 Then
+         If UB >= 0 Then
             ReDim CoverItemCandidates(UB - 1)
          End If
          For tmp = 0 To UBound(CoverItemCandidates)
