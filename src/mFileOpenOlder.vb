@@ -315,11 +315,13 @@ Module mFileOpenOlder
             Dim n As Integer = CInt(Val(strXData(intRecordCnt)))
             intRecordCnt = intRecordCnt + 1
 
-            ' Only a positive count resizes the array. With 0 or less, the array keeps its current
-            ' size and the loop below still reads one text per existing slot. A count of 4 gives
+            ' A positive count sizes the array to that count. With 0 or less, the array is emptied
+            ' and the loop below reads no text. A count of 4 gives
             ' slots 0 to 3 and four texts read.
             If n > 0 Then
                 ReDim cPublicVar.CoverTitleCandidates(n - 1)
+            Else
+                ReDim cPublicVar.CoverTitleCandidates(-1)
             End If
 
             For intNameList = 0 To UBound(cPublicVar.CoverTitleCandidates)
@@ -332,6 +334,8 @@ Module mFileOpenOlder
 
             If n > 0 Then
                 ReDim cPublicVar.CoverItemCandidates(n - 1)
+            Else
+                ReDim cPublicVar.CoverItemCandidates(-1)
             End If
 
             For intNameList = 0 To UBound(cPublicVar.CoverItemCandidates)
