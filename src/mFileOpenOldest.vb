@@ -106,7 +106,6 @@ Module mFileOpenOldest
                     NN = NN + 1
                     ReDim Preserve strXData(NN)
                 End If
-                strTemp = Replace(strTemp, """""", """")
                 strXData(intDat) = strTemp
                 intDat = intDat + 1
             End If
