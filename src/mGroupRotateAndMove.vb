@@ -138,8 +138,8 @@ Module mGroupRotateAndMove
         tmpL = 100000
         tmpT = 100000
 
-        tmpR = -1
-        tmpB = -1
+        tmpR = Single.MinValue
+        tmpB = Single.MinValue
         GetObjectCenter(mObj, tmpX1, tmpY1, mObjectCommon.EnumObjectSelect.mm_Group)
 
         ' The pivot is the group centre moved by half the handle delta. For example, centre
@@ -312,6 +312,10 @@ Module mGroupRotateAndMove
 ' A member whose id is not in its collection adds nothing to the new bounds.
 NextI2:
         Next
+        If tmpR = Single.MinValue Then
+            tmpR = -1
+            tmpB = -1
+        End If
         ' The group box is replaced by the merged extent of all members found.
         With mObj
             .PX1 = tmpL
