@@ -170,15 +170,20 @@ Module mLeadObject
         If objClass.RectFontBold Then emFontWeight = DRGDefine.FW_BOLD
 
         '1文字の大きさを求める
-        Dim graphics As System.Drawing.Graphics = frmAlbum.CreateGraphics
-        ' The size is measured on the form's device. The HDC must be released before the Graphics
-        ' object is used again.
-        Dim hDC As Integer = CType(graphics.GetHdc(), Integer)
-        Dim fSize As Single = objClass.RectFontSize * tmpPageScale
-        '２以下に行かないよう制限する 2007.03
-        If fSize < 2 Then fSize = 2
-        Dim M2 As System.Drawing.Size = mLeadDraw.GetCharacterSize(hDC, CInt(fSize), mFontName.GetFontNameArray(objClass.RectFontName), objClass.RectFontBold)
-        graphics.ReleaseHdc(CType(hDC, IntPtr))
+        Dim M2 As System.Drawing.Size
+        Using graphics As System.Drawing.Graphics = frmAlbum.CreateGraphics
+            ' The size is measured on the form's device. The HDC must be released before the Graphics
+            ' object is used again.
+            Dim hDC As Integer = CType(graphics.GetHdc(), Integer)
+            Try
+                Dim fSize As Single = objClass.RectFontSize * tmpPageScale
+                '２以下に行かないよう制限する 2007.03
+                If fSize < 2 Then fSize = 2
+                M2 = mLeadDraw.GetCharacterSize(hDC, CInt(fSize), mFontName.GetFontNameArray(objClass.RectFontName), objClass.RectFontBold)
+            Finally
+                graphics.ReleaseHdc(CType(hDC, IntPtr))
+            End Try
+        End Using
 
         Dim tmpTextPointF As System.Drawing.RectangleF
         ' W1, W2 and T are scaled by the page and then converted from millimetres to pixels.
