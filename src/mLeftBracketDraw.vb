@@ -104,9 +104,8 @@ Module mLeftBracketDraw
                     cAPIFunctions.MoveToEx(pHDC, CInt(pX2), CInt(pY1), returnPoint)
                     cAPIFunctions.LineTo(pHDC, CInt(pX2), CInt(pY2))
                     cAPIFunctions.SetRect(myRECT, CInt(pX1), CInt(pY1), CInt(pX2), CInt(pY2))
-                    ' Without a caption, the fill seed is the centre of the bracket rectangle.
-                    x1FillPos = (pX1 + pX2) / 2
-                    y1FillPos = (pY1 + pY2) / 2
+                    ' Without a caption, the fill seed is the centre of the visible part of the bracket rectangle.
+                    Call mObjectCommon.GetExtFloodFillPoint(PicRect, myRECT, 0, mObjectCommon.EnumObjectSelect.mm_LeftBracket, x1FillPos, y1FillPos)
                 End If
 
                 '背景色のペンを解放
