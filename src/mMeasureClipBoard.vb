@@ -117,6 +117,7 @@ Module mMeasureClipBoard
                 cp.DashStyle = Drawing2D.DashStyle.DashDot
         End Select
         g.DrawLine(cp, Xa, Ya, Xe, Ye)
+        cp.Dispose()
 
         If cObject.FlagMeasured Then
             ArrowMetaDrawMeasure(Index, g, Xa, Ya, Xe, Ye, ArrowObjNum, cObject.MeasureObjNum)
@@ -165,6 +166,7 @@ Module mMeasureClipBoard
                 cp.DashStyle = Drawing2D.DashStyle.DashDot
         End Select
         g.DrawLine(cp, Xa, Ya, Xe, Ye)
+        cp.Dispose()
     End Sub
 
     ''' <summary>
@@ -242,6 +244,8 @@ Module mMeasureClipBoard
             g.FillEllipse(Cb, classrectF)
 
         End If
+        Cp.Dispose()
+        Cb.Dispose()
 
     End Sub
 
@@ -301,6 +305,8 @@ Module mMeasureClipBoard
             classrectF = New RectangleF(X1 - D, Y1 - D, 2 * D, 2 * D)
             g.FillEllipse(Cb, classrectF)
         End If
+        cp.Dispose()
+        Cb.Dispose()
 
     End Sub
 
@@ -623,6 +629,7 @@ Module mMeasureClipBoard
 
             sb = New SolidBrush(cAlbum2.ToColor(backColor))
             g.FillPolygon(sb, pp)
+            sb.Dispose()
         End If
 
         Dim fs As FontStyle = System.Drawing.FontStyle.Regular
@@ -852,8 +859,12 @@ Module mMeasureClipBoard
 
         If emPenStyle <> cPenStyle.mm_PS_NULL Then
             ' The outline uses a solid pen whatever the dash style; only mm_PS_NULL suppresses it.
-            g.DrawPolygon(New Pen(emLineColor, emLineWeight), p)
+            Using op As New Pen(emLineColor, emLineWeight)
+                g.DrawPolygon(op, p)
+            End Using
         End If
+        sb1.Dispose()
+        sb2.Dispose()
 
 
     End Sub
