@@ -134,7 +134,7 @@ Module mPoleDraw
 
         ' ExcludedLen is the length of the first band. It is chosen so band boundaries fall on
         ' whole intervals counted from a point ExcludedDistance before the first end. Example:
-        ' interval 20 px and excluded 50 px give Int(3.0) · 20 - 50 = 10 px. Excluded 0 gives a
+        ' interval 20 px and excluded 50 px give Ceiling(2.5) · 20 - 50 = 10 px. Excluded 0 gives a
         ' full 20 px first band.
         Dim ExcludedLen As Single   '除外距離（再計算）
         Dim StartPole As Single     '始まりのポール一本の位置
@@ -152,7 +152,7 @@ Module mPoleDraw
 
         Else
             '間隔より長い場合
-            ExcludedLen = VB.Int(ExcludedDistance / PoleInterval + 0.5) * PoleInterval - ExcludedDistance
+            ExcludedLen = -VB.Int(-ExcludedDistance / PoleInterval) * PoleInterval - ExcludedDistance
         End If
 
         'ポールの本数
@@ -282,9 +282,12 @@ Module mPoleDraw
         ' The outline goes round the whole pole in the line colour and weight. The bands
         ' themselves get no border.
         If PenStyle <> mObjectCommon.cPenStyle.mm_PS_NULL Then
-            Dim p As New Pen(PcolorOut, PWidthOut)
-            g.DrawPolygon(p, zCurveArea)
+            Using p As New Pen(PcolorOut, PWidthOut)
+                g.DrawPolygon(p, zCurveArea)
+            End Using
         End If
+        If Not BrushFore Is Nothing Then BrushFore.Dispose()
+        If Not BrushBack Is Nothing Then BrushBack.Dispose()
         g.SmoothingMode = SmoothingMode
 
     End Sub
