@@ -4,7 +4,7 @@ Module mPolygonBezierGDIPLUS
 
     Public Sub GDIPlusDrawBezier(g As Graphics, cObject As cPolygon, MyPen As Pen, mPoint() As mPolygonObject.Vector2f, Xorg As Single, Yorg As Single, tmpPageScale As Single)
         Dim ForeColor As Integer
-        Dim SolidBrush1 As SolidBrush
+        Dim SolidBrush1 As SolidBrush = Nothing
         Dim myPath As GraphicsPath
         Dim i As Integer
 
@@ -44,6 +44,8 @@ Module mPolygonBezierGDIPLUS
                 DrawBezier(g, MyPen, mPoint, Xorg, Yorg, tmpPageScale, cObject.FlagClosedCurve)
             End If
         Catch ex As Exception
+        Finally
+            If SolidBrush1 IsNot Nothing Then SolidBrush1.Dispose()
         End Try
     End Sub
 
@@ -122,7 +124,7 @@ Module mPolygonBezierGDIPLUS
             If .NumPoint >= 3 Then
                 tmpPoint2f = GetArrowHeadOnBezierCurve(.Point(0), .Point(1), .Point(2), Xorg, Yorg, tmpPageScale, True)
             Else
-                tmpPoint2f = .Point(1)
+                tmpPoint2f = Transform(.Point(1), Xorg, Yorg, tmpPageScale)
             End If
 
             X2 = tmpPoint2f.x
@@ -148,7 +150,7 @@ Module mPolygonBezierGDIPLUS
             If .NumPoint >= 3 Then
                 tmpPoint2f = GetArrowHeadOnBezierCurve(.Point(.NumPoint - 3), .Point(.NumPoint - 2), .Point(.NumPoint - 1), Xorg, Yorg, tmpPageScale, False)
             Else
-                tmpPoint2f = .Point(.NumPoint - 2)
+                tmpPoint2f = Transform(.Point(.NumPoint - 2), Xorg, Yorg, tmpPageScale)
             End If
             X1 = tmpPoint2f.x
             Y1 = tmpPoint2f.y
@@ -247,9 +249,10 @@ Module mPolygonBezierGDIPLUS
                 g.FillEllipse(MyBrush, New RectangleF(X2 - Radius, Y2 - Radius, 2 * Radius, 2 * Radius))
             End If
 
+        Catch ex As Exception
+        Finally
             MyPen.Dispose()
             MyBrush.Dispose()
-        Catch ex As Exception
         End Try
     End Sub
 
@@ -276,7 +279,7 @@ Module mPolygonBezierGDIPLUS
                 Call GetBeginArrowHead(tmpArrowHead, X1, Y1, X2, Y2, emLineWeight, X3, Y3, tmpPageScale, False)
                 Call GetBeginArrowHead(tmpArrowHead, X1, Y1, X2, Y2, emLineWeight, X4, Y4, tmpPageScale, True)
                 X3 = X1 + X3 : Y3 = Y1 + Y3 : X4 = X1 + X4 : Y4 = Y1 + Y4
-                If IsTriangleAreaValid(X3, Y3, X4, Y4, X2, Y2) = False Then Exit Sub
+                If IsTriangleAreaValid(X3, Y3, X4, Y4, X1, Y1) = False Then Exit Sub
                 tmpPoint(0).X = X3 : tmpPoint(0).Y = Y3
                 tmpPoint(1).X = X4 : tmpPoint(1).Y = Y4
                 tmpPoint(2).X = X1 : tmpPoint(2).Y = Y1
@@ -287,9 +290,10 @@ Module mPolygonBezierGDIPLUS
                 g.FillEllipse(MyBrush, New RectangleF(X1 - Radius, Y1 - Radius, 2 * Radius, 2 * Radius))
             End If
 
+        Catch ex As Exception
+        Finally
             MyPen.Dispose()
             MyBrush.Dispose()
-        Catch ex As Exception
         End Try
     End Sub
 
