@@ -54,6 +54,7 @@ Module mPolygonDraw
                     gPen.DashStyle = DashStyle.DashDot
             End Select
             g.DrawLines(gPen, mPoints)
+            gPen.Dispose()
 
         End With
 
@@ -189,6 +190,7 @@ Module mPolygonDraw
                             '現在設定されているFilresモードシステムでAlternate にする
                             g.FillPolygon(mBrush, mPoints, Drawing2D.FillMode.Alternate)
                             mBrush.Dispose()
+                            gPen.Dispose()
                         End If
                         '-------------------------
 
