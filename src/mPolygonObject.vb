@@ -490,9 +490,12 @@ Module mPolygonObject
             Exit Function
         End If
 
-        ' Every edge pair is tested, and Mod joins the last point back to the first.
+        ' Every edge pair is tested, and Mod joins the last point back to the first except on
+        ' open lines.
         For p1 = 0 To poly1.NumPoint - 1
+            If p1 = poly1.NumPoint - 1 AndAlso IsOpenLine(poly1) Then Exit For
             For p2 = 0 To poly2.NumPoint - 1
+                If p2 = poly2.NumPoint - 1 AndAlso IsOpenLine(poly2) Then Exit For
                 If CrossLineSegment(poly1.Point(p1), _
                     poly1.Point((p1 + 1) Mod poly1.NumPoint), _
                     poly2.Point(p2), _
@@ -558,6 +561,7 @@ Module mPolygonObject
         '四角の辺とポリゴン内の交点を判定
         For i = 0 To 3
             For j = 0 To poly2.NumPoint - 1
+                If j = poly2.NumPoint - 1 AndAlso IsOpenLine(poly2) Then Exit For
                 If CrossLineSegment(ptRect(i), _
                     ptRect(((i + 1) Mod 4)), _
                     poly2.Point(j), _
@@ -610,20 +614,20 @@ Module mPolygonObject
         bc = mObjectDraw.retColor(poly.BackColorIndex)
 
         If poly.Rect_tl.x <> poly.Rect_brX Then
-            If ppt.x < poly.Rect_tl.x Then
+            If ppt.x < poly.Rect_tl.x - 5 Then
                 Return False
             End If
-            If ppt.x > poly.Rect_br.x Then
+            If ppt.x > poly.Rect_br.x + 5 Then
                 Return False
             End If
         End If
         ' When the box has zero height the y rejection is skipped, so a horizontal line can still
         ' be hit within its band.
         If poly.Rect_tl.y <> poly.Rect_br.y Then
-            If ppt.y < poly.Rect_tl.y Then
+            If ppt.y < poly.Rect_tl.y - 5 Then
                 Return False
             End If
-            If ppt.y > poly.Rect_br.y Then
+            If ppt.y > poly.Rect_br.y + 5 Then
                 Return False
             End If
         End If
@@ -770,11 +774,11 @@ Module mPolygonObject
                             Dim dt2 As Single, dx As Single, dy As Single
                             ' Each stored segment is sampled as in DrawCurve. x and y hold only
                             ' the current anchor and the next sample.
-                            For p1 = 0 To .NumPoint - 2
+                            For p1 = 0 To UB
                                 Dim x() As Single, y() As Single
-                                ReDim x(.NumPoint - 1)
-                                ReDim y(.NumPoint - 1)
-                                If p1 + 1 <= m - 1 Then
+                                ReDim x(.NumPoint)
+                                ReDim y(.NumPoint)
+                                If p1 + 1 <= .NumPoint - 1 Then
                                     x(p1) = tmpPoint(p1).x
                                     y(p1) = tmpPoint(p1).y
                                     y(p1 + 1) = tmpPoint(p1 + 1).y
@@ -916,6 +920,11 @@ Module mPolygonObject
             Return False
         End If
         Return True
+    End Function
+
+    Private Function IsOpenLine(ByVal poly As cPolygon) As Boolean
+        ' Polylines have no edge from the last point back to the first unless they are closed.
+        Return poly.FreeFormType = EnumFreeFormType.mm_PolyLine AndAlso Not poly.FlagClosedCurve
     End Function
 
 End Module
