@@ -229,6 +229,9 @@ Module mYokoTextBoxDraw
                         lpRect.intLeft, lpRect.intTop, _
                         nWidth, nHeight, _
                         BackColor)
+
+                    cAPIFunctions.SelectObject(pHDC, oldPen)
+                    cAPIFunctions.DeleteObject(hPen)
                 End If
 
             Else    'ふきだしのテキスト
@@ -739,6 +742,9 @@ JumpText:
             End If
         End If
 
+        If gFont IsNot Nothing Then gFont.Dispose()
+        g.Dispose()
+
     End Sub
 
     ''' <summary>
@@ -873,7 +879,10 @@ JumpText:
             ' The line height comes from one character measured with GDI, times the line count.
             ' Example: 18 pixels × 3 lines = 54. In a 100 pixel client area, centering puts the
             ' top at 23, and bottom alignment puts it at 46 minus the edge.
-            gSize = System.Windows.Forms.TextRenderer.MeasureText(g, "花", New System.Drawing.Font(myText.Font.Name, myText.Font.Size, myText.Font.Style))
+            gFont = New System.Drawing.Font(myText.Font.Name, myText.Font.Size, myText.Font.Style)
+            gSize = System.Windows.Forms.TextRenderer.MeasureText(g, "花", gFont)
+            gFont.Dispose()
+            g.Dispose()
 
             myHeight = gSize.Height '
             myHeight = myHeight * clLine
@@ -970,7 +979,10 @@ JumpText:
             'フォント選択
             g = myText.CreateGraphics()
 
-            gSize = System.Windows.Forms.TextRenderer.MeasureText(g, "A", New System.Drawing.Font(myText.Font.Name, myText.Font.Size, myText.Font.Style))
+            gFont = New System.Drawing.Font(myText.Font.Name, myText.Font.Size, myText.Font.Style)
+            gSize = System.Windows.Forms.TextRenderer.MeasureText(g, "A", gFont)
+            gFont.Dispose()
+            g.Dispose()
 
             myHeight = gSize.Height '
             myHeight = myHeight * clLine
