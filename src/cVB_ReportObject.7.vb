@@ -194,7 +194,8 @@ Partial Module cVB_ReportObject
                         ' the point already in page units.
                         ArrowHeadVector = VBReportGetArrowHeadOnBezierCurve(.Point(0), .Point(1), .Point(2), Xorg, Yorg, True)
                     ElseIf .NumPoint >= 2 Then
-                        ArrowHeadVector = .Point(1)
+                        ArrowHeadVector.x = Xorg + .PX(1) * CPixelToMillX
+                        ArrowHeadVector.y = Yorg + .PY(1) * CPixelToMillY
                     Else
                         ArrowHeadVector = .Point(0)
                     End If
@@ -234,7 +235,8 @@ Partial Module cVB_ReportObject
                     If .NumPoint >= 3 Then
                         ArrowHeadVector = VBReportGetArrowHeadOnBezierCurve(.Point(.NumPoint - 3), .Point(.NumPoint - 2), .Point(.NumPoint - 1), Xorg, Yorg, False)
                     ElseIf .NumPoint >= 2 Then
-                        ArrowHeadVector = .Point(.NumPoint - 2)
+                        ArrowHeadVector.x = Xorg + .PX(.NumPoint - 2) * CPixelToMillX
+                        ArrowHeadVector.y = Yorg + .PY(.NumPoint - 2) * CPixelToMillY
                     Else
                         ArrowHeadVector = .Point(.NumPoint - 1)
                     End If
