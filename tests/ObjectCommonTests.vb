@@ -83,4 +83,39 @@ Public Class ObjectCommonTests
         Assert.True(mArrowDrawMeasure.GetMeasureBT(-1) < 0)
     End Sub
 
+    ' A pole whose excluded distance is not a whole number of intervals starts with a part band
+    ' inside the pole, never past its end (20 px bands, 25 px excluded: first band 15 px).
+    <Fact>
+    Public Sub Pole_FirstBandStaysInsideThePole()
+        cPublicVar.CMillToPixelX = 96 / 25.4F
+        Dim pole As New cPole With {.PX1 = 50, .PY1 = 50, .PX2 = 250, .PY2 = 50, .Distance = 10, .PoleInterval = 1, .ExcludedDistance = 1.25F,
+            .PoleWidth = 5, .PoleForeColorIndex = 16, .PoleBackColorIndex = -1, .StartColorIndex = 0, .PenStyle = mObjectCommon.cPenStyle.mm_PS_NULL, .FlagEndRightAngle = True}
+        Using bmp As New Bitmap(300, 100), g = Graphics.FromImage(bmp)
+            g.Clear(Color.White)
+            mPoleDraw.DrawPole(g, 1, pole)
+            Assert.Equal(Color.White.ToArgb(), bmp.GetPixel(47, 50).ToArgb())
+            Assert.Equal(Color.Red.ToArgb(), bmp.GetPixel(57, 50).ToArgb())
+        End Using
+    End Sub
+
+    ' A two-point curve with an arrow is drawn along its own two points only, at the page origin.
+    <Fact>
+    Public Sub TwoPointCurveWithArrow_StaysOnItsLine()
+        Dim poly As New cPolygon With {.FreeFormType = mPolygonObject.EnumFreeFormType.mm_PolyLine, .PolyLineType = mPolygonObject.EnumPolyLineType.mm_LineTypeCurve,
+            .BackColorIndex = -1, .LineColorIndex = 0, .LineWeightIndex = 3, .PenStyle = mObjectCommon.cPenStyle.mm_PS_SOLID,
+            .BeginArrowHeadStyle = mArrowObject.EnumArrowHeadStyle.mm_None, .EndArrowHeadStyle = mArrowObject.EnumArrowHeadStyle.mm_Triangle}
+        poly(0) = New mPolygonObject.Vector2f With {.x = 50, .y = 50}
+        poly(1) = New mPolygonObject.Vector2f With {.x = 150, .y = 50}
+        Using bmp As New Bitmap(300, 200), g = Graphics.FromImage(bmp)
+            g.Clear(Color.White)
+            mPolygonDraw.DrawPolygon(g, 1, poly, 100, 100)
+            Assert.True(bmp.GetPixel(200, 150).R < 128)     ' the curve itself
+            For y = 0 To 139
+                For x = 0 To 299
+                    Assert.True(bmp.GetPixel(x, y).R > 128, "ink at " & x & "," & y)
+                Next
+            Next
+        End Using
+    End Sub
+
 End Class
