@@ -86,4 +86,35 @@ Public Class AlbumObjectTests
         Assert.Equal(308.5F, X1)
     End Sub
 
+    ' A photo turned upside down by its EXIF Orientation 3 keeps its width and height, so with
+    ' auto rotation a corner board sits where it sits on the upright photo.
+    <Fact>
+    Public Sub GetAlbumBKBoardLocation_AnUpsideDownPhotoKeepsItsSize()
+        SetOnePageLayout(False)
+        Dim dir = IO.Path.GetDirectoryName(MakeTestAlbum())
+        Dim path = IO.Path.Combine(dir, "up.jpg")
+        SavePicture(path, 800, 600, Color.Red)
+        ' APP1 "Exif" after the JFIF APP0: a little-endian TIFF header and one IFD entry, Orientation 3
+        Dim data As New List(Of Byte)(IO.File.ReadAllBytes(path))
+        data.InsertRange(4 + data(4) * 256 + data(5), New Byte() {&HFF, &HE1, 0, 34, &H45, &H78, &H69, &H66, 0, 0, &H49, &H49, &H2A, 0, 8, 0, 0, 0,
+                                                                  1, 0, &H12, 1, 3, 0, 1, 0, 0, 0, 3, 0, 0, 0, 0, 0, 0, 0})
+        IO.File.WriteAllBytes(path, data.ToArray())
+        cPublicVar.m_AlbumDataFolderPath = dir & "\"
+        cPublicVar.PicArray = {"", "up.jpg"}
+        cPicSizeRate.m_PicSizeRates = {cPicSizeRate.EnumPicSizeRate.mm_Rate1, cPicSizeRate.EnumPicSizeRate.mm_Rate1}
+        cPicSizeRate.m_PicAlignH = {mObjectCommon.nAlignH.mm_Center, mObjectCommon.nAlignH.mm_Center}
+        cPicSizeRate.m_PicAlignV = {mObjectCommon.nAlignV.mm_vCenter, mObjectCommon.nAlignV.mm_vCenter}
+        Dim Board As New cClipPic With {.FlagBKBoard = True, .PX1 = 30, .PY1 = 40, .pX2 = 130, .pY2 = 100}
+        Board.m_cBKBoard = New cBKBoard With {.LocationIndex = mBKBoard.EnumLocationIndex.MM_RightDown, .LocationOffset = 5}
+        Dim X1, Y1, X2, Y2 As Single
+        cPublicVar.m_FlagPicAutoRotation = True
+        Try
+            Assert.True(mBKBoard.GetAlbumBKBoardLocation(1, Board, X1, Y1, X2, Y2, 0, 0, 1, 0))
+        Finally
+            cPublicVar.m_FlagPicAutoRotation = False
+        End Try
+        ' the 4:3 photo fills the 717 x 538 frame: 20 px in from its right edge
+        Assert.Equal(597, X1, 0)
+    End Sub
+
 End Class
