@@ -237,6 +237,29 @@ Public Class ViewJobTests
         Assert.Equal(Enumerable.Range(1, 10).Select(Function(k) "p" & k & ".jpg"), cPublicVar.PicArray.Skip(1))
     End Sub
 
+    ' Job 14: in 2頁 with layout style 4 (photo, gap, title, comment) the right page lays out its
+    ' photos and titles as the left page does.
+    <Fact>
+    Public Sub PageLayout_TwoPagesInStyle4LayOutBothPagesAlike()
+        Dim alm = MakeBigAlbum(3)
+        Dim alb = IO.Path.Combine(IO.Path.GetDirectoryName(alm), "01テスト.alb")
+        Dim sjis = Text.Encoding.GetEncoding("shift_jis")
+        Dim lines = IO.File.ReadAllLines(alb, sjis)
+        Dim k = Array.IndexOf(lines, "レイアウト情報設定") + 1
+        For p = 0 To 3
+            lines(k + p * 3) = "3"
+        Next
+        IO.File.WriteAllText(alb, String.Join(vbCrLf, lines) & vbCrLf, sjis)
+        Dim f = ProgramFixture.Main
+        Dialogs.Clear()
+        OpenAlbum(alm)
+        Assert.Empty(Dialogs)
+        f.複ページ表示ToolStripButton1.PerformClick()
+        Assert.Equal(4, cPageAttribute.GetLayoutStyle(2))
+        Assert.Equal(f.ExPic(0).Bounds, f.ExPic(2).Bounds)
+        Assert.Equal(f.ExTitle(0).Bounds, f.ExTitle(2).Bounds)
+    End Sub
+
     ' In spreads, |>| from the cover shows the end page alone: no right page and no number box for it.
     <Fact>
     Public Sub Spreads_LastFromTheCoverShowsTheEndPageAlone()
