@@ -15,7 +15,7 @@ Public Class ExcelJobTests
     ' Saves the open album under path with the Excel stand-in registered (2007 engine) or not
     ' (Excel 97 engine). The watchdog presses OK in frmExcelSave (without opening the file
     ' afterwards, 付箋を保存する as saveTag) and types path into the save dialog. Returns the workbook written.
-    Private Function SaveAsExcel(ByVal excel2007 As Boolean, ByVal path As String, Optional ByVal saveTag As Boolean = False) As IWorkbook
+    Private Function SaveAsExcel(ByVal excel2007 As Boolean, ByVal path As String, Optional ByVal saveTag As Boolean = False, Optional ByVal folded As Boolean = False) As IWorkbook
         Registry.CurrentUser.DeleteSubKeyTree(AppPaths, False)
         If excel2007 Then
             Using k = Registry.CurrentUser.CreateSubKey(AppPaths)
@@ -28,6 +28,8 @@ Public Class ExcelJobTests
                          okShown = options.ClientRectangle.Contains(options.btnOK.Bounds)
                          options.chkExcelOpen.Checked = False
                          options.CheckSaveTag.Checked = saveTag
+                         options.chkSaveStyleChange.Checked = folded   ' 袋とじ形式 is the style list's first entry
+                         If folded Then options.ComboSaveStyle.SelectedIndex = 0
                          options.btnOK.PerformClick()
                          Return True
                      End If
@@ -113,6 +115,31 @@ Public Class ExcelJobTests
         Assert.NotEmpty(page(0))
         Assert.Equal(page(0), page(1))
         Assert.Equal(If(saveTag, 5, 4), book.GetAllPictures().Count)
+    End Sub
+
+    ' Layout 2 (a comment column beside each picture) with the pictures numbered down the columns,
+    ' saved in the folded (袋とじ) style: each comment is written right of its picture, in its frame.
+    <Fact>
+    Public Sub FoldedSaveOfLayout2_WritesEachCommentRightOfItsPicture()
+        Dim alm = MakeTestAlbum()
+        Dim sjis = Text.Encoding.GetEncoding("shift_jis")
+        Dim alb = IO.Path.Combine(IO.Path.GetDirectoryName(alm), "01テスト.alb")
+        Dim lines = IO.File.ReadAllLines(alb, sjis)
+        lines(Array.IndexOf(lines, "画面設定") + 1) = "True"      ' FlagTYArray: down the columns first
+        Dim info = Array.IndexOf(lines, "レイアウト情報設定")
+        lines(info + 1) = "1" : lines(info + 4) = "1"              ' both pages: layout style 2
+        IO.File.WriteAllText(alb, String.Join(vbCrLf, lines) & vbCrLf, sjis)
+        OpenAlbum(alm)
+        Dialogs.Clear()
+
+        Dim book = SaveAsExcel(True, IO.Path.Combine(IO.Path.GetDirectoryName(alm), "保存.xlsx"), folded:=True)
+
+        Assert.Contains("Excelへ保存しました", Assert.Single(Dialogs))
+        Dim sheet = book.GetSheetAt(0)
+        Dim pictureCol = CType(sheet.DrawingPatriarch, XSSFDrawing).GetShapes().OfType(Of XSSFPicture)().Max(Function(p) p.ClientAnchor.Col2)
+        Dim commentCols = sheet.Cast(Of IRow)().SelectMany(Function(r) r.Cells).Where(Function(cl) cl.ToString().StartsWith("コメント")).Select(Function(cl) cl.ColumnIndex).ToList()
+        Assert.Equal(2, commentCols.Count)
+        Assert.All(commentCols, Sub(col) Assert.True(col > pictureCol))
     End Sub
 
 End Class
