@@ -235,4 +235,37 @@ Public Class PrintJobTests
         End Try
     End Sub
 
+    ' Two groups of two pages, the second group's page 2 turned landscape: printing the preview to the
+    ' PDF writer splits the second group at the turn, and every previewed page still goes out.
+    <Fact>
+    Public Sub PreviewPrintToThePdfWriterSendsEveryPageOfALaterGroupThatTurns()
+        Dim alm = ViewJobTests.MakeBigAlbum(2, Groups:=2)
+        Dim sjis = Text.Encoding.GetEncoding("shift_jis")
+        Dim alb = IO.Path.Combine(IO.Path.GetDirectoryName(alm), "02グループ2", "02グループ2.alb")
+        Dim lines = IO.File.ReadAllLines(alb, sjis)
+        lines(Array.IndexOf(lines, "レイアウト情報設定") + 9) = "1"   ' page 2's paper: landscape
+        IO.File.WriteAllText(alb, String.Join(vbCrLf, lines) & vbCrLf, sjis)
+        OpenAlbum(alm)
+        Dim printer = cPrinterSetting.PrinterDeviceName
+        Try
+            cPrinterSetting.PrinterDeviceName = "Adobe PDF"
+            Answers("frmGroupTarget") = Sub(d)
+                                            Dim g = DirectCast(d, frmGroupTarget)
+                                            g.btnAllSelect.PerformClick()
+                                            g.btnNext.PerformClick()
+                                        End Sub
+            Answers("frmPrint") = Sub(d) DirectCast(d, frmPrint).btnPrint.PerformClick()
+            Answers("frmPDFnotice") = Sub(d) DirectCast(d, frmPDFnotice).btnStart.PerformClick()
+            ShowPreview()
+            Preview.btn印刷.PerformClick()
+
+            Assert.Empty(Dialogs)
+            Assert.Equal("1/4", Preview.txtPageNum.Text)
+            Assert.Equal(4, Jobs().Sum(Function(j) CInt(Pages(j))))
+            Assert.Contains(" landscape=True", Jobs().Last()(3))
+        Finally
+            cPrinterSetting.PrinterDeviceName = printer
+        End Try
+    End Sub
+
 End Class
