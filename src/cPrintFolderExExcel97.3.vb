@@ -408,6 +408,7 @@ Continue1:
                         ' variable. The Next then moves on to the first page not yet drawn. For
                         ' example, m = 3 and k = 2 continue at m = 6.
                         m = m + k
+                        If m > LastPageNum Then k = k - 1
 
                         SetXlsReportPageName(cPrinterSetting.PrintPreviewForm.XlsReport1, MarginFlag, SheetNumber, j, m, LastPageNum)
 
