@@ -138,6 +138,28 @@ Public Class PrintJobTests
         Assert.StartsWith("copies=3 ", job(3))
     End Sub
 
+    ' Pages 1-2 of three, numbered from 3, show as 3 to 4 in the print settings.
+    <Fact>
+    Public Sub PrintSettingsShowTheStoredPageRangeInTheAlbumsNumbering()
+        OpenAlbum(ViewJobTests.MakeBigAlbum(3))
+        cPublicVar.m_PageStartNum = 3
+        cPrinterSetting.m_strPageRange = "1-2"
+        Dim shown As Decimal() = Nothing
+        Answers("frmPrintSetting") = Sub(d)
+                                         Dim s = DirectCast(d, frmPrintSetting)
+                                         shown = {s.UpDownPageFrom.Value, s.UpDownPageTo.Value}
+                                         s.btnCancel.PerformClick()
+                                     End Sub
+        Try
+            Form.印刷ToolStripButton1.PerformClick()
+        Finally
+            cPrinterSetting.m_strPageRange = ""
+        End Try
+
+        Assert.Equal({"frmPrintSetting"}, Answered)
+        Assert.Equal({3D, 4D}, shown)
+    End Sub
+
     ' A cover turned the other way from the pages makes printing to the PDF writer ask first.
     <Theory>
     <InlineData(True, 1)>
