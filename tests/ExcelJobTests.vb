@@ -142,4 +142,35 @@ Public Class ExcelJobTests
         Assert.All(commentCols, Sub(col) Assert.True(col > pictureCol))
     End Sub
 
+    ' Titles shown as the picture number in a ring, without text before the number: each ring reaches
+    ' the title column (C, where the titles and comments are) instead of sitting at the sheet's left edge.
+    <Fact>
+    Public Sub RingedPictureNumbersAreDrawnAtTheirTitleCells()
+        Dim alm = MakeTestAlbum()
+        OpenAlbum(alm)
+        Dialogs.Clear()
+        Dim style = cPublicVar.tmStyle(cPublicVar.m_SelectedTabNum, cPublicVar.m_SelectedPicSheetNum, cPublicVar.m_FlagSelectedPaper)
+        Dim book As IWorkbook
+        Try
+            SetRingedNumbers(mPicNum.EnumShowSelect.mm_OnlyPicNum, True)
+            book = SaveAsExcel(True, IO.Path.Combine(IO.Path.GetDirectoryName(alm), "保存.xlsx"))
+        Finally
+            SetRingedNumbers(CType(style.tmTitleShowSelect, mPicNum.EnumShowSelect), style.tmFlagTitleShowRoundNumber)
+        End Try
+
+        Assert.Equal("", mPicNum.m_strPicNumFormatLeft)
+        Dim rings = CType(book.GetSheetAt(0).DrawingPatriarch, XSSFDrawing).GetShapes().Where(Function(s) s.ShapeName.StartsWith("Oval")).ToList()
+        Assert.Equal(2, rings.Count)
+        Assert.All(rings, Sub(r) Assert.Equal(2, CType(r.GetAnchor(), XSSFClientAnchor).Col2))
+    End Sub
+
+    Private Shared Sub SetRingedNumbers(ByVal shown As mPicNum.EnumShowSelect, ByVal ring As Boolean)
+        With cPublicVar.tmStyle(cPublicVar.m_SelectedTabNum, cPublicVar.m_SelectedPicSheetNum, cPublicVar.m_FlagSelectedPaper)
+            .tmTitleShowSelect = shown
+            .tmFlagTitleShowRoundNumber = ring
+        End With
+        mPicNum.m_TitleShowOneSelect = shown
+        cPublicVar.m_FlagTitleShowRoundNumber = ring
+    End Sub
+
 End Class
