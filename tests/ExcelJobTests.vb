@@ -173,4 +173,54 @@ Public Class ExcelJobTests
         cPublicVar.m_FlagTitleShowRoundNumber = ring
     End Sub
 
+    ' Two groups of one name saved as one file per group: the file names are made apart (テスト,
+    ' テスト(1)), so the second group does not overwrite the first.
+    <Fact>
+    Public Sub OneFilePerGroup_GroupsOfOneNameGetFilesOfTheirOwn()
+        Dim alm = ViewJobTests.MakeBigAlbum(1, Groups:=2)
+        Dim dir = IO.Path.GetDirectoryName(alm)
+        Dim sjis = Text.Encoding.GetEncoding("shift_jis")
+        IO.File.WriteAllText(alm, IO.File.ReadAllText(alm, sjis).Replace("02グループ2", "02テスト"), sjis)
+        IO.Directory.Move(IO.Path.Combine(dir, "02グループ2"), IO.Path.Combine(dir, "02テスト"))
+        IO.File.Move(IO.Path.Combine(dir, "02テスト", "02グループ2.alb"), IO.Path.Combine(dir, "02テスト", "02テスト.alb"))
+        OpenAlbum(alm)
+        Dialogs.Clear()
+        Dim target = IO.Path.Combine(dir, "out")
+        IO.Directory.CreateDirectory(target)
+
+        Registry.CurrentUser.DeleteSubKeyTree(AppPaths, False)
+        Using k = Registry.CurrentUser.CreateSubKey(AppPaths)
+            k.SetValue(String.Empty, GetType(Microsoft.Office.Interop.Excel.Application).Assembly.Location)
+        End Using
+        Answer = Function(d)
+                     Dim groups = TryCast(d, frmGroupTarget)
+                     If groups IsNot Nothing Then
+                         groups.btnAllSelect.PerformClick()
+                         groups.btnNext.PerformClick()
+                         Return True
+                     End If
+                     Dim options = TryCast(d, frmExcelSave)
+                     If options IsNot Nothing Then
+                         options.chkExcelOpen.Checked = False
+                         options.Option2.Checked = True
+                         options.btnOK.PerformClick()
+                         Return True
+                     End If
+                     Dim folder = TryCast(d.GetType().GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(d), FolderBrowserDialog)
+                     If folder Is Nothing Then Return False
+                     GetType(FolderBrowserDialog).GetField("selectedPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(folder, target)
+                     d.DialogResult = DialogResult.OK
+                     Return True
+                 End Function
+        Try
+            Main.Excel保存ToolStripButton1.PerformClick()
+        Finally
+            Answer = Nothing
+            Registry.CurrentUser.DeleteSubKeyTree(AppPaths, False)
+        End Try
+
+        Assert.Contains("Excelへ保存しました", Assert.Single(Dialogs))
+        Assert.Equal({"テスト(1).xlsx", "テスト.xlsx"}, IO.Directory.GetFiles(target).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal))
+    End Sub
+
 End Class
