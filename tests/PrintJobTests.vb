@@ -188,6 +188,34 @@ Public Class PrintJobTests
         End Try
     End Sub
 
+    ' Single printing counts a blank second page out; aborting at the PDF notice gives the album its
+    ' two pages back.
+    <Fact>
+    Public Sub AbortAtThePdfNoticeKeepsTheAlbumsPageCount()
+        Dim alm = ViewJobTests.MakeBigAlbum(2)
+        Dim alb = IO.Path.Combine(IO.Path.GetDirectoryName(alm), "01テスト.alb")
+        Dim sjis = Text.Encoding.GetEncoding("shift_jis")
+        Dim blank = {"p3.jpg", "p4.jpg", "タイトル3", "タイトル4", "コメント3", "コメント4"}
+        IO.File.WriteAllText(alb, String.Join(vbCrLf, IO.File.ReadAllLines(alb, sjis).Select(Function(l) If(blank.Contains(l), "", l))) & vbCrLf, sjis)
+        OpenAlbum(alm)
+        Assert.Equal(2, cPublicVar.m_TotalpageNum)
+        Dim printer = cPrinterSetting.PrinterDeviceName
+        Try
+            cPrinterSetting.PrinterDeviceName = "Adobe PDF"
+            cPublicVar.FlagCoverPrintOrientation = 1
+            Answers("frmPrintSetting") = Sub(d) DirectCast(d, frmPrintSetting).btnOK.PerformClick()
+            Answers("frmPrint") = Sub(d) DirectCast(d, frmPrint).btnPrint.PerformClick()
+            Answers("frmPDFnotice") = Sub(d) DirectCast(d, frmPDFnotice).btnAbort.PerformClick()
+
+            Form.印刷ToolStripButton1.PerformClick()
+
+            Assert.Equal({"frmPrintSetting", "frmPrint", "frmPDFnotice"}, Answered)
+            Assert.Equal(2, cPublicVar.m_TotalpageNum)
+        Finally
+            cPrinterSetting.PrinterDeviceName = printer
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AbortOnTheProgressBarStopsThePreview()
         ' 中止 once the bar (the default instance that DoPreview shows) counts the pages
