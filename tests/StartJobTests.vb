@@ -101,6 +101,20 @@ Public Class StartJobTests
         End Using
     End Sub
 
+    ' A cover with no title candidates (count 0) goes straight on to the cover item candidates.
+    <Fact>
+    Public Sub AnAlbumWithoutCoverTitles_OpensWithItsCoverItems()
+        Dim alm = MakeTestAlbum()
+        Dim alb = IO.Path.Combine(IO.Path.GetDirectoryName(alm), "01テスト.alb")
+        Dim sjis = Text.Encoding.GetEncoding("shift_jis")
+        IO.File.WriteAllText(alb, IO.File.ReadAllText(alb, sjis).Replace(vbCrLf & "1" & vbCrLf & "工事写真帳" & vbCrLf & "###############" & vbCrLf, vbCrLf & "0" & vbCrLf), sjis)
+        Dialogs.Clear()
+        OpenAlbum(alm)
+        Assert.Empty(Dialogs)
+        Assert.Empty(cPublicVar.CoverTitleCandidates)
+        Assert.Equal({"(空白)", "社名ロゴマーク", "工事名称"}, cPublicVar.CoverItemCandidates)
+    End Sub
+
     <Fact>
     Public Sub Help_WithoutItsFileSaysSo_WithItOpensTheViewer()
         Dim f = ProgramFixture.Main
