@@ -319,6 +319,22 @@ Public Class ViewJobTests
         Assert.True(f.縮小ToolStripButton1.Enabled)
     End Sub
 
+    ' Job 15: a picture too wide for its frame fills the frame's width at every zoom step, not only
+    ' on the whole page.
+    <Fact>
+    Public Sub Zoom_WidePictureFillsTheFrameWidth()
+        Dim alm = MakeBigAlbum(1)
+        SavePicture(IO.Path.Combine(IO.Path.GetDirectoryName(alm), "p1.jpg"), 600, 200, Color.Red)
+        Dim f = ProgramFixture.Main
+        OpenAlbum(alm)
+        Assert.Equal(0.0F, cPublicVar.ExPichBitmap(0).pL)
+        f.拡大ToolStripButton1.PerformClick()
+        f.拡大ToolStripButton1.PerformClick()
+        Pump(300)
+        Assert.True(600 * f.PageScale > f.ExPic(0).Width And 600 < f.ExPic(0).Width)
+        Assert.Equal(0.0F, cPublicVar.ExPichBitmap(0).pL)
+    End Sub
+
     ' Job 16: on a zoomed page the scroll bars and Shift+wheel move the page, its strip and its number.
     <Fact>
     Public Sub Scroll_ZoomedPage()
@@ -409,6 +425,21 @@ Public Class ViewJobTests
         Assert.Equal({f.Left, f.Top, f.Width, f.Height}.Select(Function(v) CStr(v)), lines.Skip(2).Take(4))
         f.Bounds = old
         Pump(500)
+    End Sub
+
+    ' A tag that is not listed in the tag index is still shown on its picture.
+    <Fact>
+    Public Sub Tag_ShownWhenNotInTheIndex()
+        Dim alm = MakeBigAlbum(2, 1, True)
+        Dim alb = IO.Path.Combine(IO.Path.GetDirectoryName(alm), "01テスト.alb")
+        Dim sjis = Text.Encoding.GetEncoding("shift_jis")
+        Dim lines = IO.File.ReadAllLines(alb, sjis)
+        ' picture 1's tag: number, has tag info, listed in the index (→ False), tag shown
+        lines(Array.IndexOf(lines, "付箋設定") + 3) = "False"
+        IO.File.WriteAllText(alb, String.Join(vbCrLf, lines) & vbCrLf, sjis)
+        Dim f = ProgramFixture.Main
+        OpenAlbum(alm)
+        Assert.True(f.PicTag(0).Visible)
     End Sub
 
     ' Job 20: the tag's context menu makes every tag small or standard and redraws them.
