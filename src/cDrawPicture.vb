@@ -1961,11 +1961,11 @@ Module cDrawPicture
         If strExtention = ".JPEG" Or strExtention = ".JPG" Then
 
             ' The native functions receive the path as an ANSI string.
-            If cCheckShiftJIF.CheckShiftJIS(strFilePath) = False Then GoTo DirectChk
+            If cCheckShiftJIS.CheckShiftJIS(strFilePath) = False Then GoTo DirectChk
             Ret = cDrawPicture.GetJPGSize(strFilePath, nWidth, nHeight)
             Exit Sub
         ElseIf strExtention = ".TIF" Or strExtention = ".TIFF" Then
-            If cCheckShiftJIF.CheckShiftJIS(strFilePath) = False Then GoTo DirectChk
+            If cCheckShiftJIS.CheckShiftJIS(strFilePath) = False Then GoTo DirectChk
             Ret = GetTiffPicInfo(strFilePath, pic, -1)
             nWidth = pic.width
             nHeight = pic.height

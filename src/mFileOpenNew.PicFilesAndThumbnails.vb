@@ -785,7 +785,7 @@ Partial Module mFileOpenNew
                     Else
                         ' A missing catalog entry is redrawn from the file only when CheckShiftJIS
                         ' returns False. Otherwise the picture counts as broken.
-                        If cCheckShiftJIF.CheckShiftJIS(tmpPicFileName) = False Then
+                        If cCheckShiftJIS.CheckShiftJIS(tmpPicFileName) = False Then
                             m_AlbumThumbBitmap(FileCount).hBitmap = MakeAlbumThumbNail(tmpPicFileName)
                         Else
                             m_brokenPicCount = m_brokenPicCount + 1

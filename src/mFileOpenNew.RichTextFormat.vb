@@ -8,7 +8,7 @@ Partial Module mFileOpenNew
 		' Only text that fails the Shift-JIS check is wrapped. The prefix added below must match
 		' the one ChangeRichTextFormat looks for at index 0, or the wrapped text comes back as raw
 		' RTF.
-		If cCheckShiftJIF.CheckShiftJIS(strText) = False Then
+		If cCheckShiftJIS.CheckShiftJIS(strText) = False Then
 			ctmpRichTextBox.Text = strText
 			'RTFに変更して識別子を付ける
 			Dim strRtf As String = "ZalrazoRichTextFormat" & ctmpRichTextBox.Rtf

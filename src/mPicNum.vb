@@ -237,7 +237,7 @@ Module mPicNum
     ''' left unchanged.
     ''' </summary>
     Private Sub SetNonStandardText(ByVal strText As String, ByVal IntWk As Integer, ByVal blnTitleOrComment As Boolean)
-        If Not cCheckShiftJIF.CheckShiftJIS(strText) Then
+        If Not cCheckShiftJIS.CheckShiftJIS(strText) Then
             Dim richTextBoxEx As New RichTextBoxEx()
             richTextBoxEx.Text = strText
             If blnTitleOrComment Then

@@ -6,11 +6,11 @@ Public Class TextRulesTests
 
     <Fact>
     Public Sub CheckShiftJIS_AcceptsPlainJapaneseAndRejectsMachineDependentCodes()
-        Assert.True(cCheckShiftJIF.CheckShiftJIS("デジカメアルバム台帳 No.1"))
-        Assert.True(cCheckShiftJIF.CheckShiftJIS(vbCrLf))
-        Assert.False(cCheckShiftJIF.CheckShiftJIS("①"))       ' NEC special character (&H8740)
-        Assert.False(cCheckShiftJIF.CheckShiftJIS("a<b"))
-        Assert.False(cCheckShiftJIF.CheckShiftJIS("a" & vbTab & "b"))
+        Assert.True(cCheckShiftJIS.CheckShiftJIS("デジカメアルバム台帳 No.1"))
+        Assert.True(cCheckShiftJIS.CheckShiftJIS(vbCrLf))
+        Assert.False(cCheckShiftJIS.CheckShiftJIS("①"))       ' NEC special character (&H8740)
+        Assert.False(cCheckShiftJIS.CheckShiftJIS("a<b"))
+        Assert.False(cCheckShiftJIS.CheckShiftJIS("a" & vbTab & "b"))
     End Sub
 
 End Class

@@ -1,6 +1,6 @@
 Imports System.Text
 
-Module cCheckShiftJIF
+Module cCheckShiftJIS
 
     ''' <summary>
     ''' Returns True when the text encodes in code page 932 and contains none of the rejected codes,
