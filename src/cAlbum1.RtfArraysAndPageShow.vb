@@ -705,8 +705,8 @@ Partial Module cAlbum1
     ' 画像の左上座標とサイズ(単位：ピクセル)
         Dim DrawImgLeft As Integer
         Dim DrawImgTop As Integer
+        Dim DrawImgHeight As Integer
         Dim DrawImgWidth As Integer
-        Dim DrawImgHight As Integer
         Dim PatOrgWidth As Integer
         Dim PatOrgHeight As Integer
     
@@ -752,14 +752,14 @@ Partial Module cAlbum1
 
         ' Pictureコントロールに画像を表示する最適表示矩形を計算する
 
-        PicRectPictureShow(DrawImgLeft, DrawImgHight, DrawImgTop, DrawImgWidth, PatOrgWidth, PatOrgHeight, PictH, PictW, 1)
+        PicRectPictureShow(DrawImgLeft, DrawImgWidth, DrawImgTop, DrawImgHeight, PatOrgWidth, PatOrgHeight, PictH, PictW, 1)
 
           
         ' Size rate and alignment are looked up per photo with PicNum, so these three arrays must
         ' have an entry for every index of PicArray.
-        Call GetPicSizeRateLocation(DrawImgLeft, DrawImgTop, DrawImgHight, DrawImgWidth, PictW, PictH, m_PicSizeRates(PicNum), m_PicAlignH(PicNum), m_PicAlignV(PicNum))
+        Call GetPicSizeRateLocation(DrawImgLeft, DrawImgTop, DrawImgWidth, DrawImgHeight, PictW, PictH, m_PicSizeRates(PicNum), m_PicAlignH(PicNum), m_PicAlignV(PicNum))
         
-        Return New System.Drawing.RectangleF(CInt(DrawImgLeft), CInt(DrawImgTop), CInt(DrawImgHight), CInt(DrawImgWidth))
+        Return New System.Drawing.RectangleF(CInt(DrawImgLeft), CInt(DrawImgTop), CInt(DrawImgWidth), CInt(DrawImgHeight))
         
 
     End Function
