@@ -102,7 +102,7 @@ Module GDIPlusmLineBalloonDraw
 
         If cObject.EndArrowHeadStyle = EnumArrowHeadStyle.mm_None Then
             '普通の場合 矢印を描く
-            GDIPlusDrawBeginArrowHead(g, m_arrowhead, CSng(sngXstart), CSng(sngYstart), CSng(sngXend), CSng(sngYend), mObjectColor, m_sngLineWeight, m_ObjectPenStyle, tmpPageScale)
+            GDIPlusDrawBeginArrowHead(g, m_arrowhead, sngXstart, sngYstart, sngXend, sngYend, mObjectColor, m_sngLineWeight, m_ObjectPenStyle, tmpPageScale)
 
             g.DrawLine(objPen, sngXstart, sngYstart, sngXend, sngYend)
             ' The side is chosen by comparing the start X with the box's left edge. A start left
@@ -118,22 +118,22 @@ Module GDIPlusmLineBalloonDraw
 
         ElseIf cObject.EndArrowHeadStyle = EnumArrowHeadStyle.mm_OpenLine Then
             '矢印終端が OpenLine の場合 終端矢印を描く
-            GDIPlusDrawBeginArrowHead(g, m_arrowhead, CSng(sngXstart), CSng(sngYstart), CSng(sngXend), CSng(sngYend), mObjectColor, m_sngLineWeight, m_ObjectPenStyle, tmpPageScale)
+            GDIPlusDrawBeginArrowHead(g, m_arrowhead, sngXstart, sngYstart, sngXend, sngYend, mObjectColor, m_sngLineWeight, m_ObjectPenStyle, tmpPageScale)
 
             ' GetEndArrowHead is called once per barb, the second call with True. Its results are
             ' added to the tip in the next lines, so they act as offsets from the tip.
             If (sngXstart < sngX1) Then
                 '開始点の方が終了点より左にある場合
-                GetEndArrowHead(m_arrowhead, CSng(sngXend), CSng(sngYend), (sngX1 - sW), sngYend, m_sngLineWeight, X3, Y3, tmpPageScale)
-                GetEndArrowHead(m_arrowhead, CSng(sngXend), CSng(sngYend), (sngX1 - sW), sngYend, m_sngLineWeight, X4, Y4, tmpPageScale, True)
+                GetEndArrowHead(m_arrowhead, sngXend, sngYend, (sngX1 - sW), sngYend, m_sngLineWeight, X3, Y3, tmpPageScale)
+                GetEndArrowHead(m_arrowhead, sngXend, sngYend, (sngX1 - sW), sngYend, m_sngLineWeight, X4, Y4, tmpPageScale, True)
                 X3 = (sngX1 - sW) + X3
                 Y3 = sngYend + Y3
                 X4 = (sngX1 - sW) + X4
                 Y4 = sngYend + Y4
             Else
                 '開始点の方が終了点より右にある場合
-                GetEndArrowHead(m_arrowhead, CSng(sngXend), CSng(sngYend), (sngX2 + sW), sngYend, m_sngLineWeight, X3, Y3, tmpPageScale)
-                GetEndArrowHead(m_arrowhead, CSng(sngXend), CSng(sngYend), (sngX2 + sW), sngYend, m_sngLineWeight, X4, Y4, tmpPageScale, True)
+                GetEndArrowHead(m_arrowhead, sngXend, sngYend, (sngX2 + sW), sngYend, m_sngLineWeight, X3, Y3, tmpPageScale)
+                GetEndArrowHead(m_arrowhead, sngXend, sngYend, (sngX2 + sW), sngYend, m_sngLineWeight, X4, Y4, tmpPageScale, True)
                 X3 = (sngX2 + sW) + X3
                 Y3 = sngYend + Y3
                 X4 = (sngX2 + sW) + X4
@@ -162,7 +162,7 @@ Module GDIPlusmLineBalloonDraw
 
         ElseIf cObject.EndArrowHeadStyle = EnumArrowHeadStyle.mm_Triangle Then
             '矢印終端が Triangle の場合 終端矢印を描く
-            GDIPlusDrawBeginArrowHead(g, m_arrowhead, CSng(sngXstart), CSng(sngYstart), CSng(sngXend), CSng(sngYend), mObjectColor, m_sngLineWeight, m_ObjectPenStyle, tmpPageScale)
+            GDIPlusDrawBeginArrowHead(g, m_arrowhead, sngXstart, sngYstart, sngXend, sngYend, mObjectColor, m_sngLineWeight, m_ObjectPenStyle, tmpPageScale)
 
             If (sngXstart < sngX1) Then
                 '開始点の方が終了点より左にある場合
@@ -253,7 +253,7 @@ Module GDIPlusmLineBalloonDraw
                 g.FillPolygon(bshfColor, posGraphics)
             End If
         ElseIf cObject.EndArrowHeadStyle = EnumArrowHeadStyle.mm_Circle Then
-            GDIPlusDrawBeginArrowHead(g, m_arrowhead, CSng(sngXstart), CSng(sngYstart), CSng(sngXend), CSng(sngYend), mObjectColor, m_sngLineWeight, m_ObjectPenStyle, tmpPageScale)
+            GDIPlusDrawBeginArrowHead(g, m_arrowhead, sngXstart, sngYstart, sngXend, sngYend, mObjectColor, m_sngLineWeight, m_ObjectPenStyle, tmpPageScale)
 
             ' The circle is centred on the tip. Shortening the run by the radius makes it end at
             ' the circle's near edge.

@@ -759,7 +759,7 @@ Partial Module cAlbum1
         ' have an entry for every index of PicArray.
         Call GetPicSizeRateLocation(DrawImgLeft, DrawImgTop, DrawImgWidth, DrawImgHeight, PictW, PictH, m_PicSizeRates(PicNum), m_PicAlignH(PicNum), m_PicAlignV(PicNum))
         
-        Return New System.Drawing.RectangleF(CInt(DrawImgLeft), CInt(DrawImgTop), CInt(DrawImgWidth), CInt(DrawImgHeight))
+        Return New System.Drawing.RectangleF(DrawImgLeft, DrawImgTop, DrawImgWidth, DrawImgHeight)
         
 
     End Function

@@ -139,7 +139,7 @@ Module cAlbumGroupNum
         Try
             ' Late-bound: frm must expose a writable FlagTab. If it does not, the exception goes
             ' to the message box below.
-            CType(frm, Object).FlagTab = True
+            frm.FlagTab = True
             intTabCnt = TabControl1.TabPages.Count
             '指定数が現在の数より大きい場合は=====================
             If intTabCnt < m_AlbumTabNum Then
@@ -165,7 +165,7 @@ Module cAlbumGroupNum
                     TabControl1.TabPages.Remove(TabControl1.TabPages(ii))
                 Next ii
             End If
-            CType(frm, Object).FlagTab = False
+            frm.FlagTab = False
         Catch ex As Exception
             ' Errors are shown as a warning and not rethrown.
             MessageBox.Show(ex.Message, "IxvoRia", MessageBoxButtons.OK, MessageBoxIcon.Warning)

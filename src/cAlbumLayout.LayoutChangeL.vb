@@ -1263,12 +1263,12 @@ Partial Module cAlbumLayout
             CheckFontSize(frmAlbum.TextHeader(0), G1)
             FmL = DirectCast(frmAlbum.TextHeader(0), RichTextBox).Font
             DirectCast(frmAlbum.TextHeader(0), RichTextBox).Font = New System.Drawing.Font(FmL.Name, _
-                                                                                           CSng(G1), _
+                                                                                           G1, _
                                                                                            FmL.Style)
 
             ' SelectionFont is set as well as Font so text typed at the caret uses the new size
             ' too.
-            frmAlbum.TextHeader(0).SelectionFont = New System.Drawing.Font(FmL.Name, CSng(G1), FmL.Style)
+            frmAlbum.TextHeader(0).SelectionFont = New System.Drawing.Font(FmL.Name, G1, FmL.Style)
         End If
 
         If TF = True Then
@@ -1277,9 +1277,9 @@ Partial Module cAlbumLayout
             CheckFontSize(frmAlbum.TextFooter(0), G1)
             FmL = DirectCast(frmAlbum.TextFooter(0), RichTextBox).Font
             DirectCast(frmAlbum.TextFooter(0), RichTextBox).Font = New System.Drawing.Font(FmL.Name, _
-                                                                                           CSng(G1), _
+                                                                                           G1, _
                                                                                            FmL.Style)
-            frmAlbum.TextFooter(0).SelectionFont = New System.Drawing.Font(FmL.Name, CSng(G1), FmL.Style)
+            frmAlbum.TextFooter(0).SelectionFont = New System.Drawing.Font(FmL.Name, G1, FmL.Style)
         End If
 
         If Flg6 = True Then
@@ -1290,7 +1290,7 @@ Partial Module cAlbumLayout
             LNo1 = cPageAttribute.GetTitleFontName(wPageNum)
             ' All titles share one font built from the page's font name index, at the size from
             ' cell 0.
-            FmL_W = New System.Drawing.Font(mFontName.GetFontNameArray(LNo1), CSng(G1), FmL.Style)
+            FmL_W = New System.Drawing.Font(mFontName.GetFontNameArray(LNo1), G1, FmL.Style)
             For idx = 0 To koma - 1
                 DirectCast(frmAlbum.ExTitle(idx), RichTextBox).Font = FmL_W
                 frmAlbum.ExTitle(idx).SelectionFont = FmL_W
@@ -1306,7 +1306,7 @@ Partial Module cAlbumLayout
             G1 = GetAlbumCommentFontSize(0, ftsize5)
             FmL = DirectCast(frmAlbum.ExComment(0), RichTextBox).Font
             LNo2 = cPageAttribute.GetCommentFontName(wPageNum)
-            FmL1 = New System.Drawing.Font(mFontName.GetFontNameArray(LNo2), CSng(G1), FmL.Style)
+            FmL1 = New System.Drawing.Font(mFontName.GetFontNameArray(LNo2), G1, FmL.Style)
             For idx = 0 To koma - 1
                 DirectCast(frmAlbum.ExComment(idx), RichTextBox).Font = FmL1
                 frmAlbum.ExComment(idx).SelectionFont = FmL1

@@ -280,7 +280,7 @@ Partial Module cAlbumLayout
 			HL3 = HL2 * 1.3F ^ .ChangeIndex
 		End With
 
-		PageRatio = CSng(HL2) / CSng(WL2)
+		PageRatio = HL2 / WL2
 
 		ft1_kind = cPageAttribute.GetLayoutStyle(PageNumL + 1)
 

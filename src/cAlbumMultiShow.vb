@@ -312,7 +312,7 @@ Partial Module cAlbumMultiShow
 							' and jj = 2 give "1003". Keys stay unique only while every count in
 							' row 0 stays below 1000.
 							myTag = CStr((ii - 1) * 1000 + jj + 1)
-							YokoTextBox = CType(m_colYokoTextBox(0)(CStr(myTag)), cTextBox)
+							YokoTextBox = CType(m_colYokoTextBox(0)(myTag), cTextBox)
 							' A key with no box returns Nothing from the Hashtable indexer, so
 							' gaps in the numbering are skipped.
 							If YokoTextBox Is Nothing Then
@@ -338,7 +338,7 @@ Partial Module cAlbumMultiShow
 							' This uses the same key scheme as the current tab. Because Option
 							' Strict is Off, the Integer result becomes the String key implicitly.
 							myTag = (ii - 1) * 1000 + jj + 1
-							YokoTextBox = CType(tempAlbumcolYokoTextBox(k)(0)(CStr(myTag)), cTextBox)
+							YokoTextBox = CType(tempAlbumcolYokoTextBox(k)(0)(myTag), cTextBox)
 							If YokoTextBox Is Nothing Then
 							Else
 								If YokoTextBox.PicInfo = True Then
