@@ -417,11 +417,9 @@ Partial Module cAlbum1
 
 	Public Function GetDecorativeFrameFilePath() As String
 		Dim strImagesFolderPath As String
-		Dim tmpPath As String
 
 		strImagesFolderPath = m_AlbumDataParentFolderPath & DecorativeFrameFolder
-		tmpPath = strImagesFolderPath & m_DecorativeFrameFileName
-		Return tmpPath
+		Return strImagesFolderPath & m_DecorativeFrameFileName
 
 	End Function
 

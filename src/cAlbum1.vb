@@ -43,11 +43,9 @@ Partial Module cAlbum1
     ''' </summary>
     Public Function IndexedRGBColorToRGBColor(ByVal tmpIndexedRGBColor As Integer) As Integer
         Dim d As Integer
-        Dim res As Integer
         d = 3
         d = d << 30
-        res = d Xor tmpIndexedRGBColor
-        IndexedRGBColorToRGBColor = res
+        IndexedRGBColorToRGBColor = d Xor tmpIndexedRGBColor
     End Function
     ''' <summary>
     ''' Only third indexes 0 to 3 are set, each for first indexes 0 to 3 and second indexes 0 to 5.

@@ -159,8 +159,6 @@ Module cAlbumMamezuArray
 
     '豆図ファイル名の生成
     Public Function MakeMamezuFileName(ByVal strFileName As Object, Optional ByVal PicType As mClipBoard.EnumPicType = mClipBoard.EnumPicType.MM_Bitmap) As String
-        Dim strPath As String
-
         ' Raised before the name is built, so every call uses up one number even if the name is
         ' never saved.
         m_MaxMamezuNum = m_MaxMamezuNum + 1
@@ -178,8 +176,7 @@ Module cAlbumMamezuArray
         End If
         ' E.g. counter 41 and "a.jpg" give "d00042a.jpg". Past 99999 the number simply gets more
         ' digits.
-        strPath = "d" & m_MaxMamezuNum.ToString("00000") & strFil
-        Return strPath
+        Return "d" & m_MaxMamezuNum.ToString("00000") & strFil
     End Function
 
     ''コピー元の豆図オブジェクト配列を壊すプロシキージャ

@@ -384,8 +384,7 @@ Partial Module cAlbumMultiShow
     Private Function GetCutNum() As Integer
 
         ' This is the number of full-width characters the tab width is sized for.
-        Dim tmp As Integer = 8
-        Return (tmp)
+        Return 8
 
     End Function
 

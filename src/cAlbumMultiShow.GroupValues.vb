@@ -113,13 +113,10 @@ Partial Module cAlbumMultiShow
     End Function
 
     Public Function GetAlbumKosu(ByVal Index As Integer, ByVal PageNum As Integer) As Integer
-        Dim tmpKosu As Integer
-
         Index = GetAlbumIndex(Index)
         PageNum = GetOnCaseOfInvalidPageNum(Index, PageNum)
 
-        tmpKosu = tempAlbumStyles(tempAlbumPageInfo(Index)(PageNum).tmLayoutStyle, tempAlbumPageInfo(Index)(PageNum).tmSelectedPicSheetNum, tempAlbumPageInfo(Index)(PageNum).tmFlagSelectedPaper, Index).tmTatenum * tempAlbumStyles(tempAlbumPageInfo(Index)(PageNum).tmLayoutStyle, tempAlbumPageInfo(Index)(PageNum).tmSelectedPicSheetNum, tempAlbumPageInfo(Index)(PageNum).tmFlagSelectedPaper, Index).tmYokonum
-        GetAlbumKosu = tmpKosu
+        GetAlbumKosu = tempAlbumStyles(tempAlbumPageInfo(Index)(PageNum).tmLayoutStyle, tempAlbumPageInfo(Index)(PageNum).tmSelectedPicSheetNum, tempAlbumPageInfo(Index)(PageNum).tmFlagSelectedPaper, Index).tmTatenum * tempAlbumStyles(tempAlbumPageInfo(Index)(PageNum).tmLayoutStyle, tempAlbumPageInfo(Index)(PageNum).tmSelectedPicSheetNum, tempAlbumPageInfo(Index)(PageNum).tmFlagSelectedPaper, Index).tmYokonum
 
     End Function
 

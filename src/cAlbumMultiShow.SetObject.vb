@@ -325,11 +325,8 @@ Partial Module cAlbumMultiShow
 	'------------------------------------------------------ V13
 	
 	Private Function tempAlbumGetOnCaseOfInvalidPageNum(ByVal Index As Integer, ByVal PageNum As Integer) As Integer
-        Dim page As Integer
-
         ' This always returns the upper bound, the last page info entry, whatever PageNum is.
-        page = cDrawPicture.GetUbound(tempAlbumPageInfo(Index), 0)
-        tempAlbumGetOnCaseOfInvalidPageNum = page
+        tempAlbumGetOnCaseOfInvalidPageNum = cDrawPicture.GetUbound(tempAlbumPageInfo(Index), 0)
 	End Function
 
 	'ヘッダーロゴの表示設定フラグを返す　V13

@@ -1006,9 +1006,7 @@ Module cDrawPicture
             Ret = -1
 
             Dim strExtention As String = IO.Path.GetExtension(PicFile).ToUpper
-            Dim strCase As String
-            strCase = strExtention
-            Select Case strCase
+            Select Case strExtention
                 Case ".JPEG", ".JPG"
                     ' flags is Boolean but the native parameter is Integer, so True arrives as -1,
                     ' not 1.
@@ -1742,8 +1740,7 @@ Module cDrawPicture
         Dim srh As Integer = 5 'CSIDL_PERSONAL
         Dim Ret As Integer
         Ret = SHGetSpecialFolderPath(frmAlbum.Handle.ToInt32(), strMyDirectory, srh, 0)
-        Dim sMyDoc As String = GetStrFromBufferA(strMyDirectory)
-        Return sMyDoc
+        Return GetStrFromBufferA(strMyDirectory)
 
     End Function
 
