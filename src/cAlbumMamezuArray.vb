@@ -320,12 +320,12 @@ Module cAlbumMamezuArray
         For I = 1 To J
             ' Source keys use IntWk - 2 and target keys IntWk - 1, e.g. IntWk 3 reads "1001".. and
             ' adds "2001"...
-            dpltxt = cAlbumObjectDraw.m_colYokoTextBox(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colYokoTextBox(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             ' A new object is filled by the copy routine, so the two photos never share one
             ' instance.
             DelI2 = New cTextBox
             cAlbumObjectArray.cTextBoxCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colYokoTextBox(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colYokoTextBox(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -333,10 +333,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.LineBalloonArray(1, IntWk - 1)
         cAlbumObjectArray.LineBalloonArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLineBalloon(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colLineBalloon(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cLineBalloon
             cAlbumObjectArray.cLineBalloonCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLineBalloon(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colLineBalloon(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -344,10 +344,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.TateTextBoxArray(1, IntWk - 1)
         cAlbumObjectArray.TateTextBoxArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colTateTextBox(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colTateTextBox(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cTextBox
             cAlbumObjectArray.cTextBoxCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colTateTextBox(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colTateTextBox(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -355,10 +355,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.ArrowArray(1, IntWk - 1)
         cAlbumObjectArray.ArrowArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colArrow(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colArrow(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cLine
             cAlbumObjectArray.cLineCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colArrow(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colArrow(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -366,10 +366,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.EllipseArray(1, IntWk - 1)
         cAlbumObjectArray.EllipseArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colEllipse(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colEllipse(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cEllipse
             cAlbumObjectArray.cEllipseCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colEllipse(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colEllipse(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -377,10 +377,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.RectArray(1, IntWk - 1)
         cAlbumObjectArray.RectArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colRect(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colRect(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colRect(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colRect(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -388,10 +388,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.LineArray(1, IntWk - 1)
         cAlbumObjectArray.LineArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLine(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colLine(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cLine
             cAlbumObjectArray.cLineCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLine(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colLine(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -399,10 +399,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.BracketsArray(1, IntWk - 1)
         cAlbumObjectArray.BracketsArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colBrackets(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colBrackets(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colBrackets(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colBrackets(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -410,10 +410,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.CurlyBraceArray(1, IntWk - 1)
         cAlbumObjectArray.CurlyBraceArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colCurlyBrace(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colCurlyBrace(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colCurlyBrace(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colCurlyBrace(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -421,10 +421,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.LeftBracketArray(1, IntWk - 1)
         cAlbumObjectArray.LeftBracketArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLeftBracket(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colLeftBracket(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLeftBracket(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colLeftBracket(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -432,10 +432,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.PolygonArray(1, IntWk - 1)
         cAlbumObjectArray.PolygonArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colPolygon(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colPolygon(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cPolygon
             cAlbumObjectArray.cPolygonCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colPolygon(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colPolygon(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -443,10 +443,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.PoleArray(1, IntWk - 1)
         cAlbumObjectArray.PoleArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colPole(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colPole(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cPole
             cAlbumObjectArray.cPoleCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colPole(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colPole(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -454,10 +454,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.GroupArray(1, IntWk - 1)
         cAlbumObjectArray.GroupArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colGroup(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colGroup(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cGroup
             cAlbumObjectArray.cGroupCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colGroup(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colGroup(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -466,10 +466,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.MeasureArray(1, IntWk - 1)
         cAlbumObjectArray.MeasureArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colMeasure(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colMeasure(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cMeasure
             cAlbumObjectArray.cMeasureCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colMeasure(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colMeasure(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -477,10 +477,10 @@ Module cAlbumMamezuArray
         J = cAlbumObjectArray.LeadArray(1, IntWk - 1)
         cAlbumObjectArray.LeadArray(1, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLead(1)(CStr((IntWk - 2) * 1000 + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colLead(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cLead
             cAlbumObjectArray.cLeadCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLead(1).Add(CStr((IntWk - 1) * 1000 + I), DelI2)
+            cAlbumObjectDraw.m_colLead(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -562,7 +562,7 @@ Module cAlbumMamezuArray
         For I = 1 To J
             ' Photo PicNum's items are keyed (PicNum - 1) * 1000 + I, e.g. PicNum 2 gives "1001",
             ' "1002"...
-            dpltxt = cAlbumObjectDraw.m_colYokoTextBox(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colYokoTextBox(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             ' Stored as a new copy, so later edits to the photo do not change the buffer.
             DelI = New cTextBox
             cAlbumObjectArray.cTextBoxCopy(dpltxt, DelI)
@@ -577,7 +577,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLineBalloon(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colLineBalloon(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cLineBalloon
             cAlbumObjectArray.cLineBalloonCopy(dpltxt, DelI)
             MamezuLineBalloonObject(I - 1) = DelI
@@ -591,7 +591,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colTateTextBox(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colTateTextBox(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cTextBox
             cAlbumObjectArray.cTextBoxCopy(dpltxt, DelI)
             MamezuTateTextBoxObject(I - 1) = DelI
@@ -605,7 +605,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colArrow(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colArrow(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cLine
             cAlbumObjectArray.cLineCopy(dpltxt, DelI)
             MamezuArrowObject(I - 1) = DelI
@@ -619,7 +619,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colEllipse(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colEllipse(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cEllipse
             cAlbumObjectArray.cEllipseCopy(dpltxt, DelI)
             MamezuEllipseObject(I - 1) = DelI
@@ -633,7 +633,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colRect(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colRect(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI)
             MamezuRectObject(I - 1) = DelI
@@ -647,7 +647,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLine(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colLine(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cLine
             cAlbumObjectArray.cLineCopy(dpltxt, DelI)
             MamezuLineObject(I - 1) = DelI
@@ -661,7 +661,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colBrackets(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colBrackets(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI)
             MamezuBracketsObject(I - 1) = DelI
@@ -675,7 +675,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colCurlyBrace(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colCurlyBrace(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI)
             MamezuCurlyBraceObject(I - 1) = DelI
@@ -689,7 +689,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLeftBracket(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colLeftBracket(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI)
             MamezuLeftBracketObject(I - 1) = DelI
@@ -703,7 +703,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colPolygon(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colPolygon(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cPolygon
             cAlbumObjectArray.cPolygonCopy(dpltxt, DelI)
             MamezuPolygonObject(I - 1) = DelI
@@ -717,7 +717,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colPole(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colPole(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cPole
             cAlbumObjectArray.cPoleCopy(dpltxt, DelI)
             MamezuPoleObject(I - 1) = DelI
@@ -731,7 +731,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colGroup(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colGroup(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cGroup
             cAlbumObjectArray.cGroupCopy(dpltxt, DelI)
             MamezuGroupObject(I - 1) = DelI
@@ -746,7 +746,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colMeasure(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colMeasure(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cMeasure
             cAlbumObjectArray.cMeasureCopy(dpltxt, DelI)
             MamezuMeasureObject(I - 1) = DelI
@@ -760,7 +760,7 @@ Module cAlbumMamezuArray
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLead(1)(CStr((PicNum - 1) * 1000 + I))
+            dpltxt = cAlbumObjectDraw.m_colLead(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cLead
             cAlbumObjectArray.cLeadCopy(dpltxt, DelI)
             MamezuLeadObject(I - 1) = DelI
@@ -822,7 +822,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuYokoTextBoxObject(I - 1)
             DelI2 = New cTextBox
             cAlbumObjectArray.cTextBoxCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colYokoTextBox(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colYokoTextBox(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -834,7 +834,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuLineBalloonObject(I - 1)
             DelI2 = New cLineBalloon
             cAlbumObjectArray.cLineBalloonCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLineBalloon(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colLineBalloon(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -846,7 +846,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuTateTextBoxObject(I - 1)
             DelI2 = New cTextBox
             cAlbumObjectArray.cTextBoxCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colTateTextBox(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colTateTextBox(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -858,7 +858,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuArrowObject(I - 1)
             DelI2 = New cLine
             cAlbumObjectArray.cLineCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colArrow(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colArrow(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -870,7 +870,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuEllipseObject(I - 1)
             DelI2 = New cEllipse
             cAlbumObjectArray.cEllipseCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colEllipse(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colEllipse(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -882,7 +882,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuRectObject(I - 1)
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colRect(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colRect(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -894,7 +894,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuLineObject(I - 1)
             DelI2 = New cLine
             cAlbumObjectArray.cLineCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLine(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colLine(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -906,7 +906,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuBracketsObject(I - 1)
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colBrackets(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colBrackets(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -918,7 +918,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuCurlyBraceObject(I - 1)
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colCurlyBrace(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colCurlyBrace(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -930,7 +930,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuLeftBracketObject(I - 1)
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLeftBracket(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colLeftBracket(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -942,7 +942,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuPolygonObject(I - 1)
             DelI2 = New cPolygon
             cAlbumObjectArray.cPolygonCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colPolygon(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colPolygon(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -954,7 +954,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuPoleObject(I - 1)
             DelI2 = New cPole
             cAlbumObjectArray.cPoleCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colPole(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colPole(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -966,7 +966,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuGroupObject(I - 1)
             DelI2 = New cGroup
             cAlbumObjectArray.cGroupCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colGroup(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colGroup(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -979,7 +979,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuMeasureObject(I - 1)
             DelI2 = New cMeasure
             cAlbumObjectArray.cMeasureCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colMeasure(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colMeasure(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -991,7 +991,7 @@ Module cAlbumMamezuArray
             dpltxt = MamezuLeadObject(I - 1)
             DelI2 = New cLead
             cAlbumObjectArray.cLeadCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLead(1).Add(CStr(((PicNum - 1) * 1000) + I), DelI2)
+            cAlbumObjectDraw.m_colLead(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next

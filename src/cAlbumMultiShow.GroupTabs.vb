@@ -148,176 +148,176 @@ Partial Module cAlbumMultiShow
                         ' Keys stay unique only while an item holds fewer than 1000 objects of one
                         ' kind. Destination keys must match source keys, because readers look
                         ' objects up by rebuilding the same key.
-                        SrcObject = tempAlbumcolYokoTextBox(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolYokoTextBox(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         ' A new instance is created for each destination entry, so the two groups
                         ' never share the same object reference in their collections.
                         TmpObject = New cTextBox
                         cTextBoxCopy(SrcObject, TmpObject)
-                        tempAlbumcolYokoTextBox(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolYokoTextBox(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     '吹き出し線
                     KoNum = tempAlbumLineBalloonArray(SrcIndex)(i)(j)
                     tempAlbumLineBalloonArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolLineBalloon(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolLineBalloon(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cLineBalloon
                         cLineBalloonCopy(SrcObject, TmpObject)
-                        tempAlbumcolLineBalloon(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolLineBalloon(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     'テキストボックス（縦）
                     KoNum = tempAlbumTateTextBoxArray(SrcIndex)(i)(j)
                     tempAlbumTateTextBoxArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolTateTextBox(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolTateTextBox(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cTextBox
                         cTextBoxCopy(SrcObject, TmpObject)
-                        tempAlbumcolTateTextBox(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolTateTextBox(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     '矢印線
                     KoNum = tempAlbumArrowArray(SrcIndex)(i)(j)
                     tempAlbumArrowArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolArrow(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolArrow(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         ' Arrows use the same cLine type and copy routine as straight lines and
                         ' added lines. Only the collection they are stored in differs.
                         TmpObject = New cLine
                         cLineCopy(SrcObject, TmpObject)
-                        tempAlbumcolArrow(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolArrow(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     '楕円
                     KoNum = tempAlbumEllipseArray(SrcIndex)(i)(j)
                     tempAlbumEllipseArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolEllipse(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolEllipse(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cEllipse
                         cEllipseCopy(SrcObject, TmpObject)
-                        tempAlbumcolEllipse(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolEllipse(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     '四角形
                     KoNum = tempAlbumRectArray(SrcIndex)(i)(j)
                     tempAlbumRectArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolRect(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolRect(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cRect
                         cRectCopy(SrcObject, TmpObject)
-                        tempAlbumcolRect(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolRect(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     '直線
                     KoNum = tempAlbumLineArray(SrcIndex)(i)(j)
                     tempAlbumLineArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolLine(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolLine(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cLine
                         cLineCopy(SrcObject, TmpObject)
-                        tempAlbumcolLine(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolLine(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing
                     Next
                     'コーナーブラケット
                     KoNum = tempAlbumBracketsArray(SrcIndex)(i)(j)
                     tempAlbumBracketsArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolBrackets(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolBrackets(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         ' Corner brackets, curly braces and square brackets are all held as cRect
                         ' and copied with cRectCopy.
                         TmpObject = New cRect
                         cRectCopy(SrcObject, TmpObject)
-                        tempAlbumcolBrackets(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolBrackets(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     'カーリーブレス
                     KoNum = tempAlbumCurlyBraceArray(SrcIndex)(i)(j)
                     tempAlbumCurlyBraceArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolCurlyBrace(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolCurlyBrace(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cRect
                         cRectCopy(SrcObject, TmpObject)
-                        tempAlbumcolCurlyBrace(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolCurlyBrace(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     '角型ブラケット
                     KoNum = tempAlbumLeftBracketArray(SrcIndex)(i)(j)
                     tempAlbumLeftBracketArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolLeftBracket(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolLeftBracket(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cRect
                         cRectCopy(SrcObject, TmpObject)
-                        tempAlbumcolLeftBracket(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolLeftBracket(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     'クリップアート
                     KoNum = tempAlbumClipPicArray(SrcIndex)(i)(j)
                     tempAlbumClipPicArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolClipPic(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolClipPic(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cClipPic
                         cClipPicCopy(SrcObject, TmpObject)
-                        tempAlbumcolClipPic(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolClipPic(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     '多角形
                     KoNum = tempAlbumPolygonArray(SrcIndex)(i)(j)
                     tempAlbumPolygonArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolPolygon(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolPolygon(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cPolygon
                         cPolygonCopy(SrcObject, TmpObject)
-                        tempAlbumcolPolygon(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolPolygon(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     '棒
                     KoNum = tempAlbumPoleArray(SrcIndex)(i)(j)
                     tempAlbumPoleArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolPole(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolPole(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cPole
                         cPoleCopy(SrcObject, TmpObject)
-                        tempAlbumcolPole(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolPole(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     'グループ
                     KoNum = tempAlbumGroupArray(SrcIndex)(i)(j)
                     tempAlbumGroupArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolGroup(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolGroup(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cGroup
                         cGroupCopy(SrcObject, TmpObject)
-                        tempAlbumcolGroup(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolGroup(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     '計測
                     KoNum = tempAlbumMeasureArray(SrcIndex)(i)(j)
                     tempAlbumMeasureArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolMeasure(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolMeasure(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cMeasure
                         cMeasureCopy(SrcObject, TmpObject)
-                        tempAlbumcolMeasure(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolMeasure(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     '引出し線
                     KoNum = tempAlbumLeadArray(SrcIndex)(i)(j)
                     tempAlbumLeadArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolLead(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolLead(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cLead
                         cLeadCopy(SrcObject, TmpObject)
-                        tempAlbumcolLead(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolLead(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                     '追加線
                     KoNum = tempAlbumAddLineArray(SrcIndex)(i)(j)
                     tempAlbumAddLineArray(DestIndex)(i)(j) = KoNum
                     For TotalPageNum = 0 To KoNum - 1
-                        SrcObject = tempAlbumcolAddLine(SrcIndex)(i)(((j - 1) * 1000 + TotalPageNum + 1).ToString)
+                        SrcObject = tempAlbumcolAddLine(SrcIndex)(i)(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString)
                         TmpObject = New cLine
                         cLineCopy(SrcObject, TmpObject)
-                        tempAlbumcolAddLine(DestIndex)(i).Add(((j - 1) * 1000 + TotalPageNum + 1).ToString, TmpObject)
+                        tempAlbumcolAddLine(DestIndex)(i).Add(((j - 1) * cAlbumObjectArray.ObjectNumPerPic + TotalPageNum + 1).ToString, TmpObject)
                         TmpObject = Nothing : SrcObject = Nothing
                     Next
                 Next j

@@ -195,8 +195,8 @@ Partial Module cAlbumMultiShow
                         ' key "1001", the same as the first entry on page 2, and that second Add
                         ' is skipped. A Hashtable lookup on an absent key returns Nothing, so a
                         ' missing live entry is saved as Nothing under its key.
-                        wkobj = cAlbumObjectDraw.m_colYokoTextBox(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolYokoTextBox(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colYokoTextBox(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolYokoTextBox(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         ' If the next lookup fails and is skipped, wkobj is Nothing rather than
                         ' the previous shape. This keeps an earlier object from being stored under
                         ' a later key.
@@ -209,16 +209,16 @@ Partial Module cAlbumMultiShow
                     wkCount = cAlbumObjectArray.LineBalloonArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumLineBalloonArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colLineBalloon(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolLineBalloon(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colLineBalloon(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolLineBalloon(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
                     wkCount = cAlbumObjectArray.TateTextBoxArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumTateTextBoxArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colTateTextBox(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolTateTextBox(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colTateTextBox(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolTateTextBox(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
@@ -228,96 +228,96 @@ Partial Module cAlbumMultiShow
                     wkCount = cAlbumObjectArray.ArrowArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumArrowArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colArrow(j)(CStr((i - 1) * 1000 + counter + 1))       '[Add 2008/09/26]
-                        tempAlbumcolArrow(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colArrow(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))       '[Add 2008/09/26]
+                        tempAlbumcolArrow(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
                     wkCount = cAlbumObjectArray.EllipseArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumEllipseArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colEllipse(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolEllipse(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colEllipse(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolEllipse(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
                     wkCount = cAlbumObjectArray.RectArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumRectArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colRect(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolRect(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colRect(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolRect(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
                     wkCount = cAlbumObjectArray.LineArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumLineArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colLine(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolLine(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colLine(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolLine(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
                     wkCount = cAlbumObjectArray.BracketsArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumBracketsArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colBrackets(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolBrackets(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colBrackets(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolBrackets(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
                     wkCount = cAlbumObjectArray.CurlyBraceArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumCurlyBraceArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colCurlyBrace(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolCurlyBrace(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colCurlyBrace(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolCurlyBrace(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
                     wkCount = cAlbumObjectArray.LeftBracketArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumLeftBracketArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colLeftBracket(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolLeftBracket(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colLeftBracket(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolLeftBracket(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
                     wkCount = cAlbumObjectArray.ClipPicArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumClipPicArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colClipPic(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolClipPic(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colClipPic(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolClipPic(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
                     wkCount = cAlbumObjectArray.PolygonArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumPolygonArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colPolygon(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolPolygon(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colPolygon(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolPolygon(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
                     wkCount = cAlbumObjectArray.PoleArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumPoleArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colPole(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolPole(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colPole(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolPole(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
                     wkCount = cAlbumObjectArray.GroupArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumGroupArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colGroup(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolGroup(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colGroup(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolGroup(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
                     wkCount = cAlbumObjectArray.MeasureArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumMeasureArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colMeasure(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolMeasure(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colMeasure(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolMeasure(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
@@ -325,8 +325,8 @@ Partial Module cAlbumMultiShow
                     wkCount = cAlbumObjectArray.LeadArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumLeadArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colLead(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolLead(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colLead(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolLead(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
@@ -336,8 +336,8 @@ Partial Module cAlbumMultiShow
                     ' A count of zero or less skips the copy. Only the count is saved for that
                     ' page.
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
-                        wkobj = cAlbumObjectDraw.m_colAddLine(j)(CStr((i - 1) * 1000 + counter + 1))        '[Add 2008/09/26]
-                        tempAlbumcolAddLine(tmpTabIndex)(j).Add(CStr((i - 1) * 1000 + counter + 1), wkobj)
+                        wkobj = cAlbumObjectDraw.m_colAddLine(j)(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1))        '[Add 2008/09/26]
+                        tempAlbumcolAddLine(tmpTabIndex)(j).Add(CStr((i - 1) * cAlbumObjectArray.ObjectNumPerPic + counter + 1), wkobj)
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
                 Next i

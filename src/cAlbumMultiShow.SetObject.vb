@@ -158,8 +158,8 @@ Partial Module cAlbumMultiShow
 					' gives "2005". Keys stay unique only while a row holds fewer than 1000 items,
 					' and the saved tables must use the same scheme. A key missing from the saved
 					' table reads as Nothing and is added as Nothing.
-					obj = tempAlbumcolYokoTextBox(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colYokoTextBox(i).Add((CStr((iRow - 1) * 1000 + iCol + 1)), obj)
+					obj = tempAlbumcolYokoTextBox(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colYokoTextBox(i).Add((CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1)), obj)
 					obj = Nothing
 					
 				Next iCol
@@ -167,127 +167,127 @@ Partial Module cAlbumMultiShow
 				YokoLineNum = tempAlbumLineBalloonArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.LineBalloonArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolLineBalloon(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colLineBalloon(i).Add((CStr((iRow - 1) * 1000 + iCol + 1)), obj)
+					obj = tempAlbumcolLineBalloon(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colLineBalloon(i).Add((CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1)), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumTateTextBoxArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.TateTextBoxArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolTateTextBox(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colTateTextBox(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolTateTextBox(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colTateTextBox(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumArrowArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.ArrowArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolArrow(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colArrow(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolArrow(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colArrow(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumEllipseArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.EllipseArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolEllipse(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colEllipse(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolEllipse(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colEllipse(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumRectArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.RectArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolRect(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colRect(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolRect(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colRect(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumLineArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.LineArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolLine(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colLine(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolLine(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colLine(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumBracketsArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.BracketsArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolBrackets(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colBrackets(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolBrackets(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colBrackets(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumCurlyBraceArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.CurlyBraceArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolCurlyBrace(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colCurlyBrace(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolCurlyBrace(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colCurlyBrace(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumLeftBracketArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.LeftBracketArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolLeftBracket(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colLeftBracket(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolLeftBracket(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colLeftBracket(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumClipPicArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.ClipPicArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolClipPic(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colClipPic(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolClipPic(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colClipPic(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumPolygonArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.PolygonArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolPolygon(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colPolygon(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolPolygon(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colPolygon(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumPoleArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.PoleArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolPole(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colPole(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolPole(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colPole(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumGroupArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.GroupArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolGroup(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colGroup(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolGroup(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colGroup(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumMeasureArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.MeasureArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolMeasure(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colMeasure(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolMeasure(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colMeasure(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
 				
 				YokoLineNum = tempAlbumLeadArray(tmpTabIndex)(i)(iRow)
 				cAlbumObjectArray.LeadArray(i, iRow) = YokoLineNum
 				For iCol = 0 To YokoLineNum - 1
-					obj = tempAlbumcolLead(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-					cAlbumObjectDraw.m_colLead(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+					obj = tempAlbumcolLead(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+					cAlbumObjectDraw.m_colLead(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
 					obj = Nothing
 				Next iCol
                 YokoLineNum = tempAlbumAddLineArray(tmpTabIndex)(i)(iRow)
                 cAlbumObjectArray.AddLineArray(i, iRow) = YokoLineNum
                 For iCol = 0 To YokoLineNum - 1
-                    obj = tempAlbumcolAddLine(tmpTabIndex)(i)(CStr((iRow - 1) * 1000 + iCol + 1))
-                    cAlbumObjectDraw.m_colAddLine(i).Add(CStr((iRow - 1) * 1000 + iCol + 1), obj)
+                    obj = tempAlbumcolAddLine(tmpTabIndex)(i)(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1))
+                    cAlbumObjectDraw.m_colAddLine(i).Add(CStr((iRow - 1) * cAlbumObjectArray.ObjectNumPerPic + iCol + 1), obj)
                     obj = Nothing
                 Next iCol
             Next iRow

@@ -311,7 +311,7 @@ Partial Module cAlbumMultiShow
 							' The Hashtable key is (ii - 1) * 1000 + jj + 1. For example, ii = 2
 							' and jj = 2 give "1003". Keys stay unique only while every count in
 							' row 0 stays below 1000.
-							myTag = CStr((ii - 1) * 1000 + jj + 1)
+							myTag = CStr((ii - 1) * cAlbumObjectArray.ObjectNumPerPic + jj + 1)
 							YokoTextBox = CType(m_colYokoTextBox(0)(myTag), cTextBox)
 							' A key with no box returns Nothing from the Hashtable indexer, so
 							' gaps in the numbering are skipped.
@@ -337,7 +337,7 @@ Partial Module cAlbumMultiShow
 						For jj = 0 To i - 1
 							' This uses the same key scheme as the current tab. Because Option
 							' Strict is Off, the Integer result becomes the String key implicitly.
-							myTag = (ii - 1) * 1000 + jj + 1
+							myTag = (ii - 1) * cAlbumObjectArray.ObjectNumPerPic + jj + 1
 							YokoTextBox = CType(tempAlbumcolYokoTextBox(k)(0)(myTag), cTextBox)
 							If YokoTextBox Is Nothing Then
 							Else

@@ -71,12 +71,12 @@ Module cExcelMeasureDraw
 			' picture 2 with measure 5 gives "1005". Keys stay distinct between pictures only
 			' while object numbers stay below 1000.
 			Dim MeasureObject As cMeasure = CType( _
-					.Item((((PicNum - 1) * 1000) + MeasureObjNum).ToString), _
+					.Item((((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + MeasureObjNum).ToString), _
 					cMeasure _
 				)
 
 			ArrowObject = CType( _
-					cAlbumObjectDraw.m_colArrow(Index).Item((((PicNum - 1) * 1000) + ArrowObjNum).ToString), _
+					cAlbumObjectDraw.m_colArrow(Index).Item((((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + ArrowObjNum).ToString), _
 					cLine _
 				)
 			' Nothing is drawn when either object is missing, when the measure is switched off, or
