@@ -162,7 +162,7 @@ Partial Module cAlbumLayout
             Dim myPf As New PARAFORMAT2
             myPf.cbSize = SizeOf(myPf)
             myPf.dwMask = PFM_LINESPACING
-            myPf.bLineSpacingRule = 4 'EXACTLY()
+            myPf.bLineSpacingRule = LINESPACEEXACTLY 'EXACTLY()
 
             ' dyLineSpacing is in twips. With rule 4 (exactly) every line takes this height
             ' regardless of font.
@@ -187,7 +187,7 @@ Partial Module cAlbumLayout
         Dim myPf As New PARAFORMAT2
         myPf.cbSize = SizeOf(myPf)
         myPf.dwMask = PFM_LINESPACING
-        myPf.bLineSpacingRule = 4 'EXACTLY()
+        myPf.bLineSpacingRule = LINESPACEEXACTLY 'EXACTLY()
         SendMessagePARAFORMAT2(hwnd, EM_GETPARAFORMAT, 0, myPf)
 
         ' This is the inverse of the conversion in SetLineSpace: twips from the paragraph at the
