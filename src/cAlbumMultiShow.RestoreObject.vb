@@ -122,12 +122,12 @@ Partial Module cAlbumMultiShow
             Else
                 tempAlbumcolMeasure(tmpTabIndex)(j).Clear()
             End If
-            If tempAlbumcolLead(tmpTabIndex)(j) Is Nothing Then   'Bug1175
+            If tempAlbumcolLead(tmpTabIndex)(j) Is Nothing Then
                 tempAlbumcolLead(tmpTabIndex)(j) = New System.Collections.Hashtable()
             Else
                 tempAlbumcolLead(tmpTabIndex)(j).Clear()
             End If
-            If tempAlbumcolAddLine(tmpTabIndex)(j) Is Nothing Then    'Bug1937
+            If tempAlbumcolAddLine(tmpTabIndex)(j) Is Nothing Then
                 tempAlbumcolAddLine(tmpTabIndex)(j) = New System.Collections.Hashtable()
             Else
                 tempAlbumcolAddLine(tmpTabIndex)(j).Clear()
@@ -173,7 +173,7 @@ Partial Module cAlbumMultiShow
 
                 ReDim tempAlbumMeasureArray(tmpTabIndex)(i)(m_YokoTextBoxArrayUbound)           '2008/09/26 Upd Add m_YokoTextBoxArrayUbound
 
-                ReDim tempAlbumLeadArray(tmpTabIndex)(i)(m_YokoTextBoxArrayUbound)      'Bug1175  '2008/09/26 Upd Add m_YokoTextBoxArrayUbound
+                ReDim tempAlbumLeadArray(tmpTabIndex)(i)(m_YokoTextBoxArrayUbound)      '2008/09/26 Upd Add m_YokoTextBoxArrayUbound
 
                 ReDim tempAlbumAddLineArray(tmpTabIndex)(i)(m_YokoTextBoxArrayUbound)           '2008/09/26 Upd Add m_YokoTextBoxArrayUbound
             Next i
@@ -321,7 +321,6 @@ Partial Module cAlbumMultiShow
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
-                    'Bug1175
                     wkCount = cAlbumObjectArray.LeadArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumLeadArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     For counter = 0 To wkCount - 1                   '[Add 2008/09/26]
@@ -330,7 +329,6 @@ Partial Module cAlbumMultiShow
                         wkobj = Nothing                           '[Add 2008/09/26]
                     Next counter                                     '[Add 2008/09/26]
 
-                    'Bug1937
                     wkCount = cAlbumObjectArray.AddLineArray(j, i)                         '[Add 2008/09/26]
                     tempAlbumAddLineArray(tmpTabIndex)(j)(i) = wkCount          '[Add 2008/09/26]
                     ' A count of zero or less skips the copy. Only the count is saved for that
