@@ -307,180 +307,180 @@ Module cAlbumMamezuArray
         ' Copies every shape of photo IntWk - 1 onto photo IntWk, so IntWk must be at least 2.
         ' Shapes already on the target are removed first, because the Adds below reuse the
         ' target's keys and would collide with ones still present.
-        cAlbumObjectArray.SubDeleteAlbumObject(1, IntWk, IntWk) '念のため消しとく
+        cAlbumObjectArray.SubDeleteAlbumObject(cAlbumObject.MamezuIndex, IntWk, IntWk) '念のため消しとく
 
         Dim DelI2 As Object
         Dim J As Integer
         ' The target takes the source's count before its items are added, so the count and the
         ' keys 1..J agree.
-        J = cAlbumObjectArray.YokoTextBoxArray(1, IntWk - 1)
-        cAlbumObjectArray.YokoTextBoxArray(1, IntWk) = J
+        J = cAlbumObjectArray.YokoTextBoxArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.YokoTextBoxArray(cAlbumObject.MamezuIndex, IntWk) = J
         Dim I As Integer
         Dim dpltxt As Object
         For I = 1 To J
             ' Source keys use IntWk - 2 and target keys IntWk - 1, e.g. IntWk 3 reads "1001".. and
             ' adds "2001"...
-            dpltxt = cAlbumObjectDraw.m_colYokoTextBox(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colYokoTextBox(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             ' A new object is filled by the copy routine, so the two photos never share one
             ' instance.
             DelI2 = New cTextBox
             cAlbumObjectArray.cTextBoxCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colYokoTextBox(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colYokoTextBox(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
-        J = cAlbumObjectArray.LineBalloonArray(1, IntWk - 1)
-        cAlbumObjectArray.LineBalloonArray(1, IntWk) = J
+        J = cAlbumObjectArray.LineBalloonArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.LineBalloonArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLineBalloon(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colLineBalloon(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cLineBalloon
             cAlbumObjectArray.cLineBalloonCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLineBalloon(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colLineBalloon(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
-        J = cAlbumObjectArray.TateTextBoxArray(1, IntWk - 1)
-        cAlbumObjectArray.TateTextBoxArray(1, IntWk) = J
+        J = cAlbumObjectArray.TateTextBoxArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.TateTextBoxArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colTateTextBox(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colTateTextBox(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cTextBox
             cAlbumObjectArray.cTextBoxCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colTateTextBox(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colTateTextBox(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
-        J = cAlbumObjectArray.ArrowArray(1, IntWk - 1)
-        cAlbumObjectArray.ArrowArray(1, IntWk) = J
+        J = cAlbumObjectArray.ArrowArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.ArrowArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colArrow(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colArrow(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cLine
             cAlbumObjectArray.cLineCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colArrow(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colArrow(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
-        J = cAlbumObjectArray.EllipseArray(1, IntWk - 1)
-        cAlbumObjectArray.EllipseArray(1, IntWk) = J
+        J = cAlbumObjectArray.EllipseArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.EllipseArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colEllipse(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colEllipse(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cEllipse
             cAlbumObjectArray.cEllipseCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colEllipse(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colEllipse(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
-        J = cAlbumObjectArray.RectArray(1, IntWk - 1)
-        cAlbumObjectArray.RectArray(1, IntWk) = J
+        J = cAlbumObjectArray.RectArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.RectArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colRect(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colRect(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colRect(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colRect(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
-        J = cAlbumObjectArray.LineArray(1, IntWk - 1)
-        cAlbumObjectArray.LineArray(1, IntWk) = J
+        J = cAlbumObjectArray.LineArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.LineArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLine(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colLine(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cLine
             cAlbumObjectArray.cLineCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLine(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colLine(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
-        J = cAlbumObjectArray.BracketsArray(1, IntWk - 1)
-        cAlbumObjectArray.BracketsArray(1, IntWk) = J
+        J = cAlbumObjectArray.BracketsArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.BracketsArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colBrackets(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colBrackets(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colBrackets(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colBrackets(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
-        J = cAlbumObjectArray.CurlyBraceArray(1, IntWk - 1)
-        cAlbumObjectArray.CurlyBraceArray(1, IntWk) = J
+        J = cAlbumObjectArray.CurlyBraceArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.CurlyBraceArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colCurlyBrace(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colCurlyBrace(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colCurlyBrace(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colCurlyBrace(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
-        J = cAlbumObjectArray.LeftBracketArray(1, IntWk - 1)
-        cAlbumObjectArray.LeftBracketArray(1, IntWk) = J
+        J = cAlbumObjectArray.LeftBracketArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.LeftBracketArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLeftBracket(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colLeftBracket(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLeftBracket(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colLeftBracket(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
-        J = cAlbumObjectArray.PolygonArray(1, IntWk - 1)
-        cAlbumObjectArray.PolygonArray(1, IntWk) = J
+        J = cAlbumObjectArray.PolygonArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.PolygonArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colPolygon(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colPolygon(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cPolygon
             cAlbumObjectArray.cPolygonCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colPolygon(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colPolygon(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
-        J = cAlbumObjectArray.PoleArray(1, IntWk - 1)
-        cAlbumObjectArray.PoleArray(1, IntWk) = J
+        J = cAlbumObjectArray.PoleArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.PoleArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colPole(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colPole(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cPole
             cAlbumObjectArray.cPoleCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colPole(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colPole(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
-        J = cAlbumObjectArray.GroupArray(1, IntWk - 1)
-        cAlbumObjectArray.GroupArray(1, IntWk) = J
+        J = cAlbumObjectArray.GroupArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.GroupArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colGroup(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colGroup(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cGroup
             cAlbumObjectArray.cGroupCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colGroup(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colGroup(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
 
-        J = cAlbumObjectArray.MeasureArray(1, IntWk - 1)
-        cAlbumObjectArray.MeasureArray(1, IntWk) = J
+        J = cAlbumObjectArray.MeasureArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.MeasureArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colMeasure(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colMeasure(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cMeasure
             cAlbumObjectArray.cMeasureCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colMeasure(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colMeasure(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
-        J = cAlbumObjectArray.LeadArray(1, IntWk - 1)
-        cAlbumObjectArray.LeadArray(1, IntWk) = J
+        J = cAlbumObjectArray.LeadArray(cAlbumObject.MamezuIndex, IntWk - 1)
+        cAlbumObjectArray.LeadArray(cAlbumObject.MamezuIndex, IntWk) = J
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLead(1)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
+            dpltxt = cAlbumObjectDraw.m_colLead(cAlbumObject.MamezuIndex)(CStr((IntWk - 2) * cAlbumObjectArray.ObjectNumPerPic + I))   'IntWk-2
             DelI2 = New cLead
             cAlbumObjectArray.cLeadCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLead(1).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
+            cAlbumObjectDraw.m_colLead(cAlbumObject.MamezuIndex).Add(CStr((IntWk - 1) * cAlbumObjectArray.ObjectNumPerPic + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
@@ -553,7 +553,7 @@ Module cAlbumMamezuArray
         tmMamezuCopyInfo.HasInfo = True
 
         '豆図オブジェクトをオリジナル番号から作成
-        J = cAlbumObjectArray.YokoTextBoxArray(1, PicNum)
+        J = cAlbumObjectArray.YokoTextBoxArray(cAlbumObject.MamezuIndex, PicNum)
         ' ReDim only for a positive count, so a kind with no items stays Nothing.
         If J > 0 Then
             ReDim MamezuYokoTextBoxObject(J - 1)
@@ -562,7 +562,7 @@ Module cAlbumMamezuArray
         For I = 1 To J
             ' Photo PicNum's items are keyed (PicNum - 1) * 1000 + I, e.g. PicNum 2 gives "1001",
             ' "1002"...
-            dpltxt = cAlbumObjectDraw.m_colYokoTextBox(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colYokoTextBox(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             ' Stored as a new copy, so later edits to the photo do not change the buffer.
             DelI = New cTextBox
             cAlbumObjectArray.cTextBoxCopy(dpltxt, DelI)
@@ -571,13 +571,13 @@ Module cAlbumMamezuArray
             DelI = Nothing
         Next
 
-        J = cAlbumObjectArray.LineBalloonArray(1, PicNum)
+        J = cAlbumObjectArray.LineBalloonArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuLineBalloonObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLineBalloon(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colLineBalloon(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cLineBalloon
             cAlbumObjectArray.cLineBalloonCopy(dpltxt, DelI)
             MamezuLineBalloonObject(I - 1) = DelI
@@ -585,13 +585,13 @@ Module cAlbumMamezuArray
             DelI = Nothing
         Next
 
-        J = cAlbumObjectArray.TateTextBoxArray(1, PicNum)
+        J = cAlbumObjectArray.TateTextBoxArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuTateTextBoxObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colTateTextBox(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colTateTextBox(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cTextBox
             cAlbumObjectArray.cTextBoxCopy(dpltxt, DelI)
             MamezuTateTextBoxObject(I - 1) = DelI
@@ -599,13 +599,13 @@ Module cAlbumMamezuArray
             DelI = Nothing
         Next
 
-        J = cAlbumObjectArray.ArrowArray(1, PicNum)
+        J = cAlbumObjectArray.ArrowArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuArrowObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colArrow(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colArrow(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cLine
             cAlbumObjectArray.cLineCopy(dpltxt, DelI)
             MamezuArrowObject(I - 1) = DelI
@@ -613,13 +613,13 @@ Module cAlbumMamezuArray
             DelI = Nothing
         Next
 
-        J = cAlbumObjectArray.EllipseArray(1, PicNum)
+        J = cAlbumObjectArray.EllipseArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuEllipseObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colEllipse(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colEllipse(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cEllipse
             cAlbumObjectArray.cEllipseCopy(dpltxt, DelI)
             MamezuEllipseObject(I - 1) = DelI
@@ -627,13 +627,13 @@ Module cAlbumMamezuArray
             DelI = Nothing
         Next
 
-        J = cAlbumObjectArray.RectArray(1, PicNum)
+        J = cAlbumObjectArray.RectArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuRectObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colRect(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colRect(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI)
             MamezuRectObject(I - 1) = DelI
@@ -641,13 +641,13 @@ Module cAlbumMamezuArray
             DelI = Nothing
         Next
 
-        J = cAlbumObjectArray.LineArray(1, PicNum)
+        J = cAlbumObjectArray.LineArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuLineObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLine(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colLine(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cLine
             cAlbumObjectArray.cLineCopy(dpltxt, DelI)
             MamezuLineObject(I - 1) = DelI
@@ -655,13 +655,13 @@ Module cAlbumMamezuArray
             DelI = Nothing
         Next
 
-        J = cAlbumObjectArray.BracketsArray(1, PicNum)
+        J = cAlbumObjectArray.BracketsArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuBracketsObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colBrackets(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colBrackets(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI)
             MamezuBracketsObject(I - 1) = DelI
@@ -669,13 +669,13 @@ Module cAlbumMamezuArray
             DelI = Nothing
         Next
 
-        J = cAlbumObjectArray.CurlyBraceArray(1, PicNum)
+        J = cAlbumObjectArray.CurlyBraceArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuCurlyBraceObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colCurlyBrace(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colCurlyBrace(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI)
             MamezuCurlyBraceObject(I - 1) = DelI
@@ -683,13 +683,13 @@ Module cAlbumMamezuArray
             DelI = Nothing
         Next
 
-        J = cAlbumObjectArray.LeftBracketArray(1, PicNum)
+        J = cAlbumObjectArray.LeftBracketArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuLeftBracketObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLeftBracket(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colLeftBracket(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI)
             MamezuLeftBracketObject(I - 1) = DelI
@@ -697,13 +697,13 @@ Module cAlbumMamezuArray
             DelI = Nothing
         Next
 
-        J = cAlbumObjectArray.PolygonArray(1, PicNum)
+        J = cAlbumObjectArray.PolygonArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuPolygonObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colPolygon(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colPolygon(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cPolygon
             cAlbumObjectArray.cPolygonCopy(dpltxt, DelI)
             MamezuPolygonObject(I - 1) = DelI
@@ -711,13 +711,13 @@ Module cAlbumMamezuArray
             DelI = Nothing
         Next
 
-        J = cAlbumObjectArray.PoleArray(1, PicNum)
+        J = cAlbumObjectArray.PoleArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuPoleObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colPole(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colPole(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cPole
             cAlbumObjectArray.cPoleCopy(dpltxt, DelI)
             MamezuPoleObject(I - 1) = DelI
@@ -725,13 +725,13 @@ Module cAlbumMamezuArray
             DelI = Nothing
         Next
 
-        J = cAlbumObjectArray.GroupArray(1, PicNum)
+        J = cAlbumObjectArray.GroupArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuGroupObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colGroup(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colGroup(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cGroup
             cAlbumObjectArray.cGroupCopy(dpltxt, DelI)
             MamezuGroupObject(I - 1) = DelI
@@ -740,13 +740,13 @@ Module cAlbumMamezuArray
         Next
 
 
-        J = cAlbumObjectArray.MeasureArray(1, PicNum)
+        J = cAlbumObjectArray.MeasureArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuMeasureObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colMeasure(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colMeasure(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cMeasure
             cAlbumObjectArray.cMeasureCopy(dpltxt, DelI)
             MamezuMeasureObject(I - 1) = DelI
@@ -754,13 +754,13 @@ Module cAlbumMamezuArray
             DelI = Nothing
         Next
 
-        J = cAlbumObjectArray.LeadArray(1, PicNum)
+        J = cAlbumObjectArray.LeadArray(cAlbumObject.MamezuIndex, PicNum)
         If J > 0 Then
             ReDim MamezuLeadObject(J - 1)
         End If
 
         For I = 1 To J
-            dpltxt = cAlbumObjectDraw.m_colLead(1)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
+            dpltxt = cAlbumObjectDraw.m_colLead(cAlbumObject.MamezuIndex)(CStr((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + I))
             DelI = New cLead
             cAlbumObjectArray.cLeadCopy(dpltxt, DelI)
             MamezuLeadObject(I - 1) = DelI
@@ -783,7 +783,7 @@ Module cAlbumMamezuArray
 
 
         '既存の描画オブジェクトがあれば消す
-        cAlbumObjectArray.SubDeleteAlbumObject(1, PicNum, PicNum)
+        cAlbumObjectArray.SubDeleteAlbumObject(cAlbumObject.MamezuIndex, PicNum, PicNum)
 
         Dim DelI2 As Object
         Dim I As Integer
@@ -813,7 +813,7 @@ Module cAlbumMamezuArray
         J = cDrawPicture.GetUbound(MamezuYokoTextBoxObject, 0) + 1
         ' The count is the buffer's upper bound plus one, since the buffers are zero-based. It is
         ' stored before the items are added under keys 1..J.
-        cAlbumObjectArray.YokoTextBoxArray(1, PicNum) = J
+        cAlbumObjectArray.YokoTextBoxArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         Dim dpltxt As Object
         ' Each item is copied again rather than moved, so the buffer stays intact for further
@@ -822,176 +822,176 @@ Module cAlbumMamezuArray
             dpltxt = MamezuYokoTextBoxObject(I - 1)
             DelI2 = New cTextBox
             cAlbumObjectArray.cTextBoxCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colYokoTextBox(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colYokoTextBox(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
         J = cDrawPicture.GetUbound(MamezuLineBalloonObject, 0) + 1
-        cAlbumObjectArray.LineBalloonArray(1, PicNum) = J
+        cAlbumObjectArray.LineBalloonArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuLineBalloonObject(I - 1)
             DelI2 = New cLineBalloon
             cAlbumObjectArray.cLineBalloonCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLineBalloon(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colLineBalloon(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
         J = cDrawPicture.GetUbound(MamezuTateTextBoxObject, 0) + 1
-        cAlbumObjectArray.TateTextBoxArray(1, PicNum) = J
+        cAlbumObjectArray.TateTextBoxArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuTateTextBoxObject(I - 1)
             DelI2 = New cTextBox
             cAlbumObjectArray.cTextBoxCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colTateTextBox(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colTateTextBox(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
         J = cDrawPicture.GetUbound(MamezuArrowObject, 0) + 1
-        cAlbumObjectArray.ArrowArray(1, PicNum) = J
+        cAlbumObjectArray.ArrowArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuArrowObject(I - 1)
             DelI2 = New cLine
             cAlbumObjectArray.cLineCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colArrow(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colArrow(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
         J = cDrawPicture.GetUbound(MamezuEllipseObject, 0) + 1
-        cAlbumObjectArray.EllipseArray(1, PicNum) = J
+        cAlbumObjectArray.EllipseArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuEllipseObject(I - 1)
             DelI2 = New cEllipse
             cAlbumObjectArray.cEllipseCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colEllipse(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colEllipse(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
         J = cDrawPicture.GetUbound(MamezuRectObject, 0) + 1
-        cAlbumObjectArray.RectArray(1, PicNum) = J
+        cAlbumObjectArray.RectArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuRectObject(I - 1)
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colRect(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colRect(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
         J = cDrawPicture.GetUbound(MamezuLineObject, 0) + 1
-        cAlbumObjectArray.LineArray(1, PicNum) = J
+        cAlbumObjectArray.LineArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuLineObject(I - 1)
             DelI2 = New cLine
             cAlbumObjectArray.cLineCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLine(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colLine(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
         J = cDrawPicture.GetUbound(MamezuBracketsObject, 0) + 1
-        cAlbumObjectArray.BracketsArray(1, PicNum) = J
+        cAlbumObjectArray.BracketsArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuBracketsObject(I - 1)
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colBrackets(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colBrackets(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
         J = cDrawPicture.GetUbound(MamezuCurlyBraceObject, 0) + 1
-        cAlbumObjectArray.CurlyBraceArray(1, PicNum) = J
+        cAlbumObjectArray.CurlyBraceArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuCurlyBraceObject(I - 1)
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colCurlyBrace(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colCurlyBrace(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
         J = cDrawPicture.GetUbound(MamezuLeftBracketObject, 0) + 1
-        cAlbumObjectArray.LeftBracketArray(1, PicNum) = J
+        cAlbumObjectArray.LeftBracketArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuLeftBracketObject(I - 1)
             DelI2 = New cRect
             cAlbumObjectArray.cRectCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLeftBracket(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colLeftBracket(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
         J = cDrawPicture.GetUbound(MamezuPolygonObject, 0) + 1
-        cAlbumObjectArray.PolygonArray(1, PicNum) = J
+        cAlbumObjectArray.PolygonArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuPolygonObject(I - 1)
             DelI2 = New cPolygon
             cAlbumObjectArray.cPolygonCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colPolygon(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colPolygon(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
         J = cDrawPicture.GetUbound(MamezuPoleObject, 0) + 1
-        cAlbumObjectArray.PoleArray(1, PicNum) = J
+        cAlbumObjectArray.PoleArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuPoleObject(I - 1)
             DelI2 = New cPole
             cAlbumObjectArray.cPoleCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colPole(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colPole(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
         J = cDrawPicture.GetUbound(MamezuGroupObject, 0) + 1
-        cAlbumObjectArray.GroupArray(1, PicNum) = J
+        cAlbumObjectArray.GroupArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuGroupObject(I - 1)
             DelI2 = New cGroup
             cAlbumObjectArray.cGroupCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colGroup(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colGroup(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
 
         J = cDrawPicture.GetUbound(MamezuMeasureObject, 0) + 1
-        cAlbumObjectArray.MeasureArray(1, PicNum) = J
+        cAlbumObjectArray.MeasureArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuMeasureObject(I - 1)
             DelI2 = New cMeasure
             cAlbumObjectArray.cMeasureCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colMeasure(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colMeasure(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
 
         J = cDrawPicture.GetUbound(MamezuLeadObject, 0) + 1
-        cAlbumObjectArray.LeadArray(1, PicNum) = J
+        cAlbumObjectArray.LeadArray(cAlbumObject.MamezuIndex, PicNum) = J
 
         For I = 1 To J
             dpltxt = MamezuLeadObject(I - 1)
             DelI2 = New cLead
             cAlbumObjectArray.cLeadCopy(dpltxt, DelI2)
-            cAlbumObjectDraw.m_colLead(1).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
+            cAlbumObjectDraw.m_colLead(cAlbumObject.MamezuIndex).Add(CStr(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic) + I), DelI2)
             DelI2 = Nothing
             dpltxt = Nothing
         Next
