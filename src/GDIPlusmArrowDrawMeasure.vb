@@ -325,8 +325,8 @@ Module GDIPlusmArrowDrawMeasure
 
         ' Adds the system 3D edge size in pixels to each dimension: 40 x 12 text with 2-pixel
         ' edges measures 42 x 14.
-        x = cAPIFunctions.GetSystemMetrics(45) 'SM_CXEDGE
-        y = cAPIFunctions.GetSystemMetrics(46) 'SM_CYEDGE
+        x = cAPIFunctions.GetSystemMetrics(SM_CXEDGE) 'SM_CXEDGE
+        y = cAPIFunctions.GetSystemMetrics(SM_CYEDGE) 'SM_CYEDGE
 
         tmpSizef = g.MeasureString(strMeasure, ff)
         ff.Dispose()

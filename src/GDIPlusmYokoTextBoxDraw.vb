@@ -51,8 +51,8 @@ Module GDIPlusmYokoTextBoxDraw
 
         Dim tmpModifyFrameX As Integer
         Dim tmpModifyFrameY As Integer
-        tmpModifyFrameX = cAPIFunctions.GetSystemMetrics(45)
-        tmpModifyFrameY = cAPIFunctions.GetSystemMetrics(46)
+        tmpModifyFrameX = cAPIFunctions.GetSystemMetrics(SM_CXEDGE)
+        tmpModifyFrameY = cAPIFunctions.GetSystemMetrics(SM_CYEDGE)
 
         ' mObj is late bound, so each member is looked up at run time. A member it lacks raises an
         ' error, which is then skipped.

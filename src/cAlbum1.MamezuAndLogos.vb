@@ -502,7 +502,7 @@ Partial Module cAlbum1
 		hdcMem = CreateCompatibleDC(hDC)
 		hdcOld = SelectObject(hdcMem, hbmpLogo)
 		' Mode 4 is HALFTONE stretching, and GDI needs the brush origin reset after choosing it.
-		SetStretchBltMode(hDC, 4)
+		SetStretchBltMode(hDC, HALFTONE)
 		SetBrushOrgEx(hDC, 0, 0, 0)
 		' The pixel factor cancels, so height = WindowH * logo mm / header mm. For example, a 60
 		' px box with a 20 mm header and a 10 mm logo gives 30 px. A 200x100 bitmap is then drawn
@@ -528,7 +528,7 @@ Partial Module cAlbum1
 				nTMARGIN = CInt(WindowH - nStretchHeight)
 		End Select
 
-		StretchBlt(hDC, nHmm, nTMARGIN, nStretchWidth, nStretchHeight, hdcMem, 0, 0, BmpW, BmpH, &HCC0020)
+		StretchBlt(hDC, nHmm, nTMARGIN, nStretchWidth, nStretchHeight, hdcMem, 0, 0, BmpW, BmpH, SRCCOPY)
 		' The old bitmap is selected back before DeleteDC so the cached logo handle is not left in
 		' a deleted DC. The logo is kept for reuse, not deleted here.
 		SelectObject(hdcMem, hdcOld)

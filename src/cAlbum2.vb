@@ -41,7 +41,7 @@ Module cAlbum2
 				If emFontSettingFrom = FontSettingFrom.MM_FromfrmForm Then
 					' -1 is MM_None. In that case the box's current selection is restyled as it
 					' stands.
-					If m_emFontSetting <> -1 Then
+					If m_emFontSetting <> FontSetting.MM_None Then
 						.SelectionStart = m_SelectedStart
 						.SelectionLength = m_SelectedEnd
 					End If

@@ -191,8 +191,8 @@ Module cDrawPicture
         End If
         ' Both values are 3-D edge sizes from GetSystemMetrics, not a pixel pitch or a font
         ' height. They serve as the side and top insets of the text rectangle.
-        xPixelPitch = GetSystemMetrics(45) ' SM_CXEDGE
-        FontHeightNormal = GetSystemMetrics(46) ' SM_CYEDGE
+        xPixelPitch = GetSystemMetrics(SM_CXEDGE) ' SM_CXEDGE
+        FontHeightNormal = GetSystemMetrics(SM_CYEDGE) ' SM_CYEDGE
 
         Select Case emType
             Case TextBoxType.CommentType
@@ -514,7 +514,7 @@ Module cDrawPicture
         ' EM_GETLINECOUNT counts lines as wrapped at the current rectangle width.
         Ret = SendMessageRectangle(hWnd, EM_SETRECT, 0, lp2RC)
 
-        RCW = SendMessageByRefInt(hWnd, 186, 0, 0) ' EM_GETLINECOUNT
+        RCW = SendMessageByRefInt(hWnd, EM_GETLINECOUNT, 0, 0) ' EM_GETLINECOUNT
         If RCW < 1 Then RCW = 1
 
         ' Alignment values above 2 leave the text at the top inset just set.
