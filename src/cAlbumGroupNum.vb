@@ -193,7 +193,7 @@ Module cAlbumGroupNum
         Dim jj As Integer
         Dim kk As Integer
         ' Group 0 is the source for every copied setting.
-        Dim xxx As Integer = 0
+        Dim SrcIndex As Integer = 0
         Dim wLayout As cPublicVar.LayoutPage
         Dim wonTotalPageNum As Integer
         Dim wTotalPageNum As Integer
@@ -203,11 +203,11 @@ Module cAlbumGroupNum
         Dim tateNum As Integer
         Dim yokoNum As Integer
 
-        wLayout = cAlbumMultiShow.tempAlbumLayoutType(xxx)
+        wLayout = cAlbumMultiShow.tempAlbumLayoutType(SrcIndex)
 
         'ページ１枚あたりの最大写真枚数を取得する
-        tateNum = cPublicVar.tmStyle(cAlbumMultiShow.tempAlbumPageInfo(xxx)(0).tmLayoutStyle, cAlbumMultiShow.tempAlbumPageInfo(xxx)(0).tmSelectedPicSheetNum, cAlbumMultiShow.tempAlbumPageInfo(xxx)(0).tmFlagSelectedPaper).tmTatenum
-        yokoNum = cPublicVar.tmStyle(cAlbumMultiShow.tempAlbumPageInfo(xxx)(0).tmLayoutStyle, cAlbumMultiShow.tempAlbumPageInfo(xxx)(0).tmSelectedPicSheetNum, cAlbumMultiShow.tempAlbumPageInfo(xxx)(0).tmFlagSelectedPaper).tmYokonum
+        tateNum = cPublicVar.tmStyle(cAlbumMultiShow.tempAlbumPageInfo(SrcIndex)(0).tmLayoutStyle, cAlbumMultiShow.tempAlbumPageInfo(SrcIndex)(0).tmSelectedPicSheetNum, cAlbumMultiShow.tempAlbumPageInfo(SrcIndex)(0).tmFlagSelectedPaper).tmTatenum
+        yokoNum = cPublicVar.tmStyle(cAlbumMultiShow.tempAlbumPageInfo(SrcIndex)(0).tmLayoutStyle, cAlbumMultiShow.tempAlbumPageInfo(SrcIndex)(0).tmSelectedPicSheetNum, cAlbumMultiShow.tempAlbumPageInfo(SrcIndex)(0).tmFlagSelectedPaper).tmYokonum
         wMaxPicInPage = tateNum * yokoNum
 
 
@@ -231,16 +231,16 @@ Module cAlbumGroupNum
         End If
 
         '初期設定ファイルでデフォルト設定の場合、米印チェックを設定
-        cAlbumMultiShow.tempAlbumFlagTYArray(Index) = cAlbumMultiShow.tempAlbumFlagTYArray(xxx)
+        cAlbumMultiShow.tempAlbumFlagTYArray(Index) = cAlbumMultiShow.tempAlbumFlagTYArray(SrcIndex)
 
         ''グループごとの領域を設定
         '入力枚数
-        cAlbumMultiShow.tempAlbumSelectedTabNum(Index) = cAlbumMultiShow.tempAlbumSelectedTabNum(xxx)
+        cAlbumMultiShow.tempAlbumSelectedTabNum(Index) = cAlbumMultiShow.tempAlbumSelectedTabNum(SrcIndex)
         ' The new group starts with no pictures entered.
         cAlbumMultiShow.tempAlbumLastPicNum(Index) = 0
         '入力ページ数
         cAlbumMultiShow.tempAlbumTotalpageNum(Index) = wTotalPageNum
-        cAlbumMultiShow.tempAlbumFlagPaperSize(Index) = cAlbumMultiShow.tempAlbumFlagPaperSize(xxx)
+        cAlbumMultiShow.tempAlbumFlagPaperSize(Index) = cAlbumMultiShow.tempAlbumFlagPaperSize(SrcIndex)
 
         '配列を設定
         ReDim Preserve cAlbumMultiShow.tempAlbumPicArray(Index)(wTotalKosu)
@@ -301,7 +301,7 @@ Module cAlbumGroupNum
         ' Page info is copied for indices 0 to wTotalPageNum, so group 0 must hold at least
         ' wTotalPageNum + 1 entries. Nothing here catches a shorter array.
         For ii = 0 To wTotalPageNum
-            cAlbumMultiShow.tempAlbumPageInfo(Index)(ii) = cAlbumMultiShow.tempAlbumPageInfo(xxx)(ii)
+            cAlbumMultiShow.tempAlbumPageInfo(Index)(ii) = cAlbumMultiShow.tempAlbumPageInfo(SrcIndex)(ii)
         Next
 
         '豆図一覧
@@ -319,86 +319,86 @@ Module cAlbumGroupNum
         Next
 
         '選択された1枚の印刷用紙に必要なシート数
-        cAlbumMultiShow.tempAlbumSelectedPicSheetNum(Index) = cAlbumMultiShow.tempAlbumSelectedPicSheetNum(xxx)
+        cAlbumMultiShow.tempAlbumSelectedPicSheetNum(Index) = cAlbumMultiShow.tempAlbumSelectedPicSheetNum(SrcIndex)
         '選択された印刷用紙１枚が
-        cAlbumMultiShow.tempAlbumFlagSelectedPaper(Index) = cAlbumMultiShow.tempAlbumFlagSelectedPaper(xxx)
+        cAlbumMultiShow.tempAlbumFlagSelectedPaper(Index) = cAlbumMultiShow.tempAlbumFlagSelectedPaper(SrcIndex)
 
 
-        ' Column xxx is copied into column Index for each index of the first dimension. Index must
+        ' Column SrcIndex is copied into column Index for each index of the first dimension. Index must
         ' lie within the second dimension.
         For ii = 0 To cDrawPicture.GetUbound(cAlbumMultiShow.tempAlbumLmargins, 0)
-            cAlbumMultiShow.tempAlbumLmargins(ii, Index) = cAlbumMultiShow.tempAlbumLmargins(ii, xxx)
+            cAlbumMultiShow.tempAlbumLmargins(ii, Index) = cAlbumMultiShow.tempAlbumLmargins(ii, SrcIndex)
         Next
         For ii = 0 To cDrawPicture.GetUbound(cAlbumMultiShow.tempAlbumRmargins, 0)
-            cAlbumMultiShow.tempAlbumRmargins(ii, Index) = cAlbumMultiShow.tempAlbumRmargins(ii, xxx)
+            cAlbumMultiShow.tempAlbumRmargins(ii, Index) = cAlbumMultiShow.tempAlbumRmargins(ii, SrcIndex)
         Next
         For ii = 0 To cDrawPicture.GetUbound(cAlbumMultiShow.tempAlbumUmargins, 0)
-            cAlbumMultiShow.tempAlbumUmargins(ii, Index) = cAlbumMultiShow.tempAlbumUmargins(ii, xxx)
+            cAlbumMultiShow.tempAlbumUmargins(ii, Index) = cAlbumMultiShow.tempAlbumUmargins(ii, SrcIndex)
         Next
         For ii = 0 To cDrawPicture.GetUbound(cAlbumMultiShow.tempAlbumDmargins, 0)
-            cAlbumMultiShow.tempAlbumDmargins(ii, Index) = cAlbumMultiShow.tempAlbumDmargins(ii, xxx)
+            cAlbumMultiShow.tempAlbumDmargins(ii, Index) = cAlbumMultiShow.tempAlbumDmargins(ii, SrcIndex)
         Next
 
         'ページ番号情報
         For ii = 0 To cDrawPicture.GetUbound(cPublicVar.tmNumberInfomation, 0)
-            cAlbumMultiShow.tempAlbumNumberInfomations(ii, Index) = cAlbumMultiShow.tempAlbumNumberInfomations(ii, xxx)
+            cAlbumMultiShow.tempAlbumNumberInfomations(ii, Index) = cAlbumMultiShow.tempAlbumNumberInfomations(ii, SrcIndex)
         Next
 
-        cAlbumMultiShow.tempAlbumPageNumFormat(Index) = cAlbumMultiShow.tempAlbumPageNumFormat(xxx)
-        cAlbumMultiShow.tempAlbumPageStartNum(Index) = cAlbumMultiShow.tempAlbumPageStartNum(xxx)
+        cAlbumMultiShow.tempAlbumPageNumFormat(Index) = cAlbumMultiShow.tempAlbumPageNumFormat(SrcIndex)
+        cAlbumMultiShow.tempAlbumPageStartNum(Index) = cAlbumMultiShow.tempAlbumPageStartNum(SrcIndex)
 
-        cAlbumMultiShow.tempAlbumOptWH(Index) = cAlbumMultiShow.tempAlbumOptWH(xxx)
+        cAlbumMultiShow.tempAlbumOptWH(Index) = cAlbumMultiShow.tempAlbumOptWH(SrcIndex)
 
         '罫線表示チェックボックス値を代入
-        cAlbumMultiShow.tempAlbumFlagKeisenShow(Index) = cAlbumMultiShow.tempAlbumFlagKeisenShow(xxx)
+        cAlbumMultiShow.tempAlbumFlagKeisenShow(Index) = cAlbumMultiShow.tempAlbumFlagKeisenShow(SrcIndex)
 
         '余白表示チェックボックス値を代入
-        cAlbumMultiShow.tempAlbumFlagYohakuShow(Index) = cAlbumMultiShow.tempAlbumFlagYohakuShow(xxx)
+        cAlbumMultiShow.tempAlbumFlagYohakuShow(Index) = cAlbumMultiShow.tempAlbumFlagYohakuShow(SrcIndex)
 
         '１枚のみ選択時のタイトル表示
-        cAlbumMultiShow.tempAlbumTitleShowOneSelect(Index) = cAlbumMultiShow.tempAlbumTitleShowOneSelect(xxx)
+        cAlbumMultiShow.tempAlbumTitleShowOneSelect(Index) = cAlbumMultiShow.tempAlbumTitleShowOneSelect(SrcIndex)
         '複数選択時のコメント表示
-        cAlbumMultiShow.tempAlbumCommentShowMultiSelect(Index) = cAlbumMultiShow.tempAlbumCommentShowMultiSelect(xxx)
+        cAlbumMultiShow.tempAlbumCommentShowMultiSelect(Index) = cAlbumMultiShow.tempAlbumCommentShowMultiSelect(SrcIndex)
 
         For ii = 0 To cDrawPicture.GetUbound(cAlbumMultiShow.tempAlbumShowSelectOrders, 0)
-            cAlbumMultiShow.tempAlbumShowSelectOrders(ii, Index) = cAlbumMultiShow.tempAlbumShowSelectOrders(ii, xxx)
+            cAlbumMultiShow.tempAlbumShowSelectOrders(ii, Index) = cAlbumMultiShow.tempAlbumShowSelectOrders(ii, SrcIndex)
         Next
 
-        cAlbumMultiShow.tempAlbumFileExtention(Index) = cAlbumMultiShow.tempAlbumFileExtention(xxx)
-        cAlbumMultiShow.tempAlbumPicNumFormat(Index) = cAlbumMultiShow.tempAlbumPicNumFormat(xxx)
+        cAlbumMultiShow.tempAlbumFileExtention(Index) = cAlbumMultiShow.tempAlbumFileExtention(SrcIndex)
+        cAlbumMultiShow.tempAlbumPicNumFormat(Index) = cAlbumMultiShow.tempAlbumPicNumFormat(SrcIndex)
 
-        cAlbumMultiShow.tempAlbumstrPicNumFormatLeft(Index) = cAlbumMultiShow.tempAlbumstrPicNumFormatLeft(xxx)
+        cAlbumMultiShow.tempAlbumstrPicNumFormatLeft(Index) = cAlbumMultiShow.tempAlbumstrPicNumFormatLeft(SrcIndex)
 
 
-        cAlbumMultiShow.tempAlbumstrPicNumFormatRight(Index) = cAlbumMultiShow.tempAlbumstrPicNumFormatRight(xxx)
+        cAlbumMultiShow.tempAlbumstrPicNumFormatRight(Index) = cAlbumMultiShow.tempAlbumstrPicNumFormatRight(SrcIndex)
 
-        cAlbumMultiShow.tempAlbumPicStartNum(Index) = cAlbumMultiShow.tempAlbumPicStartNum(xxx)
-        cAlbumMultiShow.tempAlbumPictureDateFormat(Index) = cAlbumMultiShow.tempAlbumPictureDateFormat(xxx)
-        cAlbumMultiShow.tempAlbumFlagDatePrefix(Index) = cAlbumMultiShow.tempAlbumFlagDatePrefix(xxx)
-        cAlbumMultiShow.tempAlbumstrDatePrefix(Index) = cAlbumMultiShow.tempAlbumstrDatePrefix(xxx)
-        cAlbumMultiShow.tempAlbumFlagTBSelect(Index) = cAlbumMultiShow.tempAlbumFlagTBSelect(xxx)
-        cAlbumMultiShow.tempAlbumFlagPosition(Index) = cAlbumMultiShow.tempAlbumFlagPosition(xxx)
-        cAlbumMultiShow.tempAlbumTBSpace(Index) = cAlbumMultiShow.tempAlbumTBSpace(xxx)
-        cAlbumMultiShow.tempAlbumLRSpace(Index) = cAlbumMultiShow.tempAlbumLRSpace(xxx)
+        cAlbumMultiShow.tempAlbumPicStartNum(Index) = cAlbumMultiShow.tempAlbumPicStartNum(SrcIndex)
+        cAlbumMultiShow.tempAlbumPictureDateFormat(Index) = cAlbumMultiShow.tempAlbumPictureDateFormat(SrcIndex)
+        cAlbumMultiShow.tempAlbumFlagDatePrefix(Index) = cAlbumMultiShow.tempAlbumFlagDatePrefix(SrcIndex)
+        cAlbumMultiShow.tempAlbumstrDatePrefix(Index) = cAlbumMultiShow.tempAlbumstrDatePrefix(SrcIndex)
+        cAlbumMultiShow.tempAlbumFlagTBSelect(Index) = cAlbumMultiShow.tempAlbumFlagTBSelect(SrcIndex)
+        cAlbumMultiShow.tempAlbumFlagPosition(Index) = cAlbumMultiShow.tempAlbumFlagPosition(SrcIndex)
+        cAlbumMultiShow.tempAlbumTBSpace(Index) = cAlbumMultiShow.tempAlbumTBSpace(SrcIndex)
+        cAlbumMultiShow.tempAlbumLRSpace(Index) = cAlbumMultiShow.tempAlbumLRSpace(SrcIndex)
 
-        cAlbumMultiShow.tempAlbumNumFontName(Index) = cAlbumMultiShow.tempAlbumNumFontName(xxx)
-        cAlbumMultiShow.tempAlbumNumFontSize(Index) = cAlbumMultiShow.tempAlbumNumFontSize(xxx)
+        cAlbumMultiShow.tempAlbumNumFontName(Index) = cAlbumMultiShow.tempAlbumNumFontName(SrcIndex)
+        cAlbumMultiShow.tempAlbumNumFontSize(Index) = cAlbumMultiShow.tempAlbumNumFontSize(SrcIndex)
 
-        cAlbumMultiShow.tempAlbumLayoutType(Index) = cAlbumMultiShow.tempAlbumLayoutType(xxx)
+        cAlbumMultiShow.tempAlbumLayoutType(Index) = cAlbumMultiShow.tempAlbumLayoutType(SrcIndex)
 
-        cAlbumMultiShow.tempAlbumFlagStepByStepInput(Index) = cAlbumMultiShow.tempAlbumFlagStepByStepInput(xxx)
-        cAlbumMultiShow.tempAlbumOptPicInfoIndex(Index) = cAlbumMultiShow.tempAlbumOptPicInfoIndex(xxx)
-        cAlbumMultiShow.tempAlbumOptInsertTargetIndex(Index) = cAlbumMultiShow.tempAlbumOptInsertTargetIndex(xxx)
-        cAlbumMultiShow.tempAlbumSATUEIBIFormatIndex(Index) = cAlbumMultiShow.tempAlbumSATUEIBIFormatIndex(xxx)
-        cAlbumMultiShow.tempAlbumCheckPrefixIndex(Index) = cAlbumMultiShow.tempAlbumCheckPrefixIndex(xxx)
+        cAlbumMultiShow.tempAlbumFlagStepByStepInput(Index) = cAlbumMultiShow.tempAlbumFlagStepByStepInput(SrcIndex)
+        cAlbumMultiShow.tempAlbumOptPicInfoIndex(Index) = cAlbumMultiShow.tempAlbumOptPicInfoIndex(SrcIndex)
+        cAlbumMultiShow.tempAlbumOptInsertTargetIndex(Index) = cAlbumMultiShow.tempAlbumOptInsertTargetIndex(SrcIndex)
+        cAlbumMultiShow.tempAlbumSATUEIBIFormatIndex(Index) = cAlbumMultiShow.tempAlbumSATUEIBIFormatIndex(SrcIndex)
+        cAlbumMultiShow.tempAlbumCheckPrefixIndex(Index) = cAlbumMultiShow.tempAlbumCheckPrefixIndex(SrcIndex)
         ' The prefix comes from cAlbumObjectDraw.m_strPrefix, not from group 0 like the settings
         ' around it.
         cAlbumMultiShow.tempAlbumstrPrefix(Index) = cAlbumObjectDraw.m_strPrefix
-        cAlbumMultiShow.tempAlbumSATUEIBIArrangeIndex(Index) = cAlbumMultiShow.tempAlbumSATUEIBIArrangeIndex(xxx)
-        cAlbumMultiShow.tempAlbumstrFormat(Index) = cAlbumMultiShow.tempAlbumstrFormat(xxx)
-        cAlbumMultiShow.tempAlbumAlphaBlend(Index) = cAlbumMultiShow.tempAlbumAlphaBlend(xxx)
-        cAlbumMultiShow.tempAlbumFlagCommentAlign(Index) = cAlbumMultiShow.tempAlbumFlagCommentAlign(xxx)
-        cAlbumMultiShow.tempAlbumFlagTCAlternated(Index) = cAlbumMultiShow.tempAlbumFlagTCAlternated(xxx)
+        cAlbumMultiShow.tempAlbumSATUEIBIArrangeIndex(Index) = cAlbumMultiShow.tempAlbumSATUEIBIArrangeIndex(SrcIndex)
+        cAlbumMultiShow.tempAlbumstrFormat(Index) = cAlbumMultiShow.tempAlbumstrFormat(SrcIndex)
+        cAlbumMultiShow.tempAlbumAlphaBlend(Index) = cAlbumMultiShow.tempAlbumAlphaBlend(SrcIndex)
+        cAlbumMultiShow.tempAlbumFlagCommentAlign(Index) = cAlbumMultiShow.tempAlbumFlagCommentAlign(SrcIndex)
+        cAlbumMultiShow.tempAlbumFlagTCAlternated(Index) = cAlbumMultiShow.tempAlbumFlagTCAlternated(SrcIndex)
 
         ' The counts start at zero, unlike the settings copied from group 0.
         cAlbumMultiShow.tempAlbumMaxPicNum(Index) = 0
@@ -426,20 +426,20 @@ Module cAlbumGroupNum
         ReDim Preserve cAlbumMultiShow.tempAlbumPicInfo(Index)(wTotalKosu)
 
         'エディタ用番号
-        cAlbumMultiShow.tempAlbumIndexSize(Index) = cAlbumMultiShow.tempAlbumIndexSize(xxx)
-        cAlbumMultiShow.tempAlbumIndexContents(Index) = cAlbumMultiShow.tempAlbumIndexContents(xxx)
-        cAlbumMultiShow.tempAlbumIndexFontName(Index) = cAlbumMultiShow.tempAlbumIndexFontName(xxx)
-        cAlbumMultiShow.tempAlbumIndexFontBold(Index) = cAlbumMultiShow.tempAlbumIndexFontBold(xxx)
-        cAlbumMultiShow.tempAlbumIndexFontSize(Index) = cAlbumMultiShow.tempAlbumIndexFontSize(xxx)
-        cAlbumMultiShow.tempAlbumIndexFontColorIndex(Index) = cAlbumMultiShow.tempAlbumIndexFontColorIndex(xxx)
+        cAlbumMultiShow.tempAlbumIndexSize(Index) = cAlbumMultiShow.tempAlbumIndexSize(SrcIndex)
+        cAlbumMultiShow.tempAlbumIndexContents(Index) = cAlbumMultiShow.tempAlbumIndexContents(SrcIndex)
+        cAlbumMultiShow.tempAlbumIndexFontName(Index) = cAlbumMultiShow.tempAlbumIndexFontName(SrcIndex)
+        cAlbumMultiShow.tempAlbumIndexFontBold(Index) = cAlbumMultiShow.tempAlbumIndexFontBold(SrcIndex)
+        cAlbumMultiShow.tempAlbumIndexFontSize(Index) = cAlbumMultiShow.tempAlbumIndexFontSize(SrcIndex)
+        cAlbumMultiShow.tempAlbumIndexFontColorIndex(Index) = cAlbumMultiShow.tempAlbumIndexFontColorIndex(SrcIndex)
 
         ' The bounds 3, 5 and 9 are fixed here and must match the first three dimensions of
         ' tempAlbumLayoutNames and tempAlbumStyles.
         For ii = 0 To 3
             For jj = 0 To 5
                 For kk = 0 To 9
-                    cAlbumMultiShow.tempAlbumLayoutNames(ii, jj, kk, Index) = cAlbumMultiShow.tempAlbumLayoutNames(ii, jj, kk, xxx)
-                    cAlbumMultiShow.tempAlbumStyles(ii, jj, kk, Index) = cAlbumMultiShow.tempAlbumStyles(ii, jj, kk, xxx)
+                    cAlbumMultiShow.tempAlbumLayoutNames(ii, jj, kk, Index) = cAlbumMultiShow.tempAlbumLayoutNames(ii, jj, kk, SrcIndex)
+                    cAlbumMultiShow.tempAlbumStyles(ii, jj, kk, Index) = cAlbumMultiShow.tempAlbumStyles(ii, jj, kk, SrcIndex)
                 Next
             Next
         Next
@@ -447,36 +447,36 @@ Module cAlbumGroupNum
         cAlbumMultiShow.tempAlbumPageNumL(Index) = wonTotalPageNum
 
         '各グループの写真欄の写真が入れ替 わったか（ユーザー操作で）初期値はFalse
-        cAlbumMultiShow.tempAlbumChabgeIndex(Index) = cAlbumMultiShow.tempAlbumChabgeIndex(xxx)
+        cAlbumMultiShow.tempAlbumChabgeIndex(Index) = cAlbumMultiShow.tempAlbumChabgeIndex(SrcIndex)
 
         '各グループスタイルの印刷時の１行当たりの列数
-        cAlbumMultiShow.tempFlagColStyle(Index) = cAlbumMultiShow.tempFlagColStyle(xxx)
+        cAlbumMultiShow.tempFlagColStyle(Index) = cAlbumMultiShow.tempFlagColStyle(SrcIndex)
 
-        cAlbumMultiShow.tempAlbumThumbNailSize(Index) = cAlbumMultiShow.tempAlbumThumbNailSize(xxx)
+        cAlbumMultiShow.tempAlbumThumbNailSize(Index) = cAlbumMultiShow.tempAlbumThumbNailSize(SrcIndex)
 
         '各グループのカラム幅
-        cAlbumMultiShow.tempCol1TitleWidth(Index) = cAlbumMultiShow.tempCol1TitleWidth(xxx)
-        cAlbumMultiShow.tempCol1CommentWidth(Index) = cAlbumMultiShow.tempCol1CommentWidth(xxx)
-        cAlbumMultiShow.tempCol3TitleWidth(Index) = cAlbumMultiShow.tempCol3TitleWidth(xxx)
-        cAlbumMultiShow.tempCol3CommentWidth(Index) = cAlbumMultiShow.tempCol3CommentWidth(xxx)
-        cAlbumMultiShow.tempCol5TitleWidth(Index) = cAlbumMultiShow.tempCol5TitleWidth(xxx)
-        cAlbumMultiShow.tempCol5CommentWidth(Index) = cAlbumMultiShow.tempCol5CommentWidth(xxx)
-        cAlbumMultiShow.tempColPageLayoutNameWidth(Index) = cAlbumMultiShow.tempColPageLayoutNameWidth(xxx)
+        cAlbumMultiShow.tempCol1TitleWidth(Index) = cAlbumMultiShow.tempCol1TitleWidth(SrcIndex)
+        cAlbumMultiShow.tempCol1CommentWidth(Index) = cAlbumMultiShow.tempCol1CommentWidth(SrcIndex)
+        cAlbumMultiShow.tempCol3TitleWidth(Index) = cAlbumMultiShow.tempCol3TitleWidth(SrcIndex)
+        cAlbumMultiShow.tempCol3CommentWidth(Index) = cAlbumMultiShow.tempCol3CommentWidth(SrcIndex)
+        cAlbumMultiShow.tempCol5TitleWidth(Index) = cAlbumMultiShow.tempCol5TitleWidth(SrcIndex)
+        cAlbumMultiShow.tempCol5CommentWidth(Index) = cAlbumMultiShow.tempCol5CommentWidth(SrcIndex)
+        cAlbumMultiShow.tempColPageLayoutNameWidth(Index) = cAlbumMultiShow.tempColPageLayoutNameWidth(SrcIndex)
 
         '表示パターンフラグ
-        cAlbumMultiShow.tempFlagDisplayStyle(Index) = cAlbumMultiShow.tempFlagDisplayStyle(xxx)
+        cAlbumMultiShow.tempFlagDisplayStyle(Index) = cAlbumMultiShow.tempFlagDisplayStyle(SrcIndex)
         '論理プリンタ名選択
-        cAlbumMultiShow.tempPrinterDeviceName(Index) = cAlbumMultiShow.tempPrinterDeviceName(xxx)
+        cAlbumMultiShow.tempPrinterDeviceName(Index) = cAlbumMultiShow.tempPrinterDeviceName(SrcIndex)
         '独自ユーザー用紙選択
-        cAlbumMultiShow.tempUserPaperPrinterDeviceName(Index) = cAlbumMultiShow.tempUserPaperPrinterDeviceName(xxx)
+        cAlbumMultiShow.tempUserPaperPrinterDeviceName(Index) = cAlbumMultiShow.tempUserPaperPrinterDeviceName(SrcIndex)
         '独自ユーザー用紙名
-        cAlbumMultiShow.tempUserPaperName(Index) = cAlbumMultiShow.tempUserPaperName(xxx)
+        cAlbumMultiShow.tempUserPaperName(Index) = cAlbumMultiShow.tempUserPaperName(SrcIndex)
         '初期独自ユーザー用紙名
-        cAlbumMultiShow.tempDefaultUserPaperName(Index) = cAlbumMultiShow.tempDefaultUserPaperName(xxx)
+        cAlbumMultiShow.tempDefaultUserPaperName(Index) = cAlbumMultiShow.tempDefaultUserPaperName(SrcIndex)
         '独自ユーザー用紙タテ寸法
-        cAlbumMultiShow.tempUserTate(Index) = cAlbumMultiShow.tempUserTate(xxx)
+        cAlbumMultiShow.tempUserTate(Index) = cAlbumMultiShow.tempUserTate(SrcIndex)
         '独自ユーザー用紙ヨコ寸法
-        cAlbumMultiShow.tempUserYoko(Index) = cAlbumMultiShow.tempUserYoko(xxx)
+        cAlbumMultiShow.tempUserYoko(Index) = cAlbumMultiShow.tempUserYoko(SrcIndex)
 
         ' This runs after the per-group arrays are sized, with the same wTotalKosu, so the
         ' drawing-object arrays get the same wTotalKosu + 1 length.

@@ -1737,9 +1737,9 @@ Module cDrawPicture
     Public Function GetMyDocumentsFolderPath() As String
         Dim strMyDirectory As String = New String(Chr(0), 260)
 
-        Dim srh As Integer = 5 'CSIDL_PERSONAL
+        Dim CSIDL_PERSONAL As Integer = 5 'CSIDL_PERSONAL
         Dim Ret As Integer
-        Ret = SHGetSpecialFolderPath(frmAlbum.Handle.ToInt32(), strMyDirectory, srh, 0)
+        Ret = SHGetSpecialFolderPath(frmAlbum.Handle.ToInt32(), strMyDirectory, CSIDL_PERSONAL, 0)
         Return GetStrFromBufferA(strMyDirectory)
 
     End Function
