@@ -379,15 +379,15 @@ Partial Module cAlbum1
 
             Dim topMargine As Single
             Dim LineMargine As Single
-            Dim CommentHeight As Single
+            Dim CommentWidth As Single
 
             topMargine = GetCommentLineHeight(ExComment)
-            CommentHeight = ExComment.Width + 0.05
+            CommentWidth = ExComment.Width + 0.05
             Dim x2 As Single
             Dim y2 As Single
             Dim x1 As Single
             Dim y1 As Single
-            x2 += CommentHeight
+            x2 += CommentWidth
 
             If FlagFromCommentInfo = False Then
                 ' On False, LineMargine holds the height from the figure top to the comment
