@@ -843,11 +843,11 @@ Partial Module cAlbum1
         ' equals the character count, so "46%" passes 3.
         StrByteCount = System.Text.Encoding.GetEncoding("Shift_JIS").GetByteCount(s)
         
-        Dim strQuality As Single = 9 * CPointToPixelY
+        Dim sngFontHeight As Single = 9 * CPointToPixelY
        
         ' The font height comes from the same 9 points used in MeasureString above, so the
         ' centring computed from strSize matches the text actually drawn.
-        RFont1 = CreateFont(CInt(strQuality), 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0, 0, "ＭＳ Ｐゴシック")
+        RFont1 = CreateFont(CInt(sngFontHeight), 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0, 0, "ＭＳ Ｐゴシック")
         RFont2 = SelectObject(oDC, RFont1)
 
         Call TextOut(oDC, lngPos, lngHeight, s, StrByteCount)
