@@ -18,7 +18,6 @@ Partial Module cAlbumObjectArray
         Try
             Dim copyhnd As Integer
             Dim i As Integer
-            Dim tempnum As Integer
             'ハンドルのコピー
             With dstClipPic
                 .FileName = srcClipPic.FileName
@@ -48,10 +47,9 @@ Partial Module cAlbumObjectArray
                 .FlagTextBoxShow = srcClipPic.FlagTextBoxShow
                 .FlagGrouped = srcClipPic.FlagGrouped
                 .Zorder = srcClipPic.Zorder
-                tempnum = srcClipPic.MaxIndex
                 ' MaxIndex is inclusive. The group numbers are handed to the destination one at a
                 ' time in source index order.
-                For i = 0 To tempnum
+                For i = 0 To srcClipPic.MaxIndex
                     .GroupObjNum = srcClipPic.GetGroupObjNum(i)
                 Next
                 .FlagBKBoard = srcClipPic.FlagBKBoard
@@ -80,7 +78,6 @@ Partial Module cAlbumObjectArray
     Public Sub cClipPicCopy(ByVal srcClipPic As cClipPic, ByVal dstClipPic As cClipPic)
 
         Dim i As Integer
-        Dim tempnum As Integer
         'ハンドルのコピー
         With dstClipPic
             .FileName = srcClipPic.FileName
@@ -98,8 +95,7 @@ Partial Module cAlbumObjectArray
             .PicType = srcClipPic.PicType
             .FlagGrouped = srcClipPic.FlagGrouped
             .Zorder = srcClipPic.Zorder
-            tempnum = srcClipPic.MaxIndex
-            For i = 0 To tempnum
+            For i = 0 To srcClipPic.MaxIndex
                 .GroupObjNum = srcClipPic.GetGroupObjNum(i)
             Next
             .FlagBKBoard = srcClipPic.FlagBKBoard
