@@ -35,8 +35,8 @@ Partial Module cPrintAttr
         Dim FlagDraw As Boolean = False '-- 2008.10.20
         Dim EMFDestWidthMM As Single
         Dim EMFDestHeightMM As Single
-        Dim FlagDropFrame As Boolean                    '-- 2009.07.04 課題No.158
-        Dim LineWidth As XlsxReport.XLSX_BORDERSTYLE    '-- 2010.01.08 課題No.D12
+        Dim FlagDropFrame As Boolean                    '-- 2009.07.04
+        Dim LineWidth As XlsxReport.XLSX_BORDERSTYLE    '-- 2010.01.08
 
         '------------------------------------------
         '   エクセル出力時の設定
@@ -133,7 +133,7 @@ Partial Module cPrintAttr
                     End If
                     '------------------------------------------
                     '   コメントブロックに画像を書き込む
-                    '   bug No. A45 2007.12.13
+                    '   2007.12.13
                     '------------------------------------------
                     If Not Pic Is Nothing Then
                         .Canvas.Draw(Pic, _
@@ -403,7 +403,7 @@ Partial Module cPrintAttr
         Dim wCommentSize As SizeF
         Dim wExt As String
         Dim FlagDraw As Boolean = False '-- 2008.10.20
-        Dim LineWidth As Report.ENUM_LINESTYLE                       '-- 2010.01.08 課題No.D12
+        Dim LineWidth As Report.ENUM_LINESTYLE                       '-- 2010.01.08
 
 
         '------------------------------------------
@@ -480,7 +480,7 @@ Partial Module cPrintAttr
                     End If
                     '------------------------------------------
                     '   コメントブロックに画像を書き込む
-                    '   bug No. A45 2007.12.13
+                    '   2007.12.13
                     '------------------------------------------
                     If Not Pic Is Nothing Then
                         .Canvas.Draw(Pic, _

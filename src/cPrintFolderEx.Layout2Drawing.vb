@@ -30,8 +30,7 @@ Partial Module cPrintFolderEx
 
         ExCopyPicScaling(emPicW, emPicH, CP)
 
-        ' GSM77
-        ' Bug6914 PageNum に対して計算する(ページ＝セル1つ)
+        ' PageNum に対して計算する(ページ＝セル1つ)
         If GetPicStyle1(PageNum) <> 0 Then
             HFCopyMargin = PicMarginSetting(CP, emPicW)
         Else

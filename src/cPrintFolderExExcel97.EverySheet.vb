@@ -503,7 +503,7 @@ Partial Module cPrintFolderExExcel97
                             Exit Sub
                         End If
 
-                        ' バグその③の対応(2.3.0.6)
+                        ' (2.3.0.6)
                         If endPageNo > endPageNum Then
                             endPageNum = endPageNo
                         End If
