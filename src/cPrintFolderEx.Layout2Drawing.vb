@@ -19,7 +19,7 @@ Partial Module cPrintFolderEx
         Dim picL, picT, picW, picH As Single
         Dim CellPicH, CellPicW As Single
         Dim PicName As String
-        Dim fl, flS, flBr, flBrS As Boolean
+        Dim FlagComment, FlagHeader, FlagFooter, FlagTitle As Boolean
         Dim sKeisen As Boolean
         Dim tmCellH, tmTateNum, tmYokoNum As Integer
         Dim FlagRotate As Integer
@@ -42,10 +42,10 @@ Partial Module cPrintFolderEx
             End If
         End If
 
-        flS = GetFlagHeader(PageNum)
-        flBrS = GetFlagTitle(PageNum)
-        fl = GetFlagComment(PageNum)
-        flBr = GetFlagFooter(PageNum)
+        FlagHeader = GetFlagHeader(PageNum)
+        FlagTitle = GetFlagTitle(PageNum)
+        FlagComment = GetFlagComment(PageNum)
+        FlagFooter = GetFlagFooter(PageNum)
         tmTateNum = GetTateNum(PageNum)
         tmYokoNum = GetYokoNum(PageNum)
         sKeisen = GetKeisenShow(PageNum)
@@ -90,7 +90,7 @@ Partial Module cPrintFolderEx
             For y = 0 To tmYoko
                 For c = 0 To tmTate
                     '■■■　ヘッダーー本体共通描画　ここで行わねば　■■■
-                    If flS = True Then
+                    If FlagHeader = True Then
                         '■　ヘッダー描画
                         If cPublicVar.HeaderArray(PageNum + y + c) <> vbNullString Then
                             DrawHeaderRTFText(ColS(y), RowH(c), PageNum + y + c, HFW, CP)
@@ -128,7 +128,7 @@ Partial Module cPrintFolderEx
                                 klen = i * tmTateNum + j + 1 + (y + c) * LayoutAreaMaxCellKosu + PreTotalKosu
 
                                 '■■■　枠・タイトル描画　■■■
-                                If flBrS = True Then
+                                If FlagTitle = True Then
                                     '■　タイトル描画
                                     If cPublicVar.TitleArray(klen) <> vbNullString Then
                                         DrawTitleRTFText(x + tw(y), a, klen, PageNum, emPicW, TmH, CP)
@@ -181,7 +181,7 @@ Partial Module cPrintFolderEx
                                 SheetCellStartColumn = x + tw(y)
                                 SheetCellStartRow = a
 
-                                If fl = True Then
+                                If FlagComment = True Then
                                     If Not IsCommentEmpty(klen) Then
                                         DrawCommentRTFText(x + th(y) + 2, a, emtmpRows(Index)(SheetNo), klen, PageNum, sKeisen, TCW, CmH, CP)
                                     ElseIf sKeisen And CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
@@ -202,7 +202,7 @@ Partial Module cPrintFolderEx
 
                             ' Moves to the next column of photos: 4 cells with a comment column, 2
                             ' without. The row cursor goes back to the top of the block.
-                            If fl = True Then
+                            If FlagComment = True Then
                                 x = x + 4
                             Else
                                 x = x + 2
@@ -220,7 +220,7 @@ Partial Module cPrintFolderEx
                                 klen = i * tmYokoNum + j + 1 + (y + c) * LayoutAreaMaxCellKosu + PreTotalKosu
 
                                 '■■■　枠・タイトル描画　■■■
-                                If flBrS = True Then
+                                If FlagTitle = True Then
                                     '■　タイトル描画
                                     If cPublicVar.TitleArray(klen) <> vbNullString Then
                                         DrawTitleRTFText(x + tw(y), a, klen, PageNum, emPicW, TmH, CP)
@@ -263,7 +263,7 @@ Partial Module cPrintFolderEx
                                 SheetCellStartColumn = x + tw(y)
                                 SheetCellStartRow = a
 
-                                If fl = True Then
+                                If FlagComment = True Then
                                     ' Steps past the photo column so the comment sits to its
                                     ' right. Together with the step below, each photo takes 4
                                     ' columns with comments and 2 without.
@@ -276,7 +276,7 @@ Partial Module cPrintFolderEx
                                     DrawCommentOuterLine(CP, PageNum, klen, x + th(y), a, TCW, CmH, emtmpRows(Index)(SheetNo))
                                 End If
 
-                                If flBrS = True Then
+                                If FlagTitle = True Then
                                     ' Undoes the title rows so the next photo in this row starts
                                     ' on the same title row. The row step after the inner loop
                                     ' adds them back once.
@@ -290,7 +290,7 @@ Partial Module cPrintFolderEx
                             Next    '//row
 
                             x = BaseCol
-                            If flBrS = True Then
+                            If FlagTitle = True Then
                                 ' Adds the 2 title rows plus the 2-row gap under a photo.
                                 a = a + tmCellH + 4
                             Else
@@ -300,7 +300,7 @@ Partial Module cPrintFolderEx
 
                     End If
 
-                    If flBr = True Then
+                    If FlagFooter = True Then
                         If cPublicVar.FooterArray(PageNum + y + c) <> vbNullString Then
                             DrawFooterRTFText(ColS(y), rowF(c), PageNum + y + c, HFW, CP)
                         End If
@@ -365,14 +365,14 @@ Partial Module cPrintFolderEx
         Dim x, y As Integer
         Dim i, j As Integer
         Dim PicH, PicW As Single
-        Dim hdBr, TBrs, Cbr, Fdbr As Boolean
+        Dim FlagHeader, FlagTitle, FlagComment, FlagFooter As Boolean
         Dim CellH As Integer
         Dim tmTate, tmYoko As Integer
 
-        hdBr = GetFlagHeader(PageNum)
-        TBrs = GetFlagTitle(PageNum)
-        Cbr = GetFlagComment(PageNum)
-        Fdbr = GetFlagFooter(PageNum)
+        FlagHeader = GetFlagHeader(PageNum)
+        FlagTitle = GetFlagTitle(PageNum)
+        FlagComment = GetFlagComment(PageNum)
+        FlagFooter = GetFlagFooter(PageNum)
         tmTate = GetTateNum(PageNum)
         tmYoko = GetYokoNum(PageNum)
         GetExcelVar(Index, SheetNo, CellH, PicH, PicW)
@@ -391,11 +391,11 @@ Partial Module cPrintFolderEx
                         'ColS = 左位置
                         'ColE = 終了位置
 
-                        If hdBr = True Then
+                        If FlagHeader = True Then
                             .Pos(ColS(c), RowH(y), ColE(c), RowH(y)).Clear()
                         End If
 
-                        If Fdbr = True Then
+                        If FlagFooter = True Then
                             .Pos(ColS(c), rowF(y), ColE(c), rowF(y)).Clear()
                         End If
 
@@ -413,7 +413,7 @@ Partial Module cPrintFolderEx
                 For c = 0 To mTate
 
                     '■■■　ヘッダーー本体共通描画　ここで行わねば　■■■
-                    If hdBr = True Then
+                    If FlagHeader = True Then
                         '■　ヘッダー
                         If PicW = 0 Then                '■　絵を使わない振り分け
                             a = a + 2
@@ -447,7 +447,7 @@ Partial Module cPrintFolderEx
                     For j = 0 To tmYoko - 1
                         For i = 0 To tmTate - 1
                             '■■■　枠・タイトル描画　■■■
-                            If TBrs = True Then     '■　タイトル
+                            If FlagTitle = True Then     '■　タイトル
                                 If y = 1 Or c = 1 Then
 
                                     ' Clears the photo cells below the two title rows, then the
@@ -473,7 +473,7 @@ Partial Module cPrintFolderEx
 
                                 End If
                             End If
-                            If Cbr = True Then
+                            If FlagComment = True Then
                                 If y = 1 Or c = 1 Then
 
                                     ' The comment column sits two cells right of th(y), as in the
@@ -487,7 +487,7 @@ Partial Module cPrintFolderEx
                             a = a + CellH + 2
                         Next
 
-                        If Cbr = True Then                  '■　コメント
+                        If FlagComment = True Then                  '■　コメント
                             x = x + 4
                         Else
                             x = x + 2
