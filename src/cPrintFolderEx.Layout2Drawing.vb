@@ -13,7 +13,7 @@ Partial Module cPrintFolderEx
                               ByVal PreTotalPageNum As Integer, ByVal tmpTotalPageNum As Integer, ByVal tmpTotalSheetNum As Integer, ByVal PreTotalRow As Integer)
         Dim c, a, dummy_xRollColumnNum, dummy_xRollRowNum As Integer
         Dim th(1), tw(1) As Integer
-        Dim x, y, i, j, klen, LayoutAreaMaxCellKosu As Integer
+        Dim x, y, i, j, PicNo, LayoutAreaMaxCellKosu As Integer
         Dim HFCopyMargin As Integer
         Dim PreTotalKosu As Integer
         Dim picL, picT, picW, picH As Single
@@ -125,30 +125,30 @@ Partial Module cPrintFolderEx
                                 ' LayoutAreaMaxCellKosu, and i picks the column and j the row
                                 ' within it. With 2 rows, 3 columns, PreTotalKosu 10, y + c = 1, i
                                 ' = 1 and j = 0, this gives 2 + 0 + 1 + 6 + 10 = 19.
-                                klen = i * tmTateNum + j + 1 + (y + c) * LayoutAreaMaxCellKosu + PreTotalKosu
+                                PicNo = i * tmTateNum + j + 1 + (y + c) * LayoutAreaMaxCellKosu + PreTotalKosu
 
                                 '■■■　枠・タイトル描画　■■■
                                 If FlagTitle = True Then
                                     '■　タイトル描画
-                                    If cPublicVar.TitleArray(klen) <> vbNullString Then
-                                        DrawTitleRTFText(x + tw(y), a, klen, PageNum, emPicW, TmH, CP)
+                                    If cPublicVar.TitleArray(PicNo) <> vbNullString Then
+                                        DrawTitleRTFText(x + tw(y), a, PicNo, PageNum, emPicW, TmH, CP)
                                     End If
                                     DrawTitleOuterLine(CP, PageNum, x + tw(y), a, emPicW, TmH)
                                     a = a + 2         'Ex0
                                 End If
 
-                                PicName = cPublicVar.PicArray(klen)
+                                PicName = cPublicVar.PicArray(PicNo)
                                 ' A cell with no picture name is still drawn as a photo when it
                                 ' holds an alpha-blend object. Otherwise a blank frame is drawn.
-                                If PicName <> "" OrElse PicIncludeAlphaBlendObject(0, klen, CP) Then
+                                If PicName <> "" OrElse PicIncludeAlphaBlendObject(0, PicNo, CP) Then
                                     If CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
                                         ' For an Excel save no bitmap is drawn here. The position
                                         ' is recorded with PreTotalRow added, so the row counts
                                         ' from the top of the whole sheet.
-                                        SetExcelSavePicInfo(Index, klen, tmpTotalSheetNum, PreTotalRow + a, x + tw(y), emPicW, emPicH)
+                                        SetExcelSavePicInfo(Index, PicNo, tmpTotalSheetNum, PreTotalRow + a, x + tw(y), emPicW, emPicH)
                                     Else
-                                        ExCopyPicDraw(picL, picT, picW, picH, emPicW, emPicH, HFCopyMargin, klen, CP)
-                                        PreviewPicPositioning(picL, picT, picW, picH, emPicW, emPicH, klen)
+                                        ExCopyPicDraw(picL, picT, picW, picH, emPicW, emPicH, HFCopyMargin, PicNo, CP)
+                                        PreviewPicPositioning(picL, picT, picW, picH, emPicW, emPicH, PicNo)
                                         ' Nothing is drawn when ExCopyPicture is Nothing. The
                                         ' picture offsets are scaled by CMillToTwipX and
                                         ' CMillToTwipY before drawing on the cell canvas.
@@ -162,11 +162,11 @@ Partial Module cPrintFolderEx
                                         End If
                                     End If
                                 Else
-                                    DrawYohaku(x + tw(y), a, PageNum, klen)
+                                    DrawYohaku(x + tw(y), a, PageNum, PicNo)
                                 End If
 
                                 DrawPicBoxOuterLine(CP, PageNum, x + tw(y), a, emPicW, emPicH)
-                                ExCopyPicTagDraw(picL, picT, picW, picH, emPicW, emPicH, klen, CP)
+                                ExCopyPicTagDraw(picL, picT, picW, picH, emPicW, emPicH, PicNo, CP)
                                 If ExCopyPicTag IsNot Nothing Then
                                     .Pos(x + tw(y), a, x + tw(y), a).Canvas.Draw(ExCopyPicTag, _
                                         CInt(picL * cPublicVar.CMillToTwipX), _
@@ -182,12 +182,12 @@ Partial Module cPrintFolderEx
                                 SheetCellStartRow = a
 
                                 If FlagComment = True Then
-                                    If Not IsCommentEmpty(klen) Then
-                                        DrawCommentRTFText(x + th(y) + 2, a, emtmpRows(Index)(SheetNo), klen, PageNum, sKeisen, TCW, CmH, CP)
+                                    If Not IsCommentEmpty(PicNo) Then
+                                        DrawCommentRTFText(x + th(y) + 2, a, emtmpRows(Index)(SheetNo), PicNo, PageNum, sKeisen, TCW, CmH, CP)
                                     ElseIf sKeisen And CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
-                                        DrawLine(PageNum, klen, x + th(y) + 2, a, CmH, TCW)
+                                        DrawLine(PageNum, PicNo, x + th(y) + 2, a, CmH, TCW)
                                     End If
-                                    DrawCommentOuterLine(CP, PageNum, klen, x + th(y) + 2, a, TCW, CmH, emtmpRows(Index)(SheetNo))
+                                    DrawCommentOuterLine(CP, PageNum, PicNo, x + th(y) + 2, a, TCW, CmH, emtmpRows(Index)(SheetNo))
                                 End If
 
                                 ' Moves to the next photo down the same column.
@@ -196,7 +196,7 @@ Partial Module cPrintFolderEx
                                 ' Objects are placed only for preview and print, not for an Excel
                                 ' save.
                                 If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
-                                    VBReportDrawObject(0, SheetCellStartColumn, SheetCellStartRow, klen, 0, 0)
+                                    VBReportDrawObject(0, SheetCellStartColumn, SheetCellStartRow, PicNo, 0, 0)
                                 End If
                             Next    '//row
 
@@ -217,25 +217,25 @@ Partial Module cPrintFolderEx
                                 ' Same numbering but row by row. With 2 rows, 3 columns,
                                 ' PreTotalKosu 10, y + c = 0, i = 1 and j = 2, this gives 3 + 2 +
                                 ' 1 + 0 + 10 = 16.
-                                klen = i * tmYokoNum + j + 1 + (y + c) * LayoutAreaMaxCellKosu + PreTotalKosu
+                                PicNo = i * tmYokoNum + j + 1 + (y + c) * LayoutAreaMaxCellKosu + PreTotalKosu
 
                                 '■■■　枠・タイトル描画　■■■
                                 If FlagTitle = True Then
                                     '■　タイトル描画
-                                    If cPublicVar.TitleArray(klen) <> vbNullString Then
-                                        DrawTitleRTFText(x + tw(y), a, klen, PageNum, emPicW, TmH, CP)
+                                    If cPublicVar.TitleArray(PicNo) <> vbNullString Then
+                                        DrawTitleRTFText(x + tw(y), a, PicNo, PageNum, emPicW, TmH, CP)
                                     End If
                                     DrawTitleOuterLine(CP, PageNum, x + tw(y), a, emPicW, TmH)
                                     a = a + 2         'Ex0
                                 End If
 
-                                PicName = cPublicVar.PicArray(klen)
-                                If PicName <> "" OrElse PicIncludeAlphaBlendObject(0, klen, CP) Then
+                                PicName = cPublicVar.PicArray(PicNo)
+                                If PicName <> "" OrElse PicIncludeAlphaBlendObject(0, PicNo, CP) Then
                                     If CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
-                                        SetExcelSavePicInfo(Index, klen, tmpTotalSheetNum, PreTotalRow + a, x + tw(y), emPicW, emPicH)
+                                        SetExcelSavePicInfo(Index, PicNo, tmpTotalSheetNum, PreTotalRow + a, x + tw(y), emPicW, emPicH)
                                     Else
-                                        ExCopyPicDraw(picL, picT, picW, picH, emPicW, emPicH, HFCopyMargin, klen, CP)
-                                        PreviewPicPositioning(picL, picT, picW, picH, emPicW, emPicH, klen)
+                                        ExCopyPicDraw(picL, picT, picW, picH, emPicW, emPicH, HFCopyMargin, PicNo, CP)
+                                        PreviewPicPositioning(picL, picT, picW, picH, emPicW, emPicH, PicNo)
                                         If ExCopyPicture IsNot Nothing Then
                                             .Pos(x + tw(y), a, x + tw(y), a).Canvas.Draw(ExCopyPicture, _
                                                 CInt(picL * cPublicVar.CMillToTwipX), _
@@ -246,11 +246,11 @@ Partial Module cPrintFolderEx
                                         End If
                                     End If
                                 Else
-                                    DrawYohaku(x + tw(y), a, PageNum, klen)
+                                    DrawYohaku(x + tw(y), a, PageNum, PicNo)
                                 End If
 
                                 DrawPicBoxOuterLine(CP, PageNum, x + tw(y), a, emPicW, emPicH)
-                                ExCopyPicTagDraw(picL, picT, picW, picH, emPicW, emPicH, klen, CP)
+                                ExCopyPicTagDraw(picL, picT, picW, picH, emPicW, emPicH, PicNo, CP)
                                 If ExCopyPicTag IsNot Nothing Then
                                     .Pos(x + tw(y), a, x + tw(y), a).Canvas.Draw(ExCopyPicTag, _
                                         CInt(picL * cPublicVar.CMillToTwipX), _
@@ -268,12 +268,12 @@ Partial Module cPrintFolderEx
                                     ' right. Together with the step below, each photo takes 4
                                     ' columns with comments and 2 without.
                                     x = x + 2
-                                    If Not IsCommentEmpty(klen) Then
-                                        DrawCommentRTFText(x + th(y), a, emtmpRows(Index)(SheetNo), klen, PageNum, sKeisen, TCW, CmH, CP)
+                                    If Not IsCommentEmpty(PicNo) Then
+                                        DrawCommentRTFText(x + th(y), a, emtmpRows(Index)(SheetNo), PicNo, PageNum, sKeisen, TCW, CmH, CP)
                                     ElseIf sKeisen And CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
-                                        DrawLine(PageNum, klen, x + th(y), a, CmH, TCW)
+                                        DrawLine(PageNum, PicNo, x + th(y), a, CmH, TCW)
                                     End If
-                                    DrawCommentOuterLine(CP, PageNum, klen, x + th(y), a, TCW, CmH, emtmpRows(Index)(SheetNo))
+                                    DrawCommentOuterLine(CP, PageNum, PicNo, x + th(y), a, TCW, CmH, emtmpRows(Index)(SheetNo))
                                 End If
 
                                 If FlagTitle = True Then
@@ -285,7 +285,7 @@ Partial Module cPrintFolderEx
                                 x = x + 2
 
                                 If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
-                                    VBReportDrawObject(0, SheetCellStartColumn, SheetCellStartRow, klen, 0, 0)
+                                    VBReportDrawObject(0, SheetCellStartColumn, SheetCellStartRow, PicNo, 0, 0)
                                 End If
                             Next    '//row
 
