@@ -35,7 +35,7 @@ Partial Module cPrintFolderEx
         Dim commentH As Single
         Dim commentMaxW As Single
         Dim HimozukeWidth As Single
-        Dim tmlvIkizume, TmRPageRollExcelSave, tmUPageRollExcelSave, TmDPageRollExcelSave As Integer
+        Dim marginL, marginR, marginU, marginD As Integer
         Dim MarginW As Single
         Dim indentH, indentW As Single
         Dim imW As Single
@@ -53,7 +53,7 @@ Partial Module cPrintFolderEx
         Dim fcommentflag As Boolean
         Dim FFooterflag As Boolean
         Dim Fheaderflag As Boolean
-        Dim tmAreaSelect As Integer
+        Dim selectedPaper As Integer
         Dim Ftitileflag As Boolean
         Dim LastCol As Single
         Dim LastRow As Single
@@ -108,28 +108,28 @@ Partial Module cPrintFolderEx
         PPV = cPageAttribute.GetPPV(PageNum)
 
         'set tmcells
-        tmAreaSelect = cPublicVar.tmPageInfo(PageNum).tmFlagSelectedPaper
+        selectedPaper = cPublicVar.tmPageInfo(PageNum).tmFlagSelectedPaper
 
-        SetVBReportExcel2007FolderMargin(tmAreaSelect, tmlvIkizume, TmRPageRollExcelSave, tmUPageRollExcelSave, TmDPageRollExcelSave)
+        SetVBReportExcel2007FolderMargin(selectedPaper, marginL, marginR, marginU, marginD)
         '最小値のmargin設定
-        If tmUPageRollExcelSave < 7 Then tmUPageRollExcelSave = 7
-        If TmDPageRollExcelSave < 7 Then TmDPageRollExcelSave = 7
+        If marginU < 7 Then marginU = 7
+        If marginD < 7 Then marginD = 7
 
         'Excel書き出し印刷の時余白を無視するかを判定
         If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Or cPublicVar.m_FlagPageRollExcelSave = False Then
             '通常のExcel書き出し、またはExcelロール紙書き込みでページロールｵﾌの時
             If tmfY = 0 Then
-                cPrintPreviewEx.tmL = tmlvIkizume
-                cPrintPreviewEx.tmR = tmlvIkizume
-                cPrintPreviewEx.tmU = tmUPageRollExcelSave
-                cPrintPreviewEx.tmD = TmDPageRollExcelSave
+                cPrintPreviewEx.tmL = marginL
+                cPrintPreviewEx.tmR = marginL
+                cPrintPreviewEx.tmU = marginU
+                cPrintPreviewEx.tmD = marginD
                 mTate = 0
                 mYoko = 1
             Else
-                cPrintPreviewEx.tmL = tmlvIkizume
-                cPrintPreviewEx.tmR = TmRPageRollExcelSave
-                cPrintPreviewEx.tmU = tmUPageRollExcelSave
-                cPrintPreviewEx.tmD = tmUPageRollExcelSave
+                cPrintPreviewEx.tmL = marginL
+                cPrintPreviewEx.tmR = marginR
+                cPrintPreviewEx.tmU = marginU
+                cPrintPreviewEx.tmD = marginU
                 mTate = 1
                 mYoko = 0
             End If
@@ -137,28 +137,28 @@ Partial Module cPrintFolderEx
             'ExcelロールにＡ３とかＡ４とかどっちもいれるの
             If tmfY = 0 Then
                 '横長の時横の余白をなしに。キリ上げの時は小さい方にあわせ
-                If tmlvIkizume >= TmRPageRollExcelSave Then
-                    cPrintPreviewEx.tmL = TmRPageRollExcelSave
+                If marginL >= marginR Then
+                    cPrintPreviewEx.tmL = marginR
                 Else
-                    cPrintPreviewEx.tmL = tmlvIkizume
+                    cPrintPreviewEx.tmL = marginL
                 End If
                 cPrintPreviewEx.tmR = 0
-                cPrintPreviewEx.tmU = tmUPageRollExcelSave
-                cPrintPreviewEx.tmD = TmDPageRollExcelSave
+                cPrintPreviewEx.tmU = marginU
+                cPrintPreviewEx.tmD = marginD
                 mTate = 0
                 mYoko = 1
             Else
                 '縦長の時上下の余白を小さくしてページロールに(キリ上げ)
-                If tmUPageRollExcelSave >= TmDPageRollExcelSave Then
-                    cPrintPreviewEx.tmU = TmDPageRollExcelSave
+                If marginU >= marginD Then
+                    cPrintPreviewEx.tmU = marginD
                 Else
-                    cPrintPreviewEx.tmU = tmUPageRollExcelSave
+                    cPrintPreviewEx.tmU = marginU
                 End If
                 ' Portrait roll export keeps only the invisible row at the bottom and uses the
                 ' smaller margin at the top, so consecutive pages butt together.
                 cPrintPreviewEx.tmD = BottommarginInvisibleLine
-                cPrintPreviewEx.tmL = tmlvIkizume
-                cPrintPreviewEx.tmR = TmRPageRollExcelSave
+                cPrintPreviewEx.tmL = marginL
+                cPrintPreviewEx.tmR = marginR
                 mTate = 1
                 mYoko = 0
             End If
@@ -188,12 +188,12 @@ Partial Module cPrintFolderEx
             HimozukeWidth = cPageAttribute.GetCommentMinW(PageNum)
         End If
         '行送り幅
-        ImageH = (cPrintPreviewEx.paperH - (TateNum - 1) * PPV - tmUPageRollExcelSave - TmDPageRollExcelSave - headerHeight - FooterHeight - maxLinefooter) / TateNum
+        ImageH = (cPrintPreviewEx.paperH - (TateNum - 1) * PPV - marginU - marginD - headerHeight - FooterHeight - maxLinefooter) / TateNum
         ImageHeight = ImageH * cPageAttribute.GetnRatio(PageNum)
         '-----------------------
         TCW = HimozukeWidth
 
-        ImageW = (cPrintPreviewEx.paperW - tmlvIkizume - TmRPageRollExcelSave - YokoNum * (TCW + indentW) - (YokoNum - 1) * PPH) / YokoNum
+        ImageW = (cPrintPreviewEx.paperW - marginL - marginR - YokoNum * (TCW + indentW) - (YokoNum - 1) * PPH) / YokoNum
         ImageWidth = ImageW / cPageAttribute.GetnRatio(PageNum)
 
         ' The smaller of the two limits decides the picture size. Example: ImageH 136 with nRatio
@@ -212,27 +212,27 @@ Partial Module cPrintFolderEx
         Else
             ' The text column takes all width left after pictures, indents and PPH gaps, so any
             ' slack goes to the text.
-            TCW = (cPrintPreviewEx.paperW - tmlvIkizume - TmRPageRollExcelSave - YokoNum * (cPrintPreviewEx.emPicW + indentW) - (YokoNum - 1) * PPH) / YokoNum
+            TCW = (cPrintPreviewEx.paperW - marginL - marginR - YokoNum * (cPrintPreviewEx.emPicW + indentW) - (YokoNum - 1) * PPH) / YokoNum
         End If
 
         If TateNum > 1 Then
             ' Vertical slack between tiers. It stays 0 with a single tier.
-            indentH = (cPrintPreviewEx.paperH - TateNum * cPrintPreviewEx.emPicH - headerHeight - FooterHeight - maxLinefooter - tmUPageRollExcelSave - TmDPageRollExcelSave) / (TateNum - 1)
+            indentH = (cPrintPreviewEx.paperH - TateNum * cPrintPreviewEx.emPicH - headerHeight - FooterHeight - maxLinefooter - marginU - marginD) / (TateNum - 1)
 
         End If
 
         If YokoNum > 1 Then
-            ColSpace = (cPrintPreviewEx.paperW - tmlvIkizume - TmRPageRollExcelSave - YokoNum * (cPrintPreviewEx.emPicW + indentW + TCW)) / (YokoNum - 1)
+            ColSpace = (cPrintPreviewEx.paperW - marginL - marginR - YokoNum * (cPrintPreviewEx.emPicW + indentW + TCW)) / (YokoNum - 1)
         End If
         ' With one picture group the picture is centred when there is no text. Otherwise, when the
         ' text is wider than commentMaxW it is capped there and the surplus is split into the two
         ' side margins.
         If YokoNum = 1 Then
             If (Ftitileflag = 0 And fcommentflag = 0) Then
-                MarginW = (cPrintPreviewEx.paperW - tmlvIkizume - TmRPageRollExcelSave - cPrintPreviewEx.emPicW) / 2
+                MarginW = (cPrintPreviewEx.paperW - marginL - marginR - cPrintPreviewEx.emPicW) / 2
             Else
                 If TCW > commentMaxW Then
-                    MarginW = (cPrintPreviewEx.paperW - tmlvIkizume - TmRPageRollExcelSave - cPrintPreviewEx.emPicW - commentMaxW - indentW) / 2
+                    MarginW = (cPrintPreviewEx.paperW - marginL - marginR - cPrintPreviewEx.emPicW - commentMaxW - indentW) / 2
                     TCW = commentMaxW
                 Else
                     MarginW = 0
@@ -244,7 +244,7 @@ Partial Module cPrintFolderEx
         End If
 
         If TateNum = 1 Then
-            MarginH = (cPrintPreviewEx.paperH - tmUPageRollExcelSave - TmDPageRollExcelSave - headerHeight - FooterHeight - maxLinefooter - cPrintPreviewEx.emPicH) / 2
+            MarginH = (cPrintPreviewEx.paperH - marginU - marginD - headerHeight - FooterHeight - maxLinefooter - cPrintPreviewEx.emPicH) / 2
         Else
             MarginH = 0
         End If
@@ -257,7 +257,7 @@ Partial Module cPrintFolderEx
             ' margins. Example: a 40 gap with PPV 10 gives LastRow 20 and MarginH 10.
             If TateNum = 2 And indentH > PPV * 2 Then
                 LastRow = indentH / 2
-                MarginH = (cPrintPreviewEx.paperH - TateNum * cPrintPreviewEx.emPicH - (TateNum - 1) * LastRow - tmUPageRollExcelSave - TmDPageRollExcelSave - headerHeight - FooterHeight - maxLinefooter) / 2
+                MarginH = (cPrintPreviewEx.paperH - TateNum * cPrintPreviewEx.emPicH - (TateNum - 1) * LastRow - marginU - marginD - headerHeight - FooterHeight - maxLinefooter) / 2
             Else
                 LastRow = indentH
 
@@ -274,7 +274,7 @@ Partial Module cPrintFolderEx
             If YokoNum = 2 And HimozukeWidth = 0 And ColSpace > PPH * 2 Then
 
                 LastCol = ColSpace / 2
-                MarginW = (cPrintAttr.GetAlbumFolderPaperWidth(cPublicVar.m_FlagPaperSize, tmfY) - tmlvIkizume - TmRPageRollExcelSave - YokoNum * (cPrintPreviewEx.emPicW + indentW + TCW) - (YokoNum - 1) * LastCol) / 2
+                MarginW = (cPrintAttr.GetAlbumFolderPaperWidth(cPublicVar.m_FlagPaperSize, tmfY) - marginL - marginR - YokoNum * (cPrintPreviewEx.emPicW + indentW + TCW) - (YokoNum - 1) * LastCol) / 2
             Else
 
                 LastCol = ColSpace
@@ -381,7 +381,7 @@ Partial Module cPrintFolderEx
             ' column adds back the difference, e.g. 15 and 10 give tmL 10 and a 5 mm column. It
             ' shifts every later column by one.
             If tmfY = 0 And CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave And cPublicVar.m_FlagPageRollExcelSave Then
-                .Pos(RetsuNum, 0, RetsuNum, 0).ColWidth = Math.Abs(tmlvIkizume - TmRPageRollExcelSave) / cPrintPreviewEx.ColPoint
+                .Pos(RetsuNum, 0, RetsuNum, 0).ColWidth = Math.Abs(marginL - marginR) / cPrintPreviewEx.ColPoint
                 RetsuNum = 1
             End If
             FPicRetsu = RetsuNum
@@ -442,8 +442,8 @@ Partial Module cPrintFolderEx
                 If (CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Or cPublicVar.m_FlagPageRollExcelSave = False) AndAlso _
                    (p = 0 And mYoko = 1) _
                    Then
-                    .Pos(FPicRetsu, 0, FPicRetsu, 0).ColWidth = cPrintAttr.retColWidth(TmRPageRollExcelSave / cPrintPreviewEx.ColPoint, CP)
-                    .Pos(FPicRetsu + 1, 0, FPicRetsu + 1, 0).ColWidth = cPrintAttr.retColWidth(TmRPageRollExcelSave / cPrintPreviewEx.ColPoint, CP)
+                    .Pos(FPicRetsu, 0, FPicRetsu, 0).ColWidth = cPrintAttr.retColWidth(marginR / cPrintPreviewEx.ColPoint, CP)
+                    .Pos(FPicRetsu + 1, 0, FPicRetsu + 1, 0).ColWidth = cPrintAttr.retColWidth(marginR / cPrintPreviewEx.ColPoint, CP)
                     FPicRetsu = FPicRetsu + 2
                     FPicGyouFirst = FPicGyouFirst + 2
                 End If
@@ -461,7 +461,7 @@ Partial Module cPrintFolderEx
             FPicGyou = 0
             '袋綴じ　ロール部分の上部用紙(黒枠)
             If CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave And cPublicVar.m_FlagPageRollExcelSave And tmfY = 1 Then
-                .Pos(0, FPicGyou, 0, FPicGyou).RowHeight = Math.Abs(tmUPageRollExcelSave - TmDPageRollExcelSave) / (0.325)
+                .Pos(0, FPicGyou, 0, FPicGyou).RowHeight = Math.Abs(marginU - marginD) / (0.325)
                 SetUpperMarginAttr(0, FPicGyou, FPicGyouFirst - 1, FPicGyou, 0)
                 FPicGyou = FPicGyou + 1
                 RowCurrent1 = RowCurrent1 + 1
@@ -693,7 +693,7 @@ Partial Module cPrintFolderEx
                         ' footer takes whatever page height is left, but never less than Fph.
                         ' Example: paper 297, margins 7+7, header 15, footer text 10, two tiers of
                         ' 120 with LastRow 10 gives 297 - 14 - 15 - 10 - 260 + 10 = 8.
-                        ImageH = cPrintPreviewEx.paperH - tmUPageRollExcelSave - TmDPageRollExcelSave - headerHeight - ((FooterHeight - maxLinefooter) - Fph) - (TateNum) * (cPrintPreviewEx.emPicH + LastRow) + LastRow
+                        ImageH = cPrintPreviewEx.paperH - marginU - marginD - headerHeight - ((FooterHeight - maxLinefooter) - Fph) - (TateNum) * (cPrintPreviewEx.emPicH + LastRow) + LastRow
                         indentH = Fph
                         If Fph <= ImageH Then indentH = ImageH
 
@@ -753,14 +753,14 @@ Partial Module cPrintFolderEx
                     FPicGyou = FPicGyou + 1
                     RowCurrent = RowCurrent + 1
                     If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Or cPublicVar.m_FlagPageRollExcelSave = False Then
-                        .Pos(0, FPicGyou, 0, FPicGyou).RowHeight = (TmDPageRollExcelSave - BottommarginInvisibleLine) / (0.325)
+                        .Pos(0, FPicGyou, 0, FPicGyou).RowHeight = (marginD - BottommarginInvisibleLine) / (0.325)
 
                         If MarginW <> 0 Then
                             SetLowerMarginAttr(ColS(q) - 1, FPicGyou, ColE(q) + 1, FPicGyou, q)
                         Else
                             SetLowerMarginAttr(ColS(q), FPicGyou, ColE(q), FPicGyou, q)
                         End If
-                        .Pos(0, FPicGyou + 1, 0, FPicGyou + 1).RowHeight = (TmDPageRollExcelSave - BottommarginInvisibleLine) / (0.325)
+                        .Pos(0, FPicGyou + 1, 0, FPicGyou + 1).RowHeight = (marginD - BottommarginInvisibleLine) / (0.325)
                         If MarginW <> 0 Then
                             SetUpperMarginAttr(ColS(q) - 1, FPicGyou + 1, ColE(q) + 1, FPicGyou + 1, q)
                         Else

@@ -18,7 +18,7 @@ Partial Module cPrintFolderEx
         Dim HfactorP(1) As Integer  'picを置く場所に対応する、ユーザカラム設定値（袋とじ検討用）
         Dim HfactorC(1) As Integer  'picを置く場所に対応する、ユーザカラム設定値（袋とじ検討用）
 
-        Dim ptmW As Integer, ptmH As Integer, XptmH As Integer, XptmW As Integer    'ポイント数標記
+        Dim marginL As Integer, marginU As Integer, marginD As Integer, marginR As Integer    'ポイント数標記
         Dim HFH As Single, TBH As Single
         Dim TmpicH As Single, picH As Single, picW As Single, TmpicW As Single, TCH As Single
         Dim RFt As Integer, CFt As Integer
@@ -81,12 +81,12 @@ Partial Module cPrintFolderEx
 
         FlagSelectedPaper = tmPageInfo(PageNum).tmFlagSelectedPaper
 
-        SetVBReportExcel2007FolderMargin(FlagSelectedPaper, ptmW, XptmW, ptmH, XptmH)
+        SetVBReportExcel2007FolderMargin(FlagSelectedPaper, marginL, marginR, marginU, marginD)
 
         ' Margin subtracts SH (5) from these, so 7 keeps the sheet margin at 2 or more. It also
-        ' keeps the (XptmH - SH) gutter rows positive.
-        If ptmH < 7 Then ptmH = 7
-        If XptmH < 7 Then XptmH = 7
+        ' keeps the (marginD - SH) gutter rows positive.
+        If marginU < 7 Then marginU = 7
+        If marginD < 7 Then marginD = 7
 
         ' Print and ordinary save put a margin on each outer edge. Page-roll Excel save uses the
         ' smaller of the two margins for the sheet and drops the inner one. It adds the difference
@@ -94,42 +94,42 @@ Partial Module cPrintFolderEx
         If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Or _
             m_FlagPageRollExcelSave = False Then       '外寸計測による
             If TY = 0 Then
-                tmL = ptmW
-                tmR = ptmW
-                tmU = ptmH
-                tmD = XptmH
+                tmL = marginL
+                tmR = marginL
+                tmU = marginU
+                tmD = marginD
                 mTate = 0
                 mYoko = 1
             Else
-                tmL = ptmW
-                tmR = XptmW
-                tmU = ptmH
-                tmD = ptmH
+                tmL = marginL
+                tmR = marginR
+                tmU = marginU
+                tmD = marginU
                 mTate = 1
                 mYoko = 0
             End If
         Else   'Excel Page統一の場合
             If TY = 0 Then  '横のページの場合                                      'mm_excel2007保存
-                If ptmW >= XptmW Then  'デフォルトに設定
-                    tmL = XptmW
+                If marginL >= marginR Then  'デフォルトに設定
+                    tmL = marginR
                 Else
-                    tmL = ptmW
+                    tmL = marginL
                 End If
                 tmR = 0
-                tmU = ptmH
-                tmD = XptmH
+                tmU = marginU
+                tmD = marginD
                 mTate = 0
                 mYoko = 1
             Else  '縦のページの場合
-                If ptmH >= XptmH Then  'デフォルトに設定
-                    tmU = XptmH
+                If marginU >= marginD Then  'デフォルトに設定
+                    tmU = marginD
                 Else
-                    tmU = ptmH
+                    tmU = marginU
                 End If
 
                 tmD = SH
-                tmL = ptmW
-                tmR = XptmW
+                tmL = marginL
+                tmR = marginR
                 mTate = 1
                 mYoko = 0
             End If
@@ -163,14 +163,14 @@ Partial Module cPrintFolderEx
         ' nTate must be at least 1. FooterFlag takes 1 off when there is no footer; that unit is
         ' the row written for it further down. Example: paperH 800, nTate 2, PCV 10, TmpicH 20,
         ' both margins 20, HFH 30, TBH 30, FooterFlag 0 gives (800 - 10 - 40 - 40 - 60) / 2 = 325.
-        picH = (paperH - (nTate - 1) * PCV - nTate * TmpicH - ptmH - XptmH - HFH - TBH - FooterFlag) / nTate
+        picH = (paperH - (nTate - 1) * PCV - nTate * TmpicH - marginU - marginD - HFH - TBH - FooterFlag) / nTate
 
         picW = picH * cPageAttribute.GetnRatio(PageNum)
 
         ' TCW holds the minimum comment width only to size TmpicW. It is recomputed once the
         ' picture width is fixed.
         TCW = ColP2
-        TmpicW = (paperW - ptmW - XptmW - nYoko * (TCW + ColCI) - (nYoko - 1) * PCH) / nYoko
+        TmpicW = (paperW - marginL - marginR - nYoko * (TCW + ColCI) - (nYoko - 1) * PCH) / nYoko
 
         TCH = TmpicW / cPageAttribute.GetnRatio(PageNum)
 
@@ -189,27 +189,27 @@ Partial Module cPrintFolderEx
             TCW = 0
         Else
             ' Comment width absorbs the horizontal space left after the fitted picture.
-            TCW = (paperW - ptmW - XptmW - nYoko * (emPicW + ColCI) - (nYoko - 1) * PCH) / nYoko
+            TCW = (paperW - marginL - marginR - nYoko * (emPicW + ColCI) - (nYoko - 1) * PCH) / nYoko
         End If
 
         ' PageRow and PageCol stay 0 for a single row or column. Otherwise the leftover space is
         ' spread across the nTate - 1 or nYoko - 1 gaps.
         If nTate > 1 Then ' PCV = 間隔  
-            PageRow = (paperH - nTate * (emPicH + TmpicH) - HFH - TBH - FooterFlag - ptmH - XptmH) / (nTate - 1)
+            PageRow = (paperH - nTate * (emPicH + TmpicH) - HFH - TBH - FooterFlag - marginU - marginD) / (nTate - 1)
         End If
 
         If nYoko > 1 Then
-            PageCol = (paperW - ptmW - XptmW - nYoko * (emPicW + ColCI + TCW)) / (nYoko - 1)
+            PageCol = (paperW - marginL - marginR - nYoko * (emPicW + ColCI + TCW)) / (nYoko - 1)
         End If
 
         If nYoko = 1 Then
             If Comm = False Then
-                RowMergin = (paperW - ptmW - XptmW - emPicW) / 2
+                RowMergin = (paperW - marginL - marginR - emPicW) / 2
             Else
                 ' A single column whose comment would exceed PeY is capped at PeY, and the content
                 ' is centred with side margins.
                 If TCW > PeY Then
-                    RowMergin = (paperW - ptmW - XptmW - emPicW - PeY - ColCI) / 2
+                    RowMergin = (paperW - marginL - marginR - emPicW - PeY - ColCI) / 2
                     TCW = PeY
                 Else
                     RowMergin = 0
@@ -220,7 +220,7 @@ Partial Module cPrintFolderEx
         End If
 
         If nTate = 1 Then
-            ColMergin = (paperH - TmpicH - ptmH - XptmH - HFH - TBH - FooterFlag - emPicH) / 2
+            ColMergin = (paperH - TmpicH - marginU - marginD - HFH - TBH - FooterFlag - emPicH) / 2
         Else
             ColMergin = 0
         End If
@@ -233,7 +233,7 @@ Partial Module cPrintFolderEx
             ' ColMergin 15.
             If nTate = 2 And PageRow > PCV * 2 Then
                 adH = PageRow / 2
-                ColMergin = (paperH - nTate * (emPicH + TmpicH) - adH * (nTate - 1) - HFH - TBH - FooterFlag - ptmH - XptmH) / 2
+                ColMergin = (paperH - nTate * (emPicH + TmpicH) - adH * (nTate - 1) - HFH - TBH - FooterFlag - marginU - marginD) / 2
             Else
                 adH = PageRow
             End If
@@ -247,7 +247,7 @@ Partial Module cPrintFolderEx
             ' Same for two columns, only without comments.
             If nYoko = 2 And ColP2 = 0 And PageCol > PCH * 2 Then
                 AdjCV = PageCol / 2
-                RowMergin = (cPrintAttr.GetAlbumFolderPaperWidth(m_FlagPaperSize, TY) - ptmW - XptmW - nYoko * (emPicW + ColCI + _
+                RowMergin = (cPrintAttr.GetAlbumFolderPaperWidth(m_FlagPaperSize, TY) - marginL - marginR - nYoko * (emPicW + ColCI + _
                               TCW) - AdjCV * (nYoko - 1)) / 2
             Else
                 AdjCV = PageCol
@@ -345,9 +345,9 @@ Partial Module cPrintFolderEx
 
         If TY = 0 Then
             If CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave And m_FlagPageRollExcelSave Then
-                ' Left margin plus this column equals the larger of ptmW and XptmW. RowHL = 1 then
+                ' Left margin plus this column equals the larger of marginL and marginR. RowHL = 1 then
                 ' shifts every later column by one.
-                XlsxReport.Pos(RowHL, 0, RowHL, 0).ColWidth = Math.Abs(ptmW - XptmW) / ColPoint
+                XlsxReport.Pos(RowHL, 0, RowHL, 0).ColWidth = Math.Abs(marginL - marginR) / ColPoint
                 RowHL = 1
             End If
         End If
@@ -404,11 +404,11 @@ Partial Module cPrintFolderEx
 
             'print page adjust
             If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Or m_FlagPageRollExcelSave = False Then
-                ' In print and ordinary save, two XptmW-wide gutter columns separate the
+                ' In print and ordinary save, two marginR-wide gutter columns separate the
                 ' side-by-side halves.
                 If Rc = 0 And mYoko = 1 Then
-                    XlsxReport.Pos(CFt, 0, CFt, 0).ColWidth = cPrintAttr.retColWidth(XptmW / ColPoint, CP)
-                    XlsxReport.Pos(CFt + 1, 0, CFt + 1, 0).ColWidth = cPrintAttr.retColWidth(XptmW / ColPoint, CP)    'print page adjust 
+                    XlsxReport.Pos(CFt, 0, CFt, 0).ColWidth = cPrintAttr.retColWidth(marginR / ColPoint, CP)
+                    XlsxReport.Pos(CFt + 1, 0, CFt + 1, 0).ColWidth = cPrintAttr.retColWidth(marginR / ColPoint, CP)    'print page adjust 
                     CFt = CFt + 2 : nColCount = nColCount + 2
                 End If
             End If
@@ -425,7 +425,7 @@ Partial Module cPrintFolderEx
         If CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave And m_FlagPageRollExcelSave Then
 
             If TY = 1 Then
-                XlsxReport.Pos(0, RFt, 0, RFt).RowHeight = Math.Abs(ptmH - XptmH) / 0.325
+                XlsxReport.Pos(0, RFt, 0, RFt).RowHeight = Math.Abs(marginU - marginD) / 0.325
                 SetUpperMarginAttr(0, RFt, nColCount - 1, RFt, 0)
                 RFt = RFt + 1
                 RowS = RowS + 1
@@ -604,7 +604,7 @@ Partial Module cPrintFolderEx
             If Foot Then
                 If ColMergin = 0 Then
                     ' The footer spacer takes whatever height is left, but never less than FPV.
-                    FootSpace = paperH - ptmH - XptmH - HFH - (TBH - FooterFlag - FPV) - nTate * (emPicH + TmpicH + adH) _
+                    FootSpace = paperH - marginU - marginD - HFH - (TBH - FooterFlag - FPV) - nTate * (emPicH + TmpicH + adH) _
                             + adH
                     If FPV > FootSpace Then
                         RowP = FPV
@@ -677,14 +677,14 @@ Partial Module cPrintFolderEx
                 RFt = RFt + 1 : RowE = RowE + 1
 
                 If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Or m_FlagPageRollExcelSave = False Then
-                    XlsxReport.Pos(0, RFt, 0, RFt).RowHeight = (XptmH - SH) / 0.325
+                    XlsxReport.Pos(0, RFt, 0, RFt).RowHeight = (marginD - SH) / 0.325
                     If RowMergin <> 0 Then
                         SetLowerMarginAttr(ColS(Rc) - 1, RFt, ColE(Rc) + 1, RFt, Rc)
                     Else
                         SetLowerMarginAttr(ColS(Rc), RFt, ColE(Rc), RFt, Rc)
                     End If
 
-                    XlsxReport.Pos(0, RFt + 1, 0, RFt + 1).RowHeight = (XptmH - SH) / 0.325
+                    XlsxReport.Pos(0, RFt + 1, 0, RFt + 1).RowHeight = (marginD - SH) / 0.325
                     If RowMergin <> 0 Then
                         SetUpperMarginAttr(ColS(Rc) - 1, RFt + 1, ColE(Rc) + 1, RFt + 1, Rc)
                     Else
