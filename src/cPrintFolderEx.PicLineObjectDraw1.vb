@@ -34,7 +34,7 @@ Partial Module cPrintFolderEx
         Dim Version As Single
         Dim GazouTouhyouBai As Single    '画像全体（採用＆カット採用）倍率
 
-        Dim stRows As Integer, stColdum As Integer
+        Dim stRows As Integer, stCols As Integer
         Dim ssRow As Integer, ssCol As Integer
         Dim ssRowTmp As Integer, ssColTmp As Integer, ssRowTmp1 As Integer, ssColTmp1 As Integer
         Dim YH As Integer
@@ -56,7 +56,7 @@ Partial Module cPrintFolderEx
         Dim c1 As Integer
 
         Dim CommentFontSize As Single, OneLineHeightTwips As Single
-        Dim tMamezuLeft As Single, tkw1X As Single
+        Dim tMamezuLeft As Single, CellW As Single
         Dim [sTop] As Single, sLeft As Single, sWidth As Single, sHeight As Single
         Dim SizeF As System.Drawing.SizeF
         Dim myMamezuMeasureSize As cPrinterSetting.RectFEx
@@ -699,7 +699,7 @@ Partial Module cPrintFolderEx
                                 Number = 1
                             End If
 
-                            Call cPrintPreviewEx.SetStartRowCol(tmpCols, FlagHeader, tmpRows, FlagTitle, stRows, stColdum, Number, tateSP, yokoSP)
+                            Call cPrintPreviewEx.SetStartRowCol(tmpCols, FlagHeader, tmpRows, FlagTitle, stRows, stCols, Number, tateSP, yokoSP)
 
                             '2018.11.22
                             If CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave And _
@@ -709,12 +709,12 @@ Partial Module cPrintFolderEx
                                 ' the header column, and in the object pass to cntr3; all four
                                 ' have to stay in step.
                                 If FlagTY = 0 Then
-                                    stColdum = stColdum + 1
+                                    stCols = stCols + 1
                                 End If
                             End If
 
                             xL = stRows
-                            yL = stColdum
+                            yL = stCols
 
                             Call cPrintPreviewEx.SetStartTitleRowCol(tmpCols, FlagHeader, tmpRows, ssRow, ssCol, Number, tateSP, yokoSP)
 
@@ -806,7 +806,7 @@ Partial Module cPrintFolderEx
                                         ' Block origin row. Example: stRows = 4, TotalRow = 50, ii
                                         ' = 1 gives row 54.
                                         xHLP = stRows + ii * TotalRow
-                                        yHLP = stColdum
+                                        yHLP = stCols
                                         xL = xHLP
                                         yL = yHLP
 
@@ -933,16 +933,16 @@ Partial Module cPrintFolderEx
                                                                         MRComObject(RG)
                                                                     End If
 
-                                                                    ' tkw1X is the comment column width. Together with
+                                                                    ' CellW is the comment column width. Together with
                                                                     ' tMamezuLeft it decides, through
                                                                     ' IsKeisenUnderMamezuVisibleForExcelSave, the
                                                                     ' flagMamezuDraw handed to the grid drawing.
                                                                     RG1 = CType(Cells.Item(1, yL + RealTemp1(ii1)), Excel.Range)
-                                                                    tkw1X = CSng(RG1.Width)
+                                                                    CellW = CSng(RG1.Width)
                                                                     MRComObject(RG1)
 
                                                                     '2018.12.07
-                                                                    flagMamezuDraw = Not cPrintAttr.IsKeisenUnderMamezuVisibleForExcelSave(tmpPageIndex, tMamezuLeft, tkw1X, mamezuIntersectRect)
+                                                                    flagMamezuDraw = Not cPrintAttr.IsKeisenUnderMamezuVisibleForExcelSave(tmpPageIndex, tMamezuLeft, CellW, mamezuIntersectRect)
                                                                 End If
                                                             End If
                                                         End If
@@ -1169,7 +1169,7 @@ Partial Module cPrintFolderEx
                                         End With
 
                                         xHLP = stRows + ii * TotalRow
-                                        yHLP = stColdum
+                                        yHLP = stCols
                                         xL = xHLP
                                         yL = yHLP
 
@@ -1272,11 +1272,11 @@ Partial Module cPrintFolderEx
                                                             End If
 
                                                             RG1 = CType(Cells.Item(1, yL + RealTemp1(0)), Excel.Range)
-                                                            tkw1X = CSng(RG1.Width)
+                                                            CellW = CSng(RG1.Width)
                                                             MRComObject(RG1)
 
                                                             '2018.11.22
-                                                            flagMamezuDraw = Not cPrintAttr.IsKeisenUnderMamezuVisibleForExcelSave(tmpPageIndex, tMamezuLeft, tkw1X, mamezuIntersectRect)
+                                                            flagMamezuDraw = Not cPrintAttr.IsKeisenUnderMamezuVisibleForExcelSave(tmpPageIndex, tMamezuLeft, CellW, mamezuIntersectRect)
                                                         End If
                                                     End If
                                                 End If
