@@ -65,7 +65,7 @@ Partial Module cExcelObjectDraw
             Dim FlagLeftBalloon As Boolean
             Dim TextCenterX As Single
             Dim TextCenterY As Single
-            Dim sbj() As Object
+            Dim PoleShapeNames() As Object
             Dim ClipPoint As System.Drawing.PointF
             Dim DrawPoint() As System.Drawing.PointF
             Dim PrevDrawPoint() As System.Drawing.PointF
@@ -1364,10 +1364,10 @@ Step02:
                                                                 ClipPoint.X + (DrawPoint(0).X - ClipPoint.X) * AdjheightOrgX, _
                                                                 ClipPoint.Y + (DrawPoint(0).Y - ClipPoint.Y) * AdjheightOrgX)
                                 MyShape = .ConvertToShape()
-                                ' Every part's name goes into sbj so the bands and the outline can
+                                ' Every part's name goes into PoleShapeNames so the bands and the outline can
                                 ' be grouped at the end.
-                                ReDim Preserve sbj(cDrawPicture.GetUbound(sbj, 0) + 1)
-                                sbj(cDrawPicture.GetUbound(sbj, 0)) = MyShape.Name
+                                ReDim Preserve PoleShapeNames(cDrawPicture.GetUbound(PoleShapeNames, 0) + 1)
+                                PoleShapeNames(cDrawPicture.GetUbound(PoleShapeNames, 0)) = MyShape.Name
                             End With
 
                             MyShape.Select()
@@ -1442,8 +1442,8 @@ Step02:
                                                                     ClipPoint.X + (DrawPoint(0).X - ClipPoint.X) * AdjheightOrgX, _
                                                                     ClipPoint.Y + (DrawPoint(0).Y - ClipPoint.Y) * AdjheightOrgX)
                                     MyShape = .ConvertToShape()
-                                    ReDim Preserve sbj(cDrawPicture.GetUbound(sbj, 0) + 1)
-                                    sbj(cDrawPicture.GetUbound(sbj, 0)) = MyShape.Name
+                                    ReDim Preserve PoleShapeNames(cDrawPicture.GetUbound(PoleShapeNames, 0) + 1)
+                                    PoleShapeNames(cDrawPicture.GetUbound(PoleShapeNames, 0)) = MyShape.Name
                                 End With
 
                                 MyShape.Select()
@@ -1529,8 +1529,8 @@ Step02:
                                                                 ClipPoint.X + (DrawPoint(0).X - ClipPoint.X) * AdjheightOrgX, _
                                                                 ClipPoint.Y + (DrawPoint(0).Y - ClipPoint.Y) * AdjheightOrgX)
                                 MyShape = .ConvertToShape()
-                                ReDim Preserve sbj(cDrawPicture.GetUbound(sbj, 0) + 1)
-                                sbj(cDrawPicture.GetUbound(sbj, 0)) = MyShape.Name
+                                ReDim Preserve PoleShapeNames(cDrawPicture.GetUbound(PoleShapeNames, 0) + 1)
+                                PoleShapeNames(cDrawPicture.GetUbound(PoleShapeNames, 0)) = MyShape.Name
                             End With
 
                             MyShape.Select()
@@ -1607,8 +1607,8 @@ Step02:
                                                                     ClipPoint.X + (PrevDrawPoint(0).X - ClipPoint.X) * AdjheightOrgX, _
                                                                     ClipPoint.Y + (PrevDrawPoint(0).Y - ClipPoint.Y) * AdjheightOrgX)
                                     MyShape = .ConvertToShape()
-                                    ReDim Preserve sbj(cDrawPicture.GetUbound(sbj, 0) + 1)
-                                    sbj(cDrawPicture.GetUbound(sbj, 0)) = MyShape.Name
+                                    ReDim Preserve PoleShapeNames(cDrawPicture.GetUbound(PoleShapeNames, 0) + 1)
+                                    PoleShapeNames(cDrawPicture.GetUbound(PoleShapeNames, 0)) = MyShape.Name
                                 End With
 
                                 MyShape.Select()
@@ -1645,7 +1645,7 @@ Step02:
 
                             ' Groups the bands and the outline so the pole is one sheet object.
                             ' The group's name is what is recorded for the annotation.
-                            ShapeRange = MyShapes.Range(sbj)
+                            ShapeRange = MyShapes.Range(PoleShapeNames)
                             MyShape = ShapeRange.Group()
                             SetObjectNameCandidateArray(temp, MyShape.Name)
                             temp = Nothing
