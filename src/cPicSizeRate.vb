@@ -203,7 +203,7 @@ Module cPicSizeRate
                 ' At rate 1, centering leaves pL as passed in, while vertical centering below
                 ' always recomputes pT.
                 If CInt(PicSizeRate) > 1 Then
-                    pL = (CSng(PicW) - tmpW) / 2
+                    pL = (PicW - tmpW) / 2
                 End If
             Case nAlignH.mm_hRight
                 pL = PicW - tmpW
@@ -212,7 +212,7 @@ Module cPicSizeRate
             Case nAlignV.mm_vUp
                 pT = 0
             Case nAlignV.mm_vCenter
-                pT = (CSng(PicH) - tmpH) / 2
+                pT = (PicH - tmpH) / 2
             Case nAlignV.mm_vDown
                 pT = PicH - tmpH
         End Select
