@@ -7,7 +7,7 @@ Partial Module cPrintFolderEx
 
     ''' <summary>
     ''' Lays out one 袋とじ sheet as a grid of up to (tmYoko+1) × (tmTate+1) pages. Each page gets a
-    ''' header band, a block of Page × SheetNum pictures with optional title and comment cells, and
+    ''' header band, a block of TateNum × YokoNum pictures with optional title and comment cells, and
     ''' a footer band. n is the row cursor and q the column cursor; every step below moves them by
     ''' fixed cell counts, and Layout1CellAttributeResetFor袋とじ repeats the same steps.
     ''' </summary>
@@ -33,7 +33,7 @@ Partial Module cPrintFolderEx
         Dim FlagTY As Integer
         Dim StartCellCol As Integer
         Dim StartCellRow As Integer
-        Dim Page, SheetNum As Integer
+        Dim TateNum, YokoNum As Integer
 
         Dim fCmH As Integer
         Dim emCmH As Integer
@@ -62,14 +62,14 @@ Partial Module cPrintFolderEx
         FlagTitle = GetFlagTitle(PageNum)
         FlagComment = GetFlagComment(PageNum)
         FlagFooter = GetFlagFooter(PageNum)
-        Page = GetTateNum(PageNum)
-        SheetNum = GetYokoNum(PageNum)
+        TateNum = GetTateNum(PageNum)
+        YokoNum = GetYokoNum(PageNum)
         KeisenShow = GetKeisenShow(PageNum)
         FlagTY = GetFlagTY(PageNum)
 
         TotalKosu = GetTotalKosu(PageNum - 1)
 
-        TotalTateYoko = Page * SheetNum
+        TotalTateYoko = TateNum * YokoNum
 
         SetColPicColTCFor袋とじ(PageNum, ColMS, ColTC)
         ' Paged Excel save shifts the starting cell depending on FlagTY. Every other output starts
@@ -129,17 +129,17 @@ Partial Module cPrintFolderEx
                     '画像配列の第何番目に表示すべき画像があるのか
                     If FlagTYArray Then
                         '縦降順
-                        For ja = 0 To SheetNum - 1
-                            For k = 0 To Page - 1
+                        For ja = 0 To YokoNum - 1
+                            For k = 0 To TateNum - 1
 
                                 ' Every picture in a column starts from the block's column,
                                 ' because the title and comment steps below move q to the right.
                                 q = q1
 
                                 ' Picture indexes are 1-based, and columns are filled top to
-                                ' bottom. Example: Page=3, SheetNum=2, TotalTateYoko=6,
+                                ' bottom. Example: TateNum=3, YokoNum=2, TotalTateYoko=6,
                                 ' TotalKosu=0, m=0, p=1, ja=1, k=2 gives j = 3+2+1+6 = 12.
-                                j = ja * Page + k + 1 + (m + p) * TotalTateYoko + TotalKosu
+                                j = ja * TateNum + k + 1 + (m + p) * TotalTateYoko + TotalKosu
                                 tmpMsg = PicArray(j)
 
                                 '記事データがあれば処理続行
@@ -242,13 +242,13 @@ Partial Module cPrintFolderEx
                             n = g1
                         Next
                     Else
-                        For ja = 0 To Page - 1
-                            For k = 0 To SheetNum - 1
+                        For ja = 0 To TateNum - 1
+                            For k = 0 To YokoNum - 1
 
-                                ' Rows are filled left to right. Example: SheetNum=2,
+                                ' Rows are filled left to right. Example: YokoNum=2,
                                 ' TotalTateYoko=6, TotalKosu=0, m=p=0, ja=2, k=1 gives j = 4+1+1 =
                                 ' 6.
-                                j = ja * SheetNum + k + 1 + (m + p) * TotalTateYoko + TotalKosu
+                                j = ja * YokoNum + k + 1 + (m + p) * TotalTateYoko + TotalKosu
                                 tmpMsg = PicArray(j)
 
                                 '記事データがあれば処理続行
@@ -424,8 +424,8 @@ Partial Module cPrintFolderEx
         Dim FlagFooter As Boolean = GetFlagFooter(PageNum)
 
         Dim HeadH As Single = 0
-        Dim Page As Integer = GetTateNum(PageNum)
-        Dim SheetNum As Integer = GetYokoNum(PageNum)
+        Dim TateNum As Integer = GetTateNum(PageNum)
+        Dim YokoNum As Integer = GetYokoNum(PageNum)
 
         GetExcelVar(Index, SheetNo, emCmH, HeadH, fCmH)
         SetColPicColTCFor袋とじ(PageNum, ColMS, ColTC)
@@ -474,8 +474,8 @@ Partial Module cPrintFolderEx
 
                     ' The walk is always column by column, whatever the picture order. It reaches
                     ' the same cells either way, because only the cells are cleared.
-                    For k = 0 To SheetNum - 1
-                        For q = 0 To Page - 1
+                    For k = 0 To YokoNum - 1
+                        For q = 0 To TateNum - 1
                             If FlagTitle Then
                                 If i = 1 Or j = 1 Then
                                     .Pos(p + ColTC(i), m, p + ColTC(i), m).Clear()
