@@ -44,7 +44,7 @@ Partial Module cPrintFolderExExcel97
 
         Dim pageSyuturyoku As Integer
         Dim rJustStart As Integer
-        Dim GroupTabNum As Boolean
+        Dim bIsMultiGroup As Boolean
         Dim tmpTotalGroupNum As Integer
         Dim tmpGroupOutPageNum As Integer
         Dim progressMaxNum As Integer
@@ -54,7 +54,7 @@ Partial Module cPrintFolderExExcel97
 
         tmpPageNumDifference = 0
         GroupPageNumSumForNum = 0
-        GroupTabNum = cPageAttribute.IsMultiGroup()
+        bIsMultiGroup = cPageAttribute.IsMultiGroup()
 
 
         bAnyColSizeFalg = False
@@ -85,7 +85,7 @@ Partial Module cPrintFolderExExcel97
             '通して番号にセットされている場合
             If m_FlagPageNumSequence = True Then
                 'ページ数を調べるためだけのセット
-                If GroupTabNum = True Then
+                If bIsMultiGroup = True Then
                     For i = 0 To cAlbumMultiShow.m_AlbumTabNum - 1
                         '印刷対象グループチェック(ページ数カウントのためのセットなので対象群に何もないのはおかしい)
                         If cPublicVar.m_GroupTabOutPut(i) = False Then
@@ -130,7 +130,7 @@ Partial Module cPrintFolderExExcel97
 
                 ' Only in multi-group mode is each group printed whole; otherwise the caller's
                 ' range is used.
-                If GroupTabNum = True Then
+                If bIsMultiGroup = True Then
                     startPageNum = 1
                     endPageNum = cPrintPreviewEx.GetGroupPageNum(i, CP)
                 End If
@@ -154,7 +154,7 @@ Partial Module cPrintFolderExExcel97
 
                 '袋とじ
                 If m_FlagPageNumSequence = True Then
-                    If GroupTabNum = True Then
+                    If bIsMultiGroup = True Then
                         ' With continuous numbering across groups, the title and page drawing get
                         ' the total over all groups instead of this group's count.
                         maxPageNum = totalPageNumFor袋とじ
