@@ -63,7 +63,7 @@ Partial Module cPrintFolderEx
         Dim ObjRowCount As Integer
         Dim scHeightTTL As Single
         Dim sLineSpace As Single
-        Dim blnGetCommentSize As SizeF
+        Dim CommentSize As SizeF
         Dim lngAllPageStartNum As Integer
         Dim RowNum As Integer
         Dim sLeft1 As Single
@@ -755,7 +755,7 @@ Partial Module cPrintFolderEx
                                                     If (GetMamezuShow(GetPicPageNum(PicNum)) = True) And (Not (MamezuPicArray(PicNum) = vbNullString)) Then
 
                                                         GetAlbumCommentSize(FolderNum, _
-                                                                            blnGetCommentSize, _
+                                                                            CommentSize, _
                                                                             RealPageH, _
                                                                             False)
 
@@ -763,7 +763,7 @@ Partial Module cPrintFolderEx
                                                         ' least 30 by 30 in GetAlbumCommentSize's units.
                                                         ' Otherwise FlagMamezu stays False and nothing is
                                                         ' drawn for it.
-                                                        If (blnGetCommentSize.Width >= 30) And (blnGetCommentSize.Height >= 30) Then
+                                                        If (CommentSize.Width >= 30) And (CommentSize.Height >= 30) Then
 
                                                             asPic = GetIntersectedMamezuSize(SStartRowN, _
                                                                                       SStartColN + ColPicColTCArray2(lngYokoNumTY), _
@@ -830,8 +830,8 @@ Partial Module cPrintFolderEx
                                                     If FlagMamezu = True Then
 
                                                         GetMamezuMeasureSize(FolderNum, _
-                                                                             blnGetCommentSize.Width, _
-                                                                             blnGetCommentSize.Height, _
+                                                                             CommentSize.Width, _
+                                                                             CommentSize.Height, _
                                                                              mMeasureSize)
 
                                                         ' Each scale factor is the placed size times
@@ -1060,11 +1060,11 @@ Partial Module cPrintFolderEx
                                             If (GetMamezuShow(GetPicPageNum(PicNum)) = True) And (Not (MamezuPicArray(PicNum) = vbNullString)) Then
 
                                                 GetAlbumCommentSize(FolderNum, _
-                                                                    blnGetCommentSize, _
+                                                                    CommentSize, _
                                                                     RealPageH, _
                                                                     False)
 
-                                                If (blnGetCommentSize.Width >= 30) And (blnGetCommentSize.Height >= 30) Then
+                                                If (CommentSize.Width >= 30) And (CommentSize.Height >= 30) Then
 
                                                     asPic = GetIntersectedMamezuSize(SStartRowN, _
                                                                               SStartColN + ColPicColTCArray2(0), _
@@ -1124,8 +1124,8 @@ Partial Module cPrintFolderEx
                                             If FlagMamezu = True Then
 
                                                 GetMamezuMeasureSize(FolderNum, _
-                                                                     blnGetCommentSize.Width, _
-                                                                     blnGetCommentSize.Height, _
+                                                                     CommentSize.Width, _
+                                                                     CommentSize.Height, _
                                                                      mMeasureSize)
 
                                                 MamezuAdjustScaleX = (asMamezu.sWidth * scaleMMR1 / mMeasureSize.sWidth)
