@@ -61,7 +61,7 @@ Partial Module cExcelObjectDraw
             cf.dwMask = -1610612736
             cf.szFaceName = strFontName
             cf.yHeight = sngFontSize * CPointToTwip
-            cAPIFunctions.SendMessageCharFormat(.Handle.ToInt32, 1092, 4, cf)
+            cAPIFunctions.SendMessageCharFormat(.Handle.ToInt32, EM_SETCHARFORMAT, SCF_ALL, cf)
             'RichTextBox のフォント変更
 
             If strRtfCommentText = String.Empty Then
@@ -288,7 +288,7 @@ Partial Module cExcelObjectDraw
             cf.dwMask = -1610612736
             cf.szFaceName = strFontName
             cf.yHeight = sngFontSize * CPointToTwip
-            cAPIFunctions.SendMessageCharFormat(.Handle.ToInt32, 1092, 4, cf)
+            cAPIFunctions.SendMessageCharFormat(.Handle.ToInt32, EM_SETCHARFORMAT, SCF_ALL, cf)
             'RichTextBox のフォント変更
         End With
 

@@ -149,8 +149,8 @@ Module cPictureShow
 
         ' ScaleHeight holds SM_CXEDGE (45) and ScaleWidth holds SM_CYEDGE (46). The message
         ' rectangle uses the first as its left edge and adds the second to its top.
-        ScaleHeight = GetSystemMetrics(45)
-        ScaleWidth = GetSystemMetrics(46)
+        ScaleHeight = GetSystemMetrics(SM_CXEDGE)
+        ScaleWidth = GetSystemMetrics(SM_CYEDGE)
 
         plb.lbStyle = 0
         plb.lbColor = FromColor(Color.Red)
@@ -176,9 +176,9 @@ Module cPictureShow
         Moji = "付箋"
         Call SetTextColor(pHDC, FromColor(Color.White))
         ' 1 is TRANSPARENT, so the tag image shows behind the text.
-        Call SetBkMode(pHDC, &H1)
+        Call SetBkMode(pHDC, TRANSPARENT)
         ' 1 is MM_TEXT, so every rectangle here is in device pixels.
-        Call SetMapMode(pHDC, 1)
+        Call SetMapMode(pHDC, MM_TEXT)
         ' Charset 1 is DEFAULT_CHARSET. lf fills the underline slot, so the text is never
         ' underlined.
         fnt = CreateFont(CInt(FontSize), 0, 0, 0, FontWeight, 0, lf, 0, FontCode, 0, 0, 0, 0, tmpTagFontName)
@@ -204,8 +204,8 @@ Module cPictureShow
         FormatFlag = &O0
         Moji = m_AlbumPicInfo(PicNum).tmpTagIndexInfo.tmpTagMessage
         Call SetTextColor(pHDC, tmpTagFontColor)
-        Call SetBkMode(pHDC, &H1)
-        Call SetMapMode(pHDC, 1)
+        Call SetBkMode(pHDC, TRANSPARENT)
+        Call SetMapMode(pHDC, MM_TEXT)
         fnt = CreateFont(CInt(FontSize), 0, 0, 0, FontWeight, 0, lf, 0, FontCode, 0, 0, 0, 0, tmpTagFontName)
         oldfnt = SelectObject(pHDC, fnt)  '新しく作ったフォント
 
@@ -304,9 +304,9 @@ Module cPictureShow
 
         ' Make sure this is in 24 bit to match the screen bit depth
         BITMAPINFO_Renamed.bmiHeader.biPlanes = 1
-        BITMAPINFO_Renamed.bmiHeader.biCompression = 0
+        BITMAPINFO_Renamed.bmiHeader.biCompression = BI_RGB
         ' CreateDIBSection returns 0 on failure; that branch only frees the source.
-        hBitmap2 = CreateDIBSection(pHDC, BITMAPINFO_Renamed, 0, VoidBits, 0, 0)
+        hBitmap2 = CreateDIBSection(pHDC, BITMAPINFO_Renamed, DIB_RGB_COLORS, VoidBits, 0, 0)
 
         '付箋枠内に描画する背景用デバイスコンテキスト
         If hBitmap2 <> 0 Then
@@ -330,12 +330,12 @@ Module cPictureShow
             End If
 
             ' ストレッチブリットのモードを設定（マスク拡大用）
-            OldStretchBltMode = SetStretchBltMode(hDCDest, 4)
+            OldStretchBltMode = SetStretchBltMode(hDCDest, HALFTONE)
             ' ストレッチブリットのブラシを設定（マスク拡大用）
             Call SetBrushOrgEx(hDCDest, 0, 0, 0)
 
             ' 付箋の画像をサイズ変換して描画
-            Result = StretchBlt(hDCDest, 0, 0, RbW, RbH, hDCSrc, 0, 0, PictTagWidth, PictTagHeight, &HCC0020)
+            Result = StretchBlt(hDCDest, 0, 0, RbW, RbH, hDCSrc, 0, 0, PictTagWidth, PictTagHeight, SRCCOPY)
 
             ' ストレッチブリットのモードを元に戻す
             Call SetStretchBltMode(hDCDest, OldStretchBltMode)
@@ -350,7 +350,7 @@ Module cPictureShow
             DrawTagText(hDCDest, PicNum, New SizeF(RbW, RbH))
 
             ' ウィンドウにブリットしてデバイスコンテキストを破棄
-            Result = BitBlt(pHDC, pL, pT, RbW, RbH, hDCDest, 0, 0, &HCC0020)
+            Result = BitBlt(pHDC, pL, pT, RbW, RbH, hDCDest, 0, 0, SRCCOPY)
             ' The DIB must be selected out before DeleteObject can free it.
             Call SelectObject(hDCDest, hDCDestOldBitMap)  '古いビットマップに戻す
             Call DeleteDC(hDCDest)
@@ -673,7 +673,7 @@ Module cPictureShow
 
         ' Make sure this is in 24 bit to match the screen bit depth
         BITMAPINFO_Renamed.bmiHeader.biPlanes = 1
-        BITMAPINFO_Renamed.bmiHeader.biCompression = 0
+        BITMAPINFO_Renamed.bmiHeader.biCompression = BI_RGB
 
         Graphics = PictBox.CreateGraphics
 
@@ -712,7 +712,7 @@ Module cPictureShow
         hBitmapSrcOld = SelectObject(hDCSrc, hBitmap)
 
         'hDCDestに紐づけるビットマップをVoidBitsで指定されたビットマップハンドルに設定
-        RetGetResizedhBitmap = CreateDIBSection(hdc, BITMAPINFO_Renamed, 0, VoidBits, 0, 0)
+        RetGetResizedhBitmap = CreateDIBSection(hdc, BITMAPINFO_Renamed, DIB_RGB_COLORS, VoidBits, 0, 0)
 
         ' CreateDIBSection returns 0 on failure. That path still releases the source DC and, with
         ' CP, the source bitmap.
@@ -737,12 +737,12 @@ Module cPictureShow
             End If
 
             ' ストレッチブリットのモードを設定（マスク拡大用）
-            OldStretchBltMode = SetStretchBltMode(hDCDest, 4)
+            OldStretchBltMode = SetStretchBltMode(hDCDest, HALFTONE)
             ' ストレッチブリットのブラシを設定（マスク拡大用）
             Call SetBrushOrgEx(hDCDest, 0, 0, 0)
 
             ' 画像をサイズ変換して正規の位置に描画
-            Ret_Long = StretchBlt(hDCDest, pL, pT, DrawPicW, DrawPicH, hDCSrc, 0, 0, bw, bh, &HCC0020)
+            Ret_Long = StretchBlt(hDCDest, pL, pT, DrawPicW, DrawPicH, hDCSrc, 0, 0, bw, bh, SRCCOPY)
 
             ' ストレッチブリットのモードを元に戻す
             Call SetStretchBltMode(hDCDest, OldStretchBltMode)
@@ -831,7 +831,7 @@ Module cPictureShow
                 hBitmapOld = SelectObject(hDCDest, hBitmap)
 
                 'ピクチャーフレームからバッファにコピー
-                Ret_Long = BitBlt(hdc, 0, 0, RbW, RbH, hDCDest, 0, 0, &HCC0020)
+                Ret_Long = BitBlt(hdc, 0, 0, RbW, RbH, hDCDest, 0, 0, SRCCOPY)
 
                 '与えられたデバイスコンテキストを解放（先に関連づけたビットマップを戻してやらなきゃ）
                 SelectObject(hDCDest, hBitmapOld)

@@ -513,11 +513,11 @@ Partial Module cPrintAttr
             tmpBitmapInfo.bmiHeader.biHeight = mFreeBitmapSizeH
             tmpBitmapInfo.bmiHeader.biWidth = mFreeBitmapSizeW
             tmpBitmapInfo.bmiHeader.biPlanes = 1
-            tmpBitmapInfo.bmiHeader.biCompression = 0
+            tmpBitmapInfo.bmiHeader.biCompression = BI_RGB
             'Window ハンドルの取得
             hWnd = GetDesktopWindow()
             Dim hWndDC As Integer = GetDC(hWnd)
-            hBitmap = CreateDIBSection(hWndDC, tmpBitmapInfo, 0, pBits, 0, 0)
+            hBitmap = CreateDIBSection(hWndDC, tmpBitmapInfo, DIB_RGB_COLORS, pBits, 0, 0)
             If hBitmap Then
                 hDc = CreateCompatibleDC(hWndDC)
                 'DCに選択

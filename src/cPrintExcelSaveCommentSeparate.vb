@@ -70,7 +70,7 @@ Module cPrintExcelSaveCommentSeparate
             CharFormat.szFaceName = strFontName
             ' CInt rounds the converted height to a whole number.
             CharFormat.yHeight = CInt(sngCommentFontSize * cPublicVar.CPointToTwip)
-            cAPIFunctions.SendMessageCharFormat(.Handle.ToInt32, 1092, 4, CharFormat)
+            cAPIFunctions.SendMessageCharFormat(.Handle.ToInt32, EM_SETCHARFORMAT, SCF_ALL, CharFormat)
 
             'テキストボックスの横幅調整
             'テキストボックスの横幅(テキスト本文で使用出来る幅)を取得する
