@@ -152,7 +152,7 @@ Module cPictureShow
         ScaleHeight = GetSystemMetrics(SM_CXEDGE)
         ScaleWidth = GetSystemMetrics(SM_CYEDGE)
 
-        plb.lbStyle = 0
+        plb.lbStyle = BrushStyle.BS_SOLID
         plb.lbColor = FromColor(Color.Red)
         plb.lbHatch = 0
 
@@ -186,7 +186,7 @@ Module cPictureShow
 
         Call SetRect(Rect1, CInt((Tagtmpx + TagWidth) * Tagtmpr), CInt((Upper + 1) * Tagtmpr), CInt(PicTagSizeF.Width), CInt((TagWidth - Upper + 1) * Tagtmpr))
         Call CopyRect(Rect2, Rect1)
-        FormatFlag = FormatFlag Or &H2000 Or &H10 'DT_EDITCONTROL Or DT_WORDBREAK
+        FormatFlag = FormatFlag Or DT_EDITCONTROL Or DT_WORDBREAK 'DT_EDITCONTROL Or DT_WORDBREAK
         ' A count of -1 makes DrawTextEx treat the string as null-terminated and draw all of it.
         ResultHeight = DrawTextExLong(pHDC, Moji, FormatCount, Rect2, FormatFlag, 0)
 
@@ -212,7 +212,7 @@ Module cPictureShow
         ' The message area starts below the header band and runs to the full tag width and height.
         Call SetRect(Rect1, ScaleHeight, CInt(TagWidth * Tagtmpr + ScaleWidth), CInt(PicTagSizeF.Width), CInt(PicTagSizeF.Height))
         Call CopyRect(Rect2, Rect1)
-        FormatFlag = FormatFlag Or &H2000 Or &H10 'DT_EDITCONTROL Or DT_WORDBREAK
+        FormatFlag = FormatFlag Or DT_EDITCONTROL Or DT_WORDBREAK 'DT_EDITCONTROL Or DT_WORDBREAK
         ResultHeight = DrawTextExLong(pHDC, Moji, FormatCount, Rect2, FormatFlag, 0)
 
         Call SelectObject(pHDC, oldfnt)
