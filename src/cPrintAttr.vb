@@ -156,7 +156,6 @@ Partial Module cPrintAttr
         Dim m_CoverleftMargin As Single = (PaperWidth - m_paperLeftMargin - CoverItemWidth - 5 - CoverContentsWidth - m_paperRightMargin) / 2
         'if page can't draw enough a column, It have to smaller Contents Width Index
         If m_CoverleftMargin < 1 Then
-            Dim tmpCoverContentsWidthIndex As Integer = CoverContentsWidthIndex
             Dim tmpj As Integer
             For tmpj = CoverContentsWidthIndex To 5 Step -1
                 CoverContentsWidth = (tmpj + 5) * 10

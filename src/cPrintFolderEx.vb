@@ -146,15 +146,12 @@ Partial Module cPrintFolderEx
         '余りがない場合はラベル幅を調整する
         Dim m_Width As Single
 
-        Dim temp As Integer
-
         ' Width of each of the two outer columns, which share whatever is left after the name
         ' column, the gap of 5 and the contents column. For example, page 2000, name 30, contents
         ' 50 and margins 100/100 give (2000 - 30 - 5 - 50 - 200) / 2 = 857.5.
         m_Width = (mMaxPageSize - itemWidth - 5 - mpicWidth - vLeft - vRight) / 2
         If m_Width < 1 Then
-            temp = cPublicVar.CoverContentsWidthIndex
-            For i = temp To 5 Step -1
+            For i = cPublicVar.CoverContentsWidthIndex To 5 Step -1
                 mpicWidth = (i + 5) * 10
                 If (mMaxPageSize - itemWidth - 5 - mpicWidth - vLeft - vRight) / 2 >= 1 Then
                     cPublicVar.CoverContentsWidthIndex = i
