@@ -21,8 +21,8 @@ Partial Module cPrintFolderEx
         Dim PTW As Single
         Dim mMarginB, mMarginL As Integer
         Dim mOuterW As Single
-        Dim MCubic_DownTC As Single
-        Dim MBookHeight As Single
+        Dim footSpace As Single
+        Dim footRowH As Single
         Dim mMamezuW As Single
         Dim PCV As Single
         Dim PC1W As Single
@@ -661,14 +661,14 @@ Partial Module cPrintFolderEx
                     If mOuterH = 0 Then
                         ' The row above the footer takes the larger of Fv and the height left
                         ' under the last block. This pushes the footer to the bottom of the page.
-                        MCubic_DownTC = paperH - mMarginT - mMarginB - mHmargin - (mFmargin - mBottom - Fv) - _
+                        footSpace = paperH - mMarginT - mMarginB - mHmargin - (mFmargin - mBottom - Fv) - _
                                TateNum * (TCH + emPicH + PTH + PCV + mRowGap) + mRowGap
-                        MBookHeight = Fv
-                        If Fv <= MCubic_DownTC Then
-                            MBookHeight = MCubic_DownTC
+                        footRowH = Fv
+                        If Fv <= footSpace Then
+                            footRowH = footSpace
                         End If
 
-                        .get_Pos(0, r1 + 1, 0, r1 + 1).RowHeight = MBookHeight / 0.325
+                        .get_Pos(0, r1 + 1, 0, r1 + 1).RowHeight = footRowH / 0.325
                         ' mBottom is 0 whenever the footer is on, so this is the footer height,
                         ' mFmargin minus its spacing Fv.
                         .get_Pos(0, r1 + 2, 0, r1 + 2).RowHeight = (mFmargin - mBottom - Fv) / 0.325
