@@ -14,8 +14,8 @@ Partial Module cPrintFolderEx
         Dim ColPic() As Integer = New Integer(1) {}
         Dim ColTC() As Integer = New Integer(1) {}
         Dim mFmargin, mHmargin As Single
-        Dim Umargin As Single
-        Dim MMF As Single
+        Dim picHByH As Single
+        Dim picHByW As Single
         Dim n, r1, p, q, r, s, t As Integer
         Dim PTH As Single
         Dim PTW As Single
@@ -44,7 +44,7 @@ Partial Module cPrintFolderEx
         Dim TateNum, YokoNum As Integer
         Dim mColCount, mRowCount As Integer
         Dim mBottom As Integer
-        Dim MMH, Lmargin As Single
+        Dim picWByH, picWByW As Single
         Dim Col_LeftPage, Col_UpPage As Single
         ' TSR is taken off the top and bottom page margins and added back as TSR-high rows that
         ' carry the margin attributes, so the total margin stays the same.
@@ -190,22 +190,22 @@ Partial Module cPrintFolderEx
         ' Picture height available per row once gaps, title/comment blocks, margins, header,
         ' footer and mBottom are removed. With paperH 297, TateNum 2, PC2W 10, TCH+PTH+PCV 20, top
         ' and bottom margins 10 and mBottom 1: (297-10-40-20-1)/2 = 113.
-        Umargin = (paperH - (TateNum - 1) * PC2W - TateNum * (TCH + PTH + PCV) - mMarginT - mMarginB - mHmargin - _
+        picHByH = (paperH - (TateNum - 1) * PC2W - TateNum * (TCH + PTH + PCV) - mMarginT - mMarginB - mHmargin - _
                   mFmargin - mBottom) / TateNum
-        ' MMH is the width that height Umargin implies at nRatio, and MMF is the height that width
-        ' Lmargin implies. The smaller fit wins. With Umargin 113, ratio 1.5 and Lmargin 90: MMH
+        ' picWByH is the width that height picHByH implies at nRatio, and picHByW is the height that width
+        ' picWByW implies. The smaller fit wins. With picHByH 113, ratio 1.5 and picWByW 90: picWByH
         ' 169.5 exceeds 90, so the picture is width-bound at 90 by 60.
-        MMH = Umargin * cPageAttribute.GetnRatio(PageNum)
+        picWByH = picHByH * cPageAttribute.GetnRatio(PageNum)
 
-        Lmargin = (paperW - mMarginL - mMarginR - (YokoNum - 1) * PC1W) / YokoNum
-        MMF = Lmargin / cPageAttribute.GetnRatio(PageNum)
+        picWByW = (paperW - mMarginL - mMarginR - (YokoNum - 1) * PC1W) / YokoNum
+        picHByW = picWByW / cPageAttribute.GetnRatio(PageNum)
 
-        If MMH <= Lmargin Then
-            emPicW = MMH
-            emPicH = Umargin
+        If picWByH <= picWByW Then
+            emPicW = picWByH
+            emPicH = picHByH
         Else
-            emPicW = Lmargin
-            emPicH = MMF
+            emPicW = picWByW
+            emPicH = picHByW
         End If
 
         ' Computed only for more than one row, to avoid dividing by zero. Otherwise it stays 0.
