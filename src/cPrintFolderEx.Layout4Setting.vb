@@ -25,8 +25,8 @@ Partial Module cPrintFolderEx
         Dim footRowH As Single
         Dim mMamezuW As Single
         Dim PCV As Single
-        Dim PC1W As Single
-        Dim PC2W As Single
+        Dim PPH As Single
+        Dim PPV As Single
         Dim mMarginR As Integer
         Dim mColStart, mRowStart As Integer
         Dim TCV As Single = cPageAttribute.GetTCV(PageNum)
@@ -83,8 +83,8 @@ Partial Module cPrintFolderEx
             mBottom = 1
         End If
 
-        PC1W = cPageAttribute.GetPPH(PageNum)
-        PC2W = cPageAttribute.GetPPV(PageNum)
+        PPH = cPageAttribute.GetPPH(PageNum)
+        PPV = cPageAttribute.GetPPV(PageNum)
 
         mFlagSelectedPaper = tmPageInfo(PageNum).tmFlagSelectedPaper
         SetVBReportExcel2007FolderMargin(mFlagSelectedPaper, mMarginL, mMarginR, mMarginT, mMarginB)
@@ -188,16 +188,16 @@ Partial Module cPrintFolderEx
         End If
 
         ' Picture height available per row once gaps, title/comment blocks, margins, header,
-        ' footer and mBottom are removed. With paperH 297, TateNum 2, PC2W 10, TCH+PTH+PCV 20, top
+        ' footer and mBottom are removed. With paperH 297, TateNum 2, PPV 10, TCH+PTH+PCV 20, top
         ' and bottom margins 10 and mBottom 1: (297-10-40-20-1)/2 = 113.
-        picHByH = (paperH - (TateNum - 1) * PC2W - TateNum * (TCH + PTH + PCV) - mMarginT - mMarginB - mHmargin - _
+        picHByH = (paperH - (TateNum - 1) * PPV - TateNum * (TCH + PTH + PCV) - mMarginT - mMarginB - mHmargin - _
                   mFmargin - mBottom) / TateNum
         ' picWByH is the width that height picHByH implies at nRatio, and picHByW is the height that width
         ' picWByW implies. The smaller fit wins. With picHByH 113, ratio 1.5 and picWByW 90: picWByH
         ' 169.5 exceeds 90, so the picture is width-bound at 90 by 60.
         picWByH = picHByH * cPageAttribute.GetnRatio(PageNum)
 
-        picWByW = (paperW - mMarginL - mMarginR - (YokoNum - 1) * PC1W) / YokoNum
+        picWByW = (paperW - mMarginL - mMarginR - (YokoNum - 1) * PPH) / YokoNum
         picHByW = picWByW / cPageAttribute.GetnRatio(PageNum)
 
         If picWByH <= picWByW Then
@@ -235,10 +235,10 @@ Partial Module cPrintFolderEx
             mRowGap = 0
         Else
 
-            ' With two rows and more leftover than twice PC2W, only half the leftover goes between
-            ' the rows. The rest is split above and below. Leftover 40 with PC2W 10 gives a row
+            ' With two rows and more leftover than twice PPV, only half the leftover goes between
+            ' the rows. The rest is split above and below. Leftover 40 with PPV 10 gives a row
             ' gap of 20 and outer rows of 10 each.
-            If TateNum = 2 And Col_UpPage > PC2W * 2 Then
+            If TateNum = 2 And Col_UpPage > PPV * 2 Then
                 mRowGap = Col_UpPage / 2
                 mOuterH = (paperH - TateNum * (emPicH + TCH + PTH + PCV) - mRowGap * (TateNum - 1) - mHmargin - mFmargin - mBottom - mMarginT - mMarginB) / 2
             Else
@@ -255,7 +255,7 @@ Partial Module cPrintFolderEx
         If YokoNum = 1 Then
             mColGap = 0
         Else
-            If YokoNum = 2 And Col_LeftPage > PC1W * 2 Then
+            If YokoNum = 2 And Col_LeftPage > PPH * 2 Then
                 mColGap = Col_LeftPage / 2
                 mOuterW = (cPrintAttr.GetAlbumFolderPaperWidth(m_FlagPaperSize, MFlagTY) - mMarginL - mMarginR - YokoNum * emPicW - _
                         mColGap * (YokoNum - 1)) / 2
