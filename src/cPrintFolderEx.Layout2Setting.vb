@@ -32,7 +32,7 @@ Partial Module cPrintFolderEx
         Dim AdjME As Integer   'Excel出力の為のカウント、及び、調整加算数として
         Dim temP As Single, LineH As Single
         Dim RowHL As Integer
-        Dim Cut As Boolean, Titl As Boolean, Comm As Boolean, Foot As Boolean
+        Dim FlagHeader As Boolean, FlagTitle As Boolean, FlagComment As Boolean, FlagFooter As Boolean
         Dim nTate As Integer, nYoko As Integer, TXB As Single, adH As Single
         Dim nColCount As Integer, nRowMargin As Integer, LineNum As Integer
         Dim PeY As Single, ColP2 As Single
@@ -45,10 +45,10 @@ Partial Module cPrintFolderEx
         ' Height of the margin row at each top and bottom edge of a half.
         Dim SH As Integer = 5
 
-        Cut = cPageAttribute.GetFlagHeader(PageNum)
-        Titl = cPageAttribute.GetFlagTitle(PageNum)
-        Comm = cPageAttribute.GetFlagComment(PageNum)
-        Foot = cPageAttribute.GetFlagFooter(PageNum)
+        FlagHeader = cPageAttribute.GetFlagHeader(PageNum)
+        FlagTitle = cPageAttribute.GetFlagTitle(PageNum)
+        FlagComment = cPageAttribute.GetFlagComment(PageNum)
+        FlagFooter = cPageAttribute.GetFlagFooter(PageNum)
         nTate = cPageAttribute.GetTateNum(PageNum)
         nYoko = cPageAttribute.GetYokoNum(PageNum)
         FY = cPageAttribute.GetHPV(PageNum)  'change size header footer
@@ -62,13 +62,13 @@ Partial Module cPrintFolderEx
         mSetPicTCPos.SetColPicColTCFor袋とじ(PageNum, HfactorP, HfactorC)
 
         '使用する紙の選択
-        If Cut Then
+        If FlagHeader Then
             HFH = cPageAttribute.GetHeadH(PageNum) + FY
         Else
             HFH = 0
         End If
 
-        If Foot Then
+        If FlagFooter Then
             TBH = cPageAttribute.GetFootH(PageNum) + FPV
             FooterFlag = 0
         Else
@@ -135,7 +135,7 @@ Partial Module cPrintFolderEx
             End If
         End If
 
-        If Titl Then  'タイトル、ヘッダーの計算
+        If FlagTitle Then  'タイトル、ヘッダーの計算
             TmpicH = cPageAttribute.GetTitleH(PageNum) + AdV
             ' TmH excludes AdV, which gets its own row under the title.
             TmH = TmpicH - AdV
@@ -146,13 +146,13 @@ Partial Module cPrintFolderEx
 
         PeY = cPageAttribute.GetCommentMaxW(PageNum)
 
-        If Comm Then  'comment part
+        If FlagComment Then  'comment part
             TXB = cPageAttribute.GetCommentH(PageNum)
         Else
             TXB = 0
         End If
 
-        If Comm = False Then
+        If FlagComment = False Then
             ColCI = 0
             ColP2 = 0
         Else
@@ -203,7 +203,7 @@ Partial Module cPrintFolderEx
         End If
 
         If nYoko = 1 Then
-            If Comm = False Then
+            If FlagComment = False Then
                 RowMergin = (paperW - marginL - marginR - emPicW) / 2
             Else
                 ' A single column whose comment would exceed PeY is capped at PeY, and the content
@@ -263,7 +263,7 @@ Partial Module cPrintFolderEx
 
         ' For Excel save, ColFactor and RowFactor keep whatever values they already hold.
         If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then   '修正90.06.22
-            If Comm Then
+            If FlagComment Then
                 If ColCI > 1 Then
                     ColFactor = 1.974
                 Else
@@ -370,7 +370,7 @@ Partial Module cPrintFolderEx
                 XlsxReport.Pos(CFt + HfactorP(Rc), 0, CFt + HfactorP(Rc), 0).ColWidth = cPrintAttr.retColWidth(emPicW / ColPoint, CP)
                 CFt = CFt + 1 : nColCount = nColCount + 1
 
-                If Comm Then
+                If FlagComment Then
                     XlsxReport.Pos(CFt, 0, CFt, 0).ColWidth = cPrintAttr.retColWidth(ColA, CP)
                     XlsxReport.Pos(CFt + HfactorC(Rc) + 1, 0, CFt + HfactorC(Rc) + 1, 0).ColWidth = cPrintAttr.retColWidth(TCW / ColPoint, CP)
                     CFt = CFt + 2
@@ -385,7 +385,7 @@ Partial Module cPrintFolderEx
             XlsxReport.Pos(CFt + HfactorP(Rc), 0, CFt + HfactorP(Rc), 0).ColWidth = cPrintAttr.retColWidth(emPicW / ColPoint, CP)
             CFt = CFt + 1 : nColCount = nColCount + 1
 
-            If Comm Then
+            If FlagComment Then
                 XlsxReport.Pos(CFt, 0, CFt, 0).ColWidth = cPrintAttr.retColWidth(ColA, CP)
                 XlsxReport.Pos(CFt + HfactorC(Rc) + 1, 0, CFt + HfactorC(Rc) + 1, 0).ColWidth = cPrintAttr.retColWidth(TCW / ColPoint, CP)
                 CFt = CFt + 2 : nColCount = nColCount + 2
@@ -451,7 +451,7 @@ Partial Module cPrintFolderEx
         ' title pair, line rows, remainder row and gap row. The last picture row has no gap.
         ' Footer rows follow.
         For Rc = 0 To mTate
-            If Cut Then
+            If FlagHeader Then
                 If ColMergin = 0 Then
                     XlsxReport.Pos(0, RFt, 0, RFt).RowHeight = (HFH - FY) / 0.325
                     XlsxReport.Pos(0, RFt + 1, 0, RFt + 1).RowHeight = FY / 0.325
@@ -498,7 +498,7 @@ Partial Module cPrintFolderEx
 
             For Cc2 = 0 To nTate - 2
 
-                If Titl Then
+                If FlagTitle Then
                     XlsxReport.Pos(0, RFt, 0, RFt).RowHeight = (TmpicH - AdV) / 0.325
                     XlsxReport.Pos(0, RFt + 1, 0, RFt + 1).RowHeight = AdV / 0.325
 
@@ -549,7 +549,7 @@ Partial Module cPrintFolderEx
                 End If
             Next
 
-            If Titl Then
+            If FlagTitle Then
                 XlsxReport.Pos(0, RFt, 0, RFt).RowHeight = (TmpicH - AdV) / 0.325
                 XlsxReport.Pos(0, RFt + 1, 0, RFt + 1).RowHeight = AdV / 0.325
 
@@ -601,7 +601,7 @@ Partial Module cPrintFolderEx
 
             CmH = emPicH
 
-            If Foot Then
+            If FlagFooter Then
                 If ColMergin = 0 Then
                     ' The footer spacer takes whatever height is left, but never less than FPV.
                     FootSpace = paperH - marginU - marginD - HFH - (TBH - FooterFlag - FPV) - nTate * (emPicH + TmpicH + adH) _
@@ -727,7 +727,7 @@ Partial Module cPrintFolderEx
         For Rc = 0 To mYoko
             For Tc = 0 To mTate
 
-                If Cut Then
+                If FlagHeader Then
 
                     If RowMergin = 0 Then
                         ' The header always takes 2 rows; any centring space is already folded
@@ -755,7 +755,7 @@ Partial Module cPrintFolderEx
 
                 For Cc2 = 0 To nYoko - 1 ' 袋とじ構造に対応の為
                     For Rc2 = 0 To nTate - 1
-                        If Titl Then
+                        If FlagTitle Then
                             cPrintAttr.SetPicBoxLine(CP, PageNum, CFt + HfactorP(Rc), RFt + 2, CFt + HfactorP(Rc), RFt + LineNum + 2)
                             cPrintAttr.SetTitleAttrEx(CP, PageNum, CFt + HfactorP(Rc), RFt)
                             RFt = RFt + 2
@@ -763,7 +763,7 @@ Partial Module cPrintFolderEx
                             cPrintAttr.SetPicBoxLine(CP, PageNum, CFt + HfactorP(Rc), RFt, CFt + HfactorP(Rc), RFt + LineNum)
                         End If
 
-                        If Comm Then
+                        If FlagComment Then
                             ' The comment column is picture column + HfactorC + 2, the column
                             ' sized with TCW. CFt then steps 4 columns (picture, gap, comment,
                             ' gap), or 2 without comments, matching the sizing loop.
@@ -773,7 +773,7 @@ Partial Module cPrintFolderEx
                         RFt = RFt + LineNum + 2
                     Next
 
-                    If Comm Then
+                    If FlagComment Then
                         CFt = CFt + 4
                     Else
                         CFt = CFt + 2
