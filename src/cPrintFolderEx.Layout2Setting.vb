@@ -26,16 +26,16 @@ Partial Module cPrintFolderEx
         Dim RowMergin As Single, ColMergin As Single
         Dim RowP As Single, FootSpace As Single
         Dim RowCI As Integer, ColCI As Single
-        Dim FY As Integer, FPV As Integer
+        Dim HPV As Integer, FPV As Integer
         Dim ColA As Single, ColB As Single
-        Dim PCV As Single, PCH As Single
+        Dim PPV As Single, PPH As Single
         Dim AdjME As Integer   'Excel出力の為のカウント、及び、調整加算数として
         Dim temP As Single, LineH As Single
         Dim RowHL As Integer
         Dim FlagHeader As Boolean, FlagTitle As Boolean, FlagComment As Boolean, FlagFooter As Boolean
-        Dim nTate As Integer, nYoko As Integer, TXB As Single, adH As Single
+        Dim nTate As Integer, nYoko As Integer, commentH As Single, adH As Single
         Dim nColCount As Integer, nRowMargin As Integer, LineNum As Integer
-        Dim PeY As Single, ColP2 As Single
+        Dim commentMaxW As Single, ColP2 As Single
         Dim Rc As Integer, Tc As Integer, Cc As Integer, Cc2 As Integer, Rc2 As Integer
         Dim TY As Integer
         Dim AdV As Single
@@ -51,7 +51,7 @@ Partial Module cPrintFolderEx
         FlagFooter = cPageAttribute.GetFlagFooter(PageNum)
         nTate = cPageAttribute.GetTateNum(PageNum)
         nYoko = cPageAttribute.GetYokoNum(PageNum)
-        FY = cPageAttribute.GetHPV(PageNum)  'change size header footer
+        HPV = cPageAttribute.GetHPV(PageNum)  'change size header footer
         FPV = cPageAttribute.GetFPV(PageNum)
         TY = cPageAttribute.GetFlagTY(PageNum)
         AdV = cPageAttribute.GetPTV(PageNum)
@@ -63,7 +63,7 @@ Partial Module cPrintFolderEx
 
         '使用する紙の選択
         If FlagHeader Then
-            HFH = cPageAttribute.GetHeadH(PageNum) + FY
+            HFH = cPageAttribute.GetHeadH(PageNum) + HPV
         Else
             HFH = 0
         End If
@@ -76,8 +76,8 @@ Partial Module cPrintFolderEx
             FooterFlag = 1
         End If
 
-        PCH = cPageAttribute.GetPPH(PageNum)  'printpageHorizontal
-        PCV = cPageAttribute.GetPPV(PageNum)  'printpageVelticar
+        PPH = cPageAttribute.GetPPH(PageNum)  'printpageHorizontal
+        PPV = cPageAttribute.GetPPV(PageNum)  'printpageVelticar
 
         FlagSelectedPaper = tmPageInfo(PageNum).tmFlagSelectedPaper
 
@@ -144,12 +144,12 @@ Partial Module cPrintFolderEx
             TmH = 0
         End If
 
-        PeY = cPageAttribute.GetCommentMaxW(PageNum)
+        commentMaxW = cPageAttribute.GetCommentMaxW(PageNum)
 
         If FlagComment Then  'comment part
-            TXB = cPageAttribute.GetCommentH(PageNum)
+            commentH = cPageAttribute.GetCommentH(PageNum)
         Else
-            TXB = 0
+            commentH = 0
         End If
 
         If FlagComment = False Then
@@ -161,16 +161,16 @@ Partial Module cPrintFolderEx
         End If
 
         ' nTate must be at least 1. FooterFlag takes 1 off when there is no footer; that unit is
-        ' the row written for it further down. Example: paperH 800, nTate 2, PCV 10, TmpicH 20,
+        ' the row written for it further down. Example: paperH 800, nTate 2, PPV 10, TmpicH 20,
         ' both margins 20, HFH 30, TBH 30, FooterFlag 0 gives (800 - 10 - 40 - 40 - 60) / 2 = 325.
-        picH = (paperH - (nTate - 1) * PCV - nTate * TmpicH - marginU - marginD - HFH - TBH - FooterFlag) / nTate
+        picH = (paperH - (nTate - 1) * PPV - nTate * TmpicH - marginU - marginD - HFH - TBH - FooterFlag) / nTate
 
         picW = picH * cPageAttribute.GetnRatio(PageNum)
 
         ' TCW holds the minimum comment width only to size TmpicW. It is recomputed once the
         ' picture width is fixed.
         TCW = ColP2
-        TmpicW = (paperW - marginL - marginR - nYoko * (TCW + ColCI) - (nYoko - 1) * PCH) / nYoko
+        TmpicW = (paperW - marginL - marginR - nYoko * (TCW + ColCI) - (nYoko - 1) * PPH) / nYoko
 
         TCH = TmpicW / cPageAttribute.GetnRatio(PageNum)
 
@@ -189,12 +189,12 @@ Partial Module cPrintFolderEx
             TCW = 0
         Else
             ' Comment width absorbs the horizontal space left after the fitted picture.
-            TCW = (paperW - marginL - marginR - nYoko * (emPicW + ColCI) - (nYoko - 1) * PCH) / nYoko
+            TCW = (paperW - marginL - marginR - nYoko * (emPicW + ColCI) - (nYoko - 1) * PPH) / nYoko
         End If
 
         ' PageRow and PageCol stay 0 for a single row or column. Otherwise the leftover space is
         ' spread across the nTate - 1 or nYoko - 1 gaps.
-        If nTate > 1 Then ' PCV = 間隔  
+        If nTate > 1 Then ' PPV = 間隔  
             PageRow = (paperH - nTate * (emPicH + TmpicH) - HFH - TBH - FooterFlag - marginU - marginD) / (nTate - 1)
         End If
 
@@ -206,11 +206,11 @@ Partial Module cPrintFolderEx
             If FlagComment = False Then
                 RowMergin = (paperW - marginL - marginR - emPicW) / 2
             Else
-                ' A single column whose comment would exceed PeY is capped at PeY, and the content
+                ' A single column whose comment would exceed commentMaxW is capped at commentMaxW, and the content
                 ' is centred with side margins.
-                If TCW > PeY Then
-                    RowMergin = (paperW - marginL - marginR - emPicW - PeY - ColCI) / 2
-                    TCW = PeY
+                If TCW > commentMaxW Then
+                    RowMergin = (paperW - marginL - marginR - emPicW - commentMaxW - ColCI) / 2
+                    TCW = commentMaxW
                 Else
                     RowMergin = 0
                 End If
@@ -229,9 +229,9 @@ Partial Module cPrintFolderEx
             adH = 0
         Else
             ' With two rows and a wide gap, half the gap stays between the rows and the rest is
-            ' split into top and bottom space. Example: PageRow 60, PCV 10 gives adH 30 and
+            ' split into top and bottom space. Example: PageRow 60, PPV 10 gives adH 30 and
             ' ColMergin 15.
-            If nTate = 2 And PageRow > PCV * 2 Then
+            If nTate = 2 And PageRow > PPV * 2 Then
                 adH = PageRow / 2
                 ColMergin = (paperH - nTate * (emPicH + TmpicH) - adH * (nTate - 1) - HFH - TBH - FooterFlag - marginU - marginD) / 2
             Else
@@ -245,7 +245,7 @@ Partial Module cPrintFolderEx
             AdjCV = 0
         Else
             ' Same for two columns, only without comments.
-            If nYoko = 2 And ColP2 = 0 And PageCol > PCH * 2 Then
+            If nYoko = 2 And ColP2 = 0 And PageCol > PPH * 2 Then
                 AdjCV = PageCol / 2
                 RowMergin = (cPrintAttr.GetAlbumFolderPaperWidth(m_FlagPaperSize, TY) - marginL - marginR - nYoko * (emPicW + ColCI + _
                               TCW) - AdjCV * (nYoko - 1)) / 2
@@ -453,15 +453,15 @@ Partial Module cPrintFolderEx
         For Rc = 0 To mTate
             If FlagHeader Then
                 If ColMergin = 0 Then
-                    XlsxReport.Pos(0, RFt, 0, RFt).RowHeight = (HFH - FY) / 0.325
-                    XlsxReport.Pos(0, RFt + 1, 0, RFt + 1).RowHeight = FY / 0.325
+                    XlsxReport.Pos(0, RFt, 0, RFt).RowHeight = (HFH - HPV) / 0.325
+                    XlsxReport.Pos(0, RFt + 1, 0, RFt + 1).RowHeight = HPV / 0.325
                     RowCI = RFt
                 Else
-                    XlsxReport.Pos(0, RFt, 0, RFt).RowHeight = (HFH - FY) / 0.325
+                    XlsxReport.Pos(0, RFt, 0, RFt).RowHeight = (HFH - HPV) / 0.325
                     If ColMergin > 10 Then
-                        XlsxReport.Pos(0, RFt + 1, 0, RFt + 1).RowHeight = Int((ColMergin + FY) / 0.325)
+                        XlsxReport.Pos(0, RFt + 1, 0, RFt + 1).RowHeight = Int((ColMergin + HPV) / 0.325)
                     Else
-                        XlsxReport.Pos(0, RFt + 1, 0, RFt + 1).RowHeight = (ColMergin + FY) / 0.325
+                        XlsxReport.Pos(0, RFt + 1, 0, RFt + 1).RowHeight = (ColMergin + HPV) / 0.325
                     End If
                     RowCI = RFt
                 End If
