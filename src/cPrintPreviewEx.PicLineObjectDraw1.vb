@@ -430,7 +430,7 @@ Partial Module cPrintPreviewEx
 
                 cPrintFolderEx.GetRealFolderPageSize(CurrentFolderPageSize)
 
-                FlgExcel罫線描画 = cPageAttribute.IsExcel罫線描画()        '#3697
+                FlgExcel罫線描画 = cPageAttribute.IsExcel罫線描画()
                 FlgRTFExists = cPageAttribute.IsRTFExists()
                 Flg豆図Exists = cPageAttribute.Is豆図Exists()
                 ' Groups with no grid lines, formatted text or sketches are skipped by jumping
@@ -466,15 +466,15 @@ Partial Module cPrintPreviewEx
                         ProgresStrMsg &= "中"
                         SetExcelSaveText(EnumExcelSaveStageKind.MM_Keisen_Mamezu_AutoShape, ProgresStrMsg)
 
-                        .lblUnit.Text = "ページ" & ShowGroupNum(i1, TotalGroupNum)    '#3892
+                        .lblUnit.Text = "ページ" & ShowGroupNum(i1, TotalGroupNum)
                         .Label1.Text = startNum.ToString & "/" & endNum.ToString
                         .Label1.Refresh()
                         .Refresh()
                     End With
 
                     For iPNum = startNum To endNum
-                        tatenum = cPageAttribute.GetTateNum(iPNum)      '#3386
-                        yokonum = cPageAttribute.GetYokoNum(iPNum)      '#3386
+                        tatenum = cPageAttribute.GetTateNum(iPNum)
+                        yokonum = cPageAttribute.GetYokoNum(iPNum)
 
                         flgHeader = cPageAttribute.GetFlagHeader(iPNum)
                         flgTitle = cPageAttribute.GetFlagTitle(iPNum)
@@ -805,7 +805,7 @@ Partial Module cPrintPreviewEx
             ' Counts placed objects across all groups for the second progress bar.
             run = 0
 
-            ReportPageStartNum = Keisen_Mamezu_AutoShapePageNum + 1                        '#4470
+            ReportPageStartNum = Keisen_Mamezu_AutoShapePageNum + 1
             For i1 = 0 To cAlbumMultiShow.m_AlbumTabNum - 1
                 If cPublicVar.m_GroupTabOutPut(i1) = False Then
                     Continue For
