@@ -405,7 +405,7 @@ Partial Module cPrintPreviewEx
 
 
         Dim GroupTotalPageNum As Integer
-        Dim FlagPageRollTmpive As Boolean
+        Dim FlagPageRollTmp As Boolean
         Dim FlagPageFolderEx As Boolean
         Dim FlagPageOutPut As Boolean
         Dim lngValue As Integer
@@ -423,41 +423,41 @@ Partial Module cPrintPreviewEx
         GroupTotalPageNum = 0
 
         ' 両面対応
-        FlagPageRollTmpive = False
+        FlagPageRollTmp = False
         FlagPageFolderEx = False
         ' Excel save reads its own spread flags, and print and preview read the print flags. When
         ' both roll and folder are set, roll wins.
         If CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
             If m_FlagPageFolderExcelSave = False And m_FlagPageRollExcelSave = False Then
 
-                FlagPageRollTmpive = False
+                FlagPageRollTmp = False
                 FlagPageFolderEx = False
             Else
                 ' 見開き判定（見開きモードであるかを判定する）
 
                 ' 設定状況により調整する場所を変更する
                 If m_FlagPageRollExcelSave = True Then
-                    FlagPageRollTmpive = True
+                    FlagPageRollTmp = True
                     FlagPageFolderEx = False
                 Else
-                    FlagPageRollTmpive = False
+                    FlagPageRollTmp = False
                     FlagPageFolderEx = True
                 End If
             End If
         Else
             If m_FlagPageRoll = False And m_FlagPageFolder = False Then
 
-                FlagPageRollTmpive = False
+                FlagPageRollTmp = False
                 FlagPageFolderEx = False
             Else
                 ' 設定状況により調整する場所を変更する
                 If m_FlagPageRoll = True Then
 
                     ' 見開き判定（見開きモードであるかを判定する）
-                    FlagPageRollTmpive = True
+                    FlagPageRollTmp = True
                     FlagPageFolderEx = False
                 Else
-                    FlagPageRollTmpive = False
+                    FlagPageRollTmp = False
                     FlagPageFolderEx = True
                 End If
             End If
@@ -470,7 +470,7 @@ Partial Module cPrintPreviewEx
             If m_GroupTabOutPut(GroupNum) = True Then
                 '調整しない場合
 
-                If FlagPageRollTmpive = False And FlagPageFolderEx = False Then
+                If FlagPageRollTmp = False And FlagPageFolderEx = False Then
 
                     ' In the unadjusted mode, a two-page album whose second page is blank counts
                     ' as one page.
@@ -486,7 +486,7 @@ Partial Module cPrintPreviewEx
                     End If
                     '見開き（単頁モードであるか）判定後に行う。
                 Else
-                    If FlagPageRollTmpive = True Then
+                    If FlagPageRollTmp = True Then
                         SettmPageInfo(GroupNum, tmpPageInfoArray, tmpTotalPageNum)
                         GroupTotalPageNum += GetPageRollAdjustedTotalPageNum(1, tempAlbumTotalpageNum(GetAlbumIndex(GroupNum)))
                         RestoretmPageInfo(tmpPageInfoArray, tmpTotalPageNum)
@@ -512,7 +512,7 @@ Partial Module cPrintPreviewEx
             Else
                 i = 0
             End If
-            If FlagPageRollTmpive = True Then
+            If FlagPageRollTmp = True Then
                 GroupTotalPageNum += (i + j) * 2
             Else
                 GroupTotalPageNum += i + j
