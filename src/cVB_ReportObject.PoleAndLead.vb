@@ -22,7 +22,7 @@ Partial Module cVB_ReportObject
         Dim RotatedX, RotatedY As Single
         Dim PolePoint(3) As PointF
         Dim xWorkingArea As XlsxReport.IXlsCell
-        Dim xIECanvas_ As XlsxReport.IXlsCanvas
+        Dim XlsxCanvas As XlsxReport.IXlsCanvas
         Dim left, top, right, bottom As Single
 
         With cObject
@@ -232,7 +232,7 @@ Partial Module cVB_ReportObject
         Dim i As Integer
         Dim LeadText As String
         Dim xWorkingArea As XlsxReport.IXlsCell
-        Dim xIECanvas_ As XlsxReport.IXlsCanvas
+        Dim XlsxCanvas As XlsxReport.IXlsCanvas
         Dim fontLine As XlsxReport.XLSX_FONTULINE
         Dim left, top, right, bottom As Single
         Dim lleft, ttop, rright, bbottom As Single
