@@ -164,10 +164,10 @@ Partial Module cPrintFolderExExcel97
                                 If Not (ExCopyPicTag Is Nothing) Then
 
                                     .Pos(ExStartCol + iPosX(m), ExStartRow, ExStartCol + iPosX(m), ExStartRow).Canvas.Draw(ExCopyPicTag, _
-                                                     CInt(CSng(ExCopyPicInPrevWForTagXPos * CMillToTwipX)), _
-                                                     CInt(CSng(ExCopyPicInPrevWForTagYPos * CMillToTwipY)), _
-                                                     CInt(CSng(ExCopyPicInPrevWForTagW * CMillToTwipX)), _
-                                                     CInt(CSng(ExCopyPicInPrevWForTagH * CMillToTwipY)), True)
+                                                     CInt(ExCopyPicInPrevWForTagXPos * CMillToTwipX), _
+                                                     CInt(ExCopyPicInPrevWForTagYPos * CMillToTwipY), _
+                                                     CInt(ExCopyPicInPrevWForTagW * CMillToTwipX), _
+                                                     CInt(ExCopyPicInPrevWForTagH * CMillToTwipY), True)
                                 End If
 
                                 tmPastRowCol = ExStartCol + iPosX(m)
@@ -219,10 +219,10 @@ Partial Module cPrintFolderExExcel97
                                                       emPicW, emPicH, SectionI, CP)
                                 If Not (ExCopyPicTag Is Nothing) Then
                                     .Pos(ExStartCol + iPosX(m), ExStartRow, ExStartCol + iPosX(m), ExStartRow).Canvas.Draw(ExCopyPicTag, _
-                                                   CInt(CSng(ExCopyPicInPrevWForTagXPos * CMillToTwipX)), _
-                                                   CInt(CSng(ExCopyPicInPrevWForTagYPos * CMillToTwipY)), _
-                                                   CInt(CSng(ExCopyPicInPrevWForTagW * CMillToTwipX)), _
-                                                   CInt(CSng(ExCopyPicInPrevWForTagH * CMillToTwipY)), True)
+                                                   CInt(ExCopyPicInPrevWForTagXPos * CMillToTwipX), _
+                                                   CInt(ExCopyPicInPrevWForTagYPos * CMillToTwipY), _
+                                                   CInt(ExCopyPicInPrevWForTagW * CMillToTwipX), _
+                                                   CInt(ExCopyPicInPrevWForTagH * CMillToTwipY), True)
                                 End If
 
                                 tmPastRowCol = ExStartCol + iPosX(m)
