@@ -122,7 +122,6 @@ Module cRegisterAlbum
         Dim strOpenedEntryNum As String
 
         Dim strDataBuf As String
-        Dim strDataBoonSho As String
 
         Dim flagKeyExist As Boolean
 
@@ -173,8 +172,7 @@ Module cRegisterAlbum
                             strArrayOfPathName(iIndex) = strOpenedEntryNum
                             ' The buffer is reused between entries, so bytes after this value's
                             ' terminator can be left over from a longer earlier value.
-                            strDataBoonSho = System.Text.Encoding.GetEncoding("Shift_JIS").GetString(intuData)
-                            strDataBuf = strDataBoonSho
+                            strDataBuf = System.Text.Encoding.GetEncoding("Shift_JIS").GetString(intuData)
                             strData = gGetStrFromBuffer(strDataBuf)
                             ' An exact match means the album is already registered. The routine
                             ' then exits without writing and leaves m_strRegAlbumDataNameEntryNum
