@@ -46,9 +46,8 @@ Partial Module cVB_ReportObject
         PreviewObjectPositioning(Index, X, Y, Width, Height, True, PicNum)
 
         Dim oRange As XlsxReport.IXlsCell
-        ' Despite its name this constant is a full turn, 2π radians, so the trace below covers the
-        ' whole ellipse.
-        Const PI As Single = 3.14159265359 * 2
+        ' A full turn, 2π radians, so the trace below covers the whole ellipse.
+        Const TwoPI As Single = 3.14159265359 * 2
         Dim angle As Single
         Dim temp As PointF
         Dim X1, Y1, RadX, RadY, beta, newX, newY, Delta, sgX, sgY As Single
@@ -91,7 +90,7 @@ Partial Module cVB_ReportObject
                         oRange.Canvas.MoveTo(newX * CMillToTwipX, newY * CMillToTwipY, XLSX_ARROWTYPE.XLSX_ARROWTYPE_NONE)
                         ' Each LineTo draws to the point computed on the previous pass. The first
                         ' one is therefore a zero-length segment at the start point.
-                        While beta < PI
+                        While beta < TwoPI
                             oRange.Canvas.LineTo(newX * CMillToTwipX, newY * CMillToTwipY, PenStyle, PenWidth, PenColor, , XLSX_ARROWTYPE.XLSX_ARROWTYPE_NONE)
                             beta = beta + Delta
                             X1 = RadX * Math.Cos(beta)
@@ -102,9 +101,9 @@ Partial Module cVB_ReportObject
                             ' Once beta passes a full turn, the last point is recomputed at
                             ' exactly 2π rather than at the overshoot. That point lands back on
                             ' the start and closes the outline.
-                            If beta >= PI Then
-                                X1 = RadX * Math.Cos(PI)
-                                Y1 = RadY * Math.Sin(PI)
+                            If beta >= TwoPI Then
+                                X1 = RadX * Math.Cos(TwoPI)
+                                Y1 = RadY * Math.Sin(TwoPI)
                                 newX = (temp.X + X1 * sgX - Y1 * sgY)
                                 newY = (temp.Y + X1 * sgY + Y1 * sgX)
                                 oRange.Canvas.LineTo(newX * CMillToTwipX, newY * CMillToTwipY, PenStyle, PenWidth, PenColor, , XLSX_ARROWTYPE.XLSX_ARROWTYPE_NONE)
