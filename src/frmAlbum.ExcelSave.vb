@@ -557,10 +557,7 @@ ExcelSaveRestore:
             Next
 
         Else
-            Dim tmpmsg As String
-
-            tmpmsg = "Excelへ保存しました"
-            MessageBox.Show(tmpmsg, "〈Excelへの保存〉", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("Excelへ保存しました", "〈Excelへの保存〉", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         End If
 
