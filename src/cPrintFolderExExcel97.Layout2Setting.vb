@@ -13,8 +13,8 @@ Partial Module cPrintFolderExExcel97
         Dim DummyW As Single
 
         Dim TateNum1 As Integer
-        Dim Shokan, Title, Comment As Boolean
-        Dim Atmp As Boolean
+        Dim FlagHeader, Title, Comment As Boolean
+        Dim FlagFooter As Boolean
         Dim HPV1, FPV1 As Integer
         Dim DAH, KYMargin, DMargin, Smargin As Integer
         Dim Z As Single
@@ -36,10 +36,10 @@ Partial Module cPrintFolderExExcel97
         Dim FlagTate As Integer
         Dim FooterH As Integer = 5
 
-        Shokan = cPageAttribute.GetFlagHeader(PageNum)
+        FlagHeader = cPageAttribute.GetFlagHeader(PageNum)
         Title = cPageAttribute.GetFlagTitle(PageNum)
         Comment = cPageAttribute.GetFlagComment(PageNum)
-        Atmp = cPageAttribute.GetFlagFooter(PageNum)
+        FlagFooter = cPageAttribute.GetFlagFooter(PageNum)
         TateNum1 = cPageAttribute.GetTateNum(PageNum)
         PageColNum = cPageAttribute.GetYokoNum(PageNum)
 
@@ -54,13 +54,13 @@ Partial Module cPrintFolderExExcel97
 
         SetColPicColTCFor袋とじ(PageNum, PicColNum, TitleColNum)
 
-        If Shokan Then
+        If FlagHeader Then
             HPV = cPageAttribute.GetHeadH(PageNum) + HPV1
         Else
             HPV = 0
         End If
 
-        If Atmp Then
+        If FlagFooter Then
             FPV = cPageAttribute.GetFootH(PageNum) + FPV1
             nDH = 0
         Else
@@ -414,7 +414,7 @@ Partial Module cPrintFolderExExcel97
             RowCountE = RowLetter
             For s = 0 To mTate
 
-                If Shokan = True Then
+                If FlagHeader = True Then
                     If Y = 0 Then
                         .Pos(0, CntRow, 0, CntRow).RowHeight = (HPV - HPV1) / 0.325
                         ' The header gap row also carries the top centring offset Y.
@@ -552,7 +552,7 @@ Partial Module cPrintFolderExExcel97
 
                 ' Comment height passed to the comment cells equals the photo height.
                 CmH = emPicH
-                If Atmp Then
+                If FlagFooter Then
                     If Y = 0 Then
                         '１段目の写真領域下
                         PY1 = paperH - DAH - KYMargin - HPV - (FPV - nDH - FPV1) - _
@@ -665,7 +665,7 @@ Partial Module cPrintFolderExExcel97
             For s = 0 To mYoko
                 For t = 0 To mTate
                     '写真の行,列の開始点の設定
-                    If Shokan = True Then
+                    If FlagHeader = True Then
                         If X = 0 Then
                             CntRow = CntRow + 2
                             CntCol = CntCol + 0
