@@ -16,7 +16,7 @@ Partial Module cPrintFolderExExcel97
         Dim FlagHeader, Title, Comment As Boolean
         Dim FlagFooter As Boolean
         Dim HPV1, FPV1 As Integer
-        Dim DAH, KYMargin, DMargin, Smargin As Integer
+        Dim UMargin, DMargin, RMargin, LMargin As Integer
         Dim Z As Single
         Dim RowCount2 As Integer
 
@@ -73,14 +73,14 @@ Partial Module cPrintFolderExExcel97
         PPH = cPageAttribute.GetPPH(PageNum)
         PRV = cPageAttribute.GetPPV(PageNum)
         Selected = cPublicVar.tmPageInfo(PageNum).tmFlagSelectedPaper
-        Smargin = cPublicVar.Lmargin(Selected)
-        DMargin = cPublicVar.Rmargin(Selected)
-        DAH = cPublicVar.Umargin(Selected)
-        KYMargin = cPublicVar.Dmargin(Selected)
-        ' The minimum of 7 keeps KYMargin - FooterH and the margins passed to the page setup
+        LMargin = cPublicVar.Lmargin(Selected)
+        RMargin = cPublicVar.Rmargin(Selected)
+        UMargin = cPublicVar.Umargin(Selected)
+        DMargin = cPublicVar.Dmargin(Selected)
+        ' The minimum of 7 keeps DMargin - FooterH and the margins passed to the page setup
         ' positive while FooterH is 5.
-        If DAH < 7 Then DAH = 7
-        If KYMargin < 7 Then KYMargin = 7
+        If UMargin < 7 Then UMargin = 7
+        If DMargin < 7 Then DMargin = 7
 
 #If True Then   '改ページ位置を印刷可能範囲外にしない　2006/03/20
         ' Normal output places two pages on one sheet: side by side (mYoko = 1) when FlagTate is
@@ -89,17 +89,17 @@ Partial Module cPrintFolderExExcel97
         If Not (CP = vbReportOutPut.MM_ExcelSave And _
             (cPublicVar.m_FlagPageRollExcelSave = True)) Then
             If FlagTate = 0 Then
-                tmL = Smargin
-                tmR = Smargin
-                tmU = DAH
-                tmD = KYMargin
+                tmL = LMargin
+                tmR = LMargin
+                tmU = UMargin
+                tmD = DMargin
                 mTate = 0
                 mYoko = 1
             Else
-                tmL = Smargin
-                tmR = DMargin
-                tmU = DAH
-                tmD = DAH
+                tmL = LMargin
+                tmR = RMargin
+                tmU = UMargin
+                tmD = UMargin
                 mTate = 1
                 mYoko = 0
             End If
@@ -107,27 +107,27 @@ Partial Module cPrintFolderExExcel97
             If FlagTate = 0 Then
                 ' Only the smaller side margin goes to the page setup, and the difference is
                 ' written as the first column below.
-                If Smargin >= DMargin Then
-                    tmL = DMargin
+                If LMargin >= RMargin Then
+                    tmL = RMargin
                 Else
-                    tmL = Smargin
+                    tmL = LMargin
                 End If
                 tmR = 0
-                tmU = DAH
-                tmD = KYMargin
+                tmU = UMargin
+                tmD = DMargin
                 mTate = 0
                 mYoko = 1
             Else
                 ' The smaller of the top and bottom margins goes to the page setup, and the
                 ' difference becomes the first sheet row below.
-                If DAH >= KYMargin Then
-                    tmU = KYMargin
+                If UMargin >= DMargin Then
+                    tmU = DMargin
                 Else
-                    tmU = DAH
+                    tmU = UMargin
                 End If
                 tmD = FooterH
-                tmL = Smargin
-                tmR = DMargin
+                tmL = LMargin
+                tmR = RMargin
                 mTate = 1
                 mYoko = 0
             End If
@@ -160,14 +160,14 @@ Partial Module cPrintFolderExExcel97
 
 
         '１段の写真の縦幅
-        W1 = (paperH - (TateNum1 - 1) * PRV - TateNum1 * TmpV - DAH - KYMargin - HPV - FPV - nDH) / _
+        W1 = (paperH - (TateNum1 - 1) * PRV - TateNum1 * TmpV - UMargin - DMargin - HPV - FPV - nDH) / _
              TateNum1
         mS = W1 * cPageAttribute.GetnRatio(PageNum)    '写真の横幅
 
         TCW = CW
 
 
-        W2 = (paperW - Smargin - DMargin - PageColNum * (TCW + PCH) - (PageColNum - 1) * PPH) / PageColNum
+        W2 = (paperW - LMargin - RMargin - PageColNum * (TCW + PCH) - (PageColNum - 1) * PPH) / PageColNum
         [OF] = W2 / cPageAttribute.GetnRatio(PageNum)     '写真の横幅
 
         ' Use the height-limited size when its width fits the column, else the width-limited size.
@@ -185,25 +185,25 @@ Partial Module cPrintFolderExExcel97
         Else
             ' Once the photo width is fixed, the comment column takes all width left over in each
             ' column.
-            TCW = (paperW - Smargin - DMargin - PageColNum * (emPicW + PCH) - (PageColNum - 1) * PPH) / PageColNum
+            TCW = (paperW - LMargin - RMargin - PageColNum * (emPicW + PCH) - (PageColNum - 1) * PPH) / PageColNum
         End If
         ' Leftover height shared among the gaps between tiers. It stays 0 with one tier.
         If TateNum1 > 1 Then
-            RH = (paperH - TateNum1 * (emPicH + TmpV) - HPV - FPV - nDH - DAH - KYMargin) / (TateNum1 - 1)
+            RH = (paperH - TateNum1 * (emPicH + TmpV) - HPV - FPV - nDH - UMargin - DMargin) / (TateNum1 - 1)
         End If
         If PageColNum > 1 Then
-            CH = (paperW - Smargin - DMargin - PageColNum * (emPicW + PCH + TCW)) / (PageColNum - 1)
+            CH = (paperW - LMargin - RMargin - PageColNum * (emPicW + PCH + TCW)) / (PageColNum - 1)
         End If
 
         If PageColNum = 1 Then
             If Comment = False Then
                 ' Example: paperW 210, side margins 10 and emPicW 150 give X = 20.
-                X = (paperW - Smargin - DMargin - emPicW) / 2
+                X = (paperW - LMargin - RMargin - emPicW) / 2
             Else
                 ' A single column whose comment would exceed the maximum width: the comment is
                 ' clamped to Z, and photo and comment are centred with X on each side.
                 If TCW > Z Then
-                    X = (paperW - Smargin - DMargin - emPicW - Z - PCH) / 2
+                    X = (paperW - LMargin - RMargin - emPicW - Z - PCH) / 2
                     TCW = Z
                 Else
                     X = 0
@@ -214,9 +214,9 @@ Partial Module cPrintFolderExExcel97
         End If
 
         If TateNum1 = 1 Then
-            ' Example: paperH 297, TmpV 10, DAH and KYMargin 7, nDH 1 and emPicH 200 give Y = 72 /
+            ' Example: paperH 297, TmpV 10, UMargin and DMargin 7, nDH 1 and emPicH 200 give Y = 72 /
             ' 2 = 36.
-            Y = (paperH - TmpV - DAH - KYMargin - HPV - FPV - nDH - emPicH) / 2
+            Y = (paperH - TmpV - UMargin - DMargin - HPV - FPV - nDH - emPicH) / 2
         Else
             Y = 0
         End If
@@ -229,7 +229,7 @@ Partial Module cPrintFolderExExcel97
             ' the rest is split above and below as Y.
             If TateNum1 = 2 And RH > PRV * 2 Then
                 RH2 = RH / 2
-                Y = (paperH - TateNum1 * (emPicH + TmpV) - RH2 * (TateNum1 - 1) - HPV - FPV - nDH - DAH - KYMargin) / 2
+                Y = (paperH - TateNum1 * (emPicH + TmpV) - RH2 * (TateNum1 - 1) - HPV - FPV - nDH - UMargin - DMargin) / 2
             Else
                 RH2 = RH
             End If
@@ -246,7 +246,7 @@ Partial Module cPrintFolderExExcel97
             ' Same halving for two columns, applied only when there are no comments.
             If PageColNum = 2 And CW = 0 And CH > PPH * 2 Then
                 CH2 = CH / 2
-                X = (cPrintAttr.GetAlbumFolderPaperWidth(cPublicVar.m_FlagPaperSize, FlagTate) - Smargin - DMargin - PageColNum * (emPicW + PCH + TCW) - CH2 * (PageColNum - 1)) / 2
+                X = (cPrintAttr.GetAlbumFolderPaperWidth(cPublicVar.m_FlagPaperSize, FlagTate) - LMargin - RMargin - PageColNum * (emPicW + PCH + TCW) - CH2 * (PageColNum - 1)) / 2
             Else
                 CH2 = CH
             End If
@@ -296,7 +296,7 @@ Partial Module cPrintFolderExExcel97
 
             .Option.CanvasScale = Report.ENUM_SCALEMODE.vbSCALEMODE_FITTOWIDTH
             ' The top and bottom FooterH bands are written as sheet rows, so they are taken out of
-            ' the page margins. DAH and KYMargin are at least 7, so the result stays positive,
+            ' the page margins. UMargin and DMargin are at least 7, so the result stays positive,
             ' except the page-roll portrait bottom, which becomes 0.
             .Page.Attr.Margin(tmL, tmR, tmU - FooterH, tmD - FooterH)
 
@@ -305,7 +305,7 @@ Partial Module cPrintFolderExExcel97
                 If CP = vbReportOutPut.MM_ExcelSave And cPublicVar.m_FlagPageRollExcelSave Then
                     ' Page-roll save puts the margin difference into column 0, so the layout
                     ' starts at column 1.
-                    .Pos(tmpCol, 0, tmpCol, 0).ColWidth = Math.Abs(Smargin - DMargin) / ColPoint
+                    .Pos(tmpCol, 0, tmpCol, 0).ColWidth = Math.Abs(LMargin - RMargin) / ColPoint
                     tmpCol = 1
                 End If
             End If
@@ -369,9 +369,9 @@ Partial Module cPrintFolderExExcel97
                 '外余白対応
                 If Not (CP = vbReportOutPut.MM_ExcelSave And cPublicVar.m_FlagPageRollExcelSave) Then
                     If s = 0 And mYoko = 1 Then
-                        ' Two columns of DMargin width separate the side-by-side pages.
-                        .Pos(CntCol, 0, CntCol, 0).ColWidth = cPrintAttr.retColWidth(DMargin / ColPoint, CP)
-                        .Pos(CntCol + 1, 0, CntCol + 1, 0).ColWidth = cPrintAttr.retColWidth(DMargin / ColPoint, CP)
+                        ' Two columns of RMargin width separate the side-by-side pages.
+                        .Pos(CntCol, 0, CntCol, 0).ColWidth = cPrintAttr.retColWidth(RMargin / ColPoint, CP)
+                        .Pos(CntCol + 1, 0, CntCol + 1, 0).ColWidth = cPrintAttr.retColWidth(RMargin / ColPoint, CP)
                         CntCol = CntCol + 2
                         RowCount = RowCount + 2
                     End If
@@ -390,7 +390,7 @@ Partial Module cPrintFolderExExcel97
             RowLetter = 0
             If CP = vbReportOutPut.MM_ExcelSave And cPublicVar.m_FlagPageRollExcelSave Then
                 If FlagTate = 1 Then
-                    .Pos(0, CntRow, 0, CntRow).RowHeight = Math.Abs(DAH - KYMargin) / 0.325
+                    .Pos(0, CntRow, 0, CntRow).RowHeight = Math.Abs(UMargin - DMargin) / 0.325
                     Call SetUpperMarginAttrExcel97(0, CntRow, RowCount - 1, CntRow, 0)
                     CntRow = CntRow + 1
                     RowLetter = RowLetter + 1
@@ -555,7 +555,7 @@ Partial Module cPrintFolderExExcel97
                 If FlagFooter Then
                     If Y = 0 Then
                         '１段目の写真領域下
-                        PY1 = paperH - DAH - KYMargin - HPV - (FPV - nDH - FPV1) - _
+                        PY1 = paperH - UMargin - DMargin - HPV - (FPV - nDH - FPV1) - _
                               TateNum1 * (emPicH + TmpV + RH2) + RH2
                         PY2 = FPV1
                         If FPV1 <= PY1 Then PY2 = PY1
@@ -617,8 +617,8 @@ Partial Module cPrintFolderExExcel97
                     If Not (CP = vbReportOutPut.MM_ExcelSave And cPublicVar.m_FlagPageRollExcelSave) Then
                         ' Inner margin between the stacked pages, written as a bottom row for the
                         ' first page and a top row for the second. The FooterH bands cover the
-                        ' rest of KYMargin.
-                        .Pos(0, CntRow, 0, CntRow).RowHeight = (KYMargin - FooterH) / 0.325
+                        ' rest of DMargin.
+                        .Pos(0, CntRow, 0, CntRow).RowHeight = (DMargin - FooterH) / 0.325
                         If X Then
                             SetLowerMarginAttrExcel97(ColS(s) - 1, CntRow, ColE(s) + 1, CntRow, s)
                         Else
@@ -626,7 +626,7 @@ Partial Module cPrintFolderExExcel97
                         End If
 
                         '２段目の上余白
-                        .Pos(0, CntRow + 1, 0, CntRow + 1).RowHeight = (KYMargin - FooterH) / 0.325
+                        .Pos(0, CntRow + 1, 0, CntRow + 1).RowHeight = (DMargin - FooterH) / 0.325
                         If X Then
                             SetUpperMarginAttrExcel97(ColS(s) - 1, CntRow + 1, ColE(s) + 1, CntRow + 1, s)
                         Else
