@@ -10,7 +10,7 @@ Partial Module cPrintFolderExExcel97
         Dim sngTW, sngTX, sngTY As Single
         Dim tmPicNo, WC2, WR2, MenNo, Men1, Men2 As Integer
         Dim tmPath As String
-        Dim CTHFlag, CRFFlag, CHFlag, CFFlag, CSFlag As Boolean
+        Dim FlagFooter, FlagComment, FlagKeisen, FlagHeader, FlagTitle As Boolean
         Dim spTotalPic, spTotalPi, tmCommentH, spTateNum, spYokoNum, TotalCol, TotalRow As Integer
         Dim sngCH, sngCW As Single
         Dim tmADW As Integer
@@ -26,13 +26,13 @@ Partial Module cPrintFolderExExcel97
         Else
             tmADW = 100
         End If
-        CFFlag = cPageAttribute.GetFlagHeader(PageNum)
-        CSFlag = cPageAttribute.GetFlagTitle(PageNum)
-        CRFFlag = cPageAttribute.GetFlagComment(PageNum)
-        CTHFlag = cPageAttribute.GetFlagFooter(PageNum)
+        FlagHeader = cPageAttribute.GetFlagHeader(PageNum)
+        FlagTitle = cPageAttribute.GetFlagTitle(PageNum)
+        FlagComment = cPageAttribute.GetFlagComment(PageNum)
+        FlagFooter = cPageAttribute.GetFlagFooter(PageNum)
         spTateNum = cPageAttribute.GetTateNum(PageNum)
         spYokoNum = cPageAttribute.GetYokoNum(PageNum)
-        CHFlag = cPageAttribute.GetKeisenShow(PageNum)
+        FlagKeisen = cPageAttribute.GetKeisenShow(PageNum)
         ' The value for PageNum - 1 is the base offset added to every slot number on this page.
         spTotalPic = cPageAttribute.GetTotalKosu(PageNum - 1)
         tmTY = cPageAttribute.GetFlagTY(PageNum)
@@ -60,7 +60,7 @@ Partial Module cPrintFolderExExcel97
 
             For spj = 0 To tmYoko
                 For spi = 0 To tmTate
-                    If CFFlag Then
+                    If FlagHeader Then
                         ' Header text and footer text are indexed by PageNum + spj + spi. The logo
                         ' is drawn even when the text is empty.
                         If cPublicVar.HeaderArray(PageNum + spj + spi) <> String.Empty Then
@@ -114,15 +114,15 @@ Partial Module cPrintFolderExExcel97
 
                                 Men1 = Men1 + spTH + 2
 
-                                If CSFlag Then
+                                If FlagTitle Then
                                     If cPublicVar.TitleArray(tmSC) <> String.Empty Then
                                         Call cPrintPreviewExExcel97.DrawTitleRTFTextExcel97(tmPicNo, Men1, tmSC, PageNum, TCW, TmH, CP)
                                     End If
-                                    If CRFFlag Then
+                                    If FlagComment Then
                                         Men1 = Men1 + 2
                                         If Not (cAlbum1.IsCommentEmpty(tmSC)) Then
-                                            Call cPrintPreviewExExcel97.DrawCommentRTFTextExcel97(tmPicNo, Men1, cPrintPreviewEx.emtmpRows(Index)(SheetNo), tmSC, PageNum, CHFlag, TCW, CmH, CP)
-                                        ElseIf CHFlag And CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
+                                            Call cPrintPreviewExExcel97.DrawCommentRTFTextExcel97(tmPicNo, Men1, cPrintPreviewEx.emtmpRows(Index)(SheetNo), tmSC, PageNum, FlagKeisen, TCW, CmH, CP)
+                                        ElseIf FlagKeisen And CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
                                             Call cPrintAttr.DrawLineExcel97(PageNum, tmSC, tmPicNo, Men1, CmH, TCW)
                                         End If
                                         Call cPrintAttr.DrawCommentOuterLineExcel97(CP, PageNum, tmSC, tmPicNo, Men1, TCW, CmH, cPrintPreviewEx.emtmpRows(Index)(SheetNo))
@@ -131,10 +131,10 @@ Partial Module cPrintFolderExExcel97
                                         Men1 = Men1 + 2
                                     End If
                                 Else
-                                    If CRFFlag Then
+                                    If FlagComment Then
                                         If Not (cAlbum1.IsCommentEmpty(tmSC)) Then
-                                            Call cPrintPreviewExExcel97.DrawCommentRTFTextExcel97(tmPicNo, Men1, cPrintPreviewEx.emtmpRows(Index)(SheetNo), tmSC, PageNum, CHFlag, TCW, CmH, CP)
-                                        ElseIf CHFlag And CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
+                                            Call cPrintPreviewExExcel97.DrawCommentRTFTextExcel97(tmPicNo, Men1, cPrintPreviewEx.emtmpRows(Index)(SheetNo), tmSC, PageNum, FlagKeisen, TCW, CmH, CP)
+                                        ElseIf FlagKeisen And CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
                                             Call cPrintAttr.DrawLineExcel97(PageNum, tmSC, tmPicNo, Men1, CmH, TCW)
                                         End If
                                         Call cPrintAttr.DrawCommentOuterLineExcel97(CP, PageNum, tmSC, tmPicNo, Men1, TCW, CmH, cPrintPreviewEx.emtmpRows(Index)(SheetNo))
@@ -170,24 +170,24 @@ Partial Module cPrintFolderExExcel97
 
                                 Men1 = Men1 + spTH + 2
 
-                                If CSFlag Then
+                                If FlagTitle Then
                                     If cPublicVar.TitleArray(tmSC) <> String.Empty Then
                                         Call cPrintPreviewExExcel97.DrawTitleRTFTextExcel97(tmPicNo, Men1, tmSC, PageNum, TCW, TmH, CP)
                                     End If
-                                    If CRFFlag Then
+                                    If FlagComment Then
                                         Men1 = Men1 + 2
                                         If Not (cAlbum1.IsCommentEmpty(tmSC)) Then
-                                            Call cPrintPreviewExExcel97.DrawCommentRTFTextExcel97(tmPicNo, Men1, cPrintPreviewEx.emtmpRows(Index)(SheetNo), tmSC, PageNum, CHFlag, TCW, CmH, CP)
-                                        ElseIf CHFlag And CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
+                                            Call cPrintPreviewExExcel97.DrawCommentRTFTextExcel97(tmPicNo, Men1, cPrintPreviewEx.emtmpRows(Index)(SheetNo), tmSC, PageNum, FlagKeisen, TCW, CmH, CP)
+                                        ElseIf FlagKeisen And CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
                                             Call cPrintAttr.DrawLineExcel97(PageNum, tmSC, tmPicNo, Men1, CmH, TCW)
                                         End If
                                         Call cPrintAttr.DrawCommentOuterLineExcel97(CP, PageNum, tmSC, tmPicNo, Men1, TCW, CmH, cPrintPreviewEx.emtmpRows(Index)(SheetNo))
                                     End If
                                 Else
-                                    If CRFFlag Then
+                                    If FlagComment Then
                                         If Not (cAlbum1.IsCommentEmpty(tmSC)) Then
-                                            Call cPrintPreviewExExcel97.DrawCommentRTFTextExcel97(tmPicNo, Men1, cPrintPreviewEx.emtmpRows(Index)(SheetNo), tmSC, PageNum, CHFlag, TCW, CmH, CP)
-                                        ElseIf CHFlag And CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
+                                            Call cPrintPreviewExExcel97.DrawCommentRTFTextExcel97(tmPicNo, Men1, cPrintPreviewEx.emtmpRows(Index)(SheetNo), tmSC, PageNum, FlagKeisen, TCW, CmH, CP)
+                                        ElseIf FlagKeisen And CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
                                             Call cPrintAttr.DrawLineExcel97(PageNum, tmSC, tmPicNo, Men1, CmH, TCW)
                                         End If
                                         Call cPrintAttr.DrawCommentOuterLineExcel97(CP, PageNum, tmSC, tmPicNo, Men1, TCW, CmH, cPrintPreviewEx.emtmpRows(Index)(SheetNo))
@@ -195,8 +195,8 @@ Partial Module cPrintFolderExExcel97
                                 End If
 
                                 tmPicNo = tmPicNo + 2
-                                If CSFlag Then
-                                    If CRFFlag Then
+                                If FlagTitle Then
+                                    If FlagComment Then
                                         ' Each picture in a row must leave Men1 where it started,
                                         ' so the next picture two columns right shares the row.
                                         ' The amount taken back equals what this picture added:
@@ -210,8 +210,8 @@ Partial Module cPrintFolderExExcel97
                                 End If
                             Next ll
                             tmPicNo = WC2
-                            If CSFlag Then
-                                If CRFFlag Then
+                            If FlagTitle Then
+                                If FlagComment Then
                                     ' The row heights here must equal the per-picture advance in
                                     ' the column-first branch. For example, title and comment give
                                     ' spTH + 2 + 2 + tmCommentH + 2 = tmCommentH + spTH + 6.
@@ -221,7 +221,7 @@ Partial Module cPrintFolderExExcel97
                                     Men1 = Men1 + (spTH + 4)
                                 End If
                             Else
-                                If CRFFlag Then
+                                If FlagComment Then
                                     Men1 = Men1 + tmCommentH + (spTH + 4)
                                 Else
                                     Men1 = Men1 + (spTH + 2)
@@ -230,7 +230,7 @@ Partial Module cPrintFolderExExcel97
                         Next kk
                     End If
 
-                    If CTHFlag Then
+                    If FlagFooter Then
                         If cPublicVar.FooterArray(PageNum + spj + spi) <> String.Empty Then
                             Call cPrintPreviewExExcel97.DrawFooterRTFTextExcel97(cPrintFolderEx.ColS(spj), cPrintFolderEx.rowF(spi), PageNum + spj + spi, HFW, CP)
                         End If
@@ -288,13 +288,13 @@ Partial Module cPrintFolderExExcel97
         Dim kk, ll, ii, jj As Integer
         Dim sngCH, sngCW As Single
         Dim WR1, men1 As Integer
-        Dim CTHFlag, CRFFlag, CFFlag, CSFlag As Boolean
+        Dim FlagFooter, FlagComment, FlagHeader, FlagTitle As Boolean
         Dim spTH, spTateNum, spYokoNum As Integer
 
-        CFFlag = cPageAttribute.GetFlagHeader(PageNum)
-        CSFlag = cPageAttribute.GetFlagTitle(PageNum)
-        CRFFlag = cPageAttribute.GetFlagComment(PageNum)
-        CTHFlag = cPageAttribute.GetFlagFooter(PageNum)
+        FlagHeader = cPageAttribute.GetFlagHeader(PageNum)
+        FlagTitle = cPageAttribute.GetFlagTitle(PageNum)
+        FlagComment = cPageAttribute.GetFlagComment(PageNum)
+        FlagFooter = cPageAttribute.GetFlagFooter(PageNum)
         spTateNum = cPageAttribute.GetTateNum(PageNum)
         spYokoNum = cPageAttribute.GetYokoNum(PageNum)
         ' This call has fewer arguments than the one in the layout. Here men1 receives the comment
@@ -308,10 +308,10 @@ Partial Module cPrintFolderExExcel97
             For spj = 0 To cPrintFolderEx.mTate
                 For kk = 0 To cPrintFolderEx.mYoko
                     If spj = 1 Or kk = 1 Then
-                        If CFFlag Then
+                        If FlagHeader Then
                             .get_Pos(cPrintFolderEx.ColS(kk), cPrintFolderEx.RowH(spj), cPrintFolderEx.ColE(kk), cPrintFolderEx.RowH(spj)).Clear()
                         End If
-                        If CTHFlag Then
+                        If FlagFooter Then
                             .get_Pos(cPrintFolderEx.ColS(kk), cPrintFolderEx.rowF(spj), cPrintFolderEx.ColE(kk), cPrintFolderEx.rowF(spj)).Clear()
                         End If
                     End If
@@ -324,7 +324,7 @@ Partial Module cPrintFolderExExcel97
             For kk = 0 To cPrintFolderEx.mYoko
                 For ll = 0 To cPrintFolderEx.mTate
 
-                    If CFFlag Then
+                    If FlagHeader Then
                         If sngCW = 0 Then
                             spi = spi + 2
                             spj = spj
@@ -352,14 +352,14 @@ Partial Module cPrintFolderExExcel97
                                 .get_Pos(spj, spi, spj, spi + spTH).Clear()
                             End If
 
-                            If CSFlag Then
+                            If FlagTitle Then
 
                                 spi = spi + spTH + 2
                                 If kk = 1 Or ll = 1 Then
                                     .get_Pos(spj, spi, spj, spi).Clear()
                                 End If
 
-                                If CRFFlag Then
+                                If FlagComment Then
                                     spi = spi + 2
                                     If kk = 1 Or ll = 1 Then
                                         .get_Pos(spj, spi, spj, spi + men1).Clear()
@@ -369,7 +369,7 @@ Partial Module cPrintFolderExExcel97
                                 Else
                                     spi = spi + 2
                                 End If
-                            ElseIf CRFFlag Then
+                            ElseIf FlagComment Then
                                 spi = spi + spTH + 2
                                 If kk = 1 Or ll = 1 Then
                                     .get_Pos(spj, spi, spj, spi + men1).Clear()
