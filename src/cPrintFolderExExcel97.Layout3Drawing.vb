@@ -14,11 +14,11 @@ Partial Module cPrintFolderExExcel97
         Dim k As Integer
         Dim Kentaku As String
         Dim PicHeight As Single, lLeft As Single, ltop As Single, lwidth As Single
-        Dim TJG As Integer
+        Dim FlagTY As Integer
         Dim xH As Integer
         Dim ii As Integer, jj As Integer
         Dim CmtH As Single
-        Dim FlagHead As Boolean, FlagTitle As Boolean, FlagCmt As Boolean, FlagFOOT As Boolean, FlagTY As Boolean
+        Dim FlagHead As Boolean, FlagTitle As Boolean, FlagCmt As Boolean, FlagFOOT As Boolean, FlagKeisen As Boolean
         Dim kmTate As Integer, kmYoko As Integer
         Dim KosuTate As Integer
         Dim PicHCM As Integer, CmtHCM As Integer, CmH626465 As Integer, tmH646566 As Single
@@ -50,21 +50,21 @@ Partial Module cPrintFolderExExcel97
         FlagFOOT = cPageAttribute.GetFlagFooter(PageNum)
         kmTate = cPageAttribute.GetTateNum(PageNum)
         kmYoko = cPageAttribute.GetYokoNum(PageNum)
-        FlagTY = cPageAttribute.GetKeisenShow(PageNum)
+        FlagKeisen = cPageAttribute.GetKeisenShow(PageNum)
         ' Frames on all earlier pages; this offset lets k carry on across pages.
         mTotalKosu = cPageAttribute.GetTotalKosu(PageNum - 1)
 
-        TJG = cPageAttribute.GetFlagTY(PageNum)
+        FlagTY = cPageAttribute.GetFlagTY(PageNum)
         ' Frames per page.
         KosuTate = kmTate * kmYoko
 
         Call mSetPicTCPos.SetColPicColTCFor袋とじ(PageNum, PicCol, TCCol)
 
-        ' Only Excel save with page roll moves the origin: a TJG of 0 starts at column 1, row 1,
+        ' Only Excel save with page roll moves the origin: a FlagTY of 0 starts at column 1, row 1,
         ' and any other value at column 0, row 2. Every other output starts at column 0, row 1.
         ' The reset below gets the same origin, so it clears the same cells.
         If (CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave And cPublicVar.m_FlagPageRollExcelSave) Then
-            If TJG = 0 Then
+            If FlagTY = 0 Then
                 StartCellCol = 1
                 StartCellRow = 1
             Else
@@ -151,12 +151,12 @@ Partial Module cPrintFolderExExcel97
                                 'Comment
                                 If FlagCmt Then
                                     If Not cAlbum1.IsCommentEmpty(k) Then
-                                        Call cPrintPreviewExExcel97.DrawCommentRTFTextExcel97(colStart, rowStart, cPrintPreviewEx.emtmpRows(Index)(SheetNo), k, PageNum, FlagTY, TCW, CmH, CP)
+                                        Call cPrintPreviewExExcel97.DrawCommentRTFTextExcel97(colStart, rowStart, cPrintPreviewEx.emtmpRows(Index)(SheetNo), k, PageNum, FlagKeisen, TCW, CmH, CP)
                                     Else
-                                        ' An empty comment gets ruled lines only when FlagTY is
+                                        ' An empty comment gets ruled lines only when FlagKeisen is
                                         ' set and the output is not Excel save. The outer frame
                                         ' line is drawn in every case.
-                                        If FlagTY And cPrinterSetting.vbReportOutPut.MM_ExcelSave <> CP Then
+                                        If FlagKeisen And cPrinterSetting.vbReportOutPut.MM_ExcelSave <> CP Then
                                             Call cPrintAttr.DrawLineExcel97(PageNum, k, colStart, rowStart, CmH, TCW)
                                         End If
                                     End If
@@ -197,9 +197,9 @@ Partial Module cPrintFolderExExcel97
                                 'Comment
                                 If FlagCmt Then
                                     If Not cAlbum1.IsCommentEmpty(k) Then
-                                        Call cPrintPreviewExExcel97.DrawCommentRTFTextExcel97(colStart, rowStart, cPrintPreviewEx.emtmpRows(Index)(SheetNo), k, PageNum, FlagTY, TCW, CmH, CP)
+                                        Call cPrintPreviewExExcel97.DrawCommentRTFTextExcel97(colStart, rowStart, cPrintPreviewEx.emtmpRows(Index)(SheetNo), k, PageNum, FlagKeisen, TCW, CmH, CP)
                                     Else
-                                        If FlagTY And cPrinterSetting.vbReportOutPut.MM_ExcelSave <> CP Then
+                                        If FlagKeisen And cPrinterSetting.vbReportOutPut.MM_ExcelSave <> CP Then
                                             Call cPrintAttr.DrawLineExcel97(PageNum, k, colStart, rowStart, CmH, TCW)
                                         End If
                                     End If
