@@ -15,13 +15,13 @@ Partial Module cPrintFolderExExcel97
         Dim Kentaku As String
         Dim PicHeight As Single, lLeft As Single, ltop As Single, lwidth As Single
         Dim FlagTY As Integer
-        Dim xH As Integer
+        Dim TotalRow As Integer
         Dim ii As Integer, jj As Integer
-        Dim CmtH As Single
+        Dim sTop1 As Single
         Dim FlagHead As Boolean, FlagTitle As Boolean, FlagCmt As Boolean, FlagFOOT As Boolean, FlagKeisen As Boolean
         Dim kmTate As Integer, kmYoko As Integer
         Dim KosuTate As Integer
-        Dim PicHCM As Integer, CmtHCM As Integer, CmH626465 As Integer, tmH646566 As Single
+        Dim PicHCM As Integer, CmtHCM As Integer, TotalCol As Integer, sLeft1 As Single
         Dim mTotalKosu As Integer
         Dim PicCol(1) As Integer
         Dim TCCol(1) As Integer
@@ -30,7 +30,7 @@ Partial Module cPrintFolderExExcel97
         Dim StartCellCol As Integer, StartCellRow As Integer
         Dim ColEx As Integer, RowEx As Integer
 
-        cPrintPreviewEx.GetExcelVar(Index, SheetNo, PicHCM, CmH626465, xH, CmtH, tmH646566, CmtHCM)
+        cPrintPreviewEx.GetExcelVar(Index, SheetNo, PicHCM, TotalCol, TotalRow, sTop1, sLeft1, CmtHCM)
         '画像サイズセット
         cPrintAttr.ExCopyPicScaling(cPrintPreviewEx.emPicW, cPrintPreviewEx.emPicH, CP)
 
@@ -77,7 +77,7 @@ Partial Module cPrintFolderExExcel97
         End If
         'ページ番号表示
         With cPrinterSetting.PrintPreviewForm.XlsReport1
-            Call VBReportPageNumShowFor袋とじExcel97(cPrinterSetting.PrintPreviewForm.XlsReport1, CP, PageNum + PreTotalPageNum, cPageAttribute.GetFlagTY(PageNum), tmpTotalPageNum, CmH626465, xH)
+            Call VBReportPageNumShowFor袋とじExcel97(cPrinterSetting.PrintPreviewForm.XlsReport1, CP, PageNum + PreTotalPageNum, cPageAttribute.GetFlagTY(PageNum), tmpTotalPageNum, TotalCol, TotalRow)
             rowStart = StartCellRow
             colStart = StartCellCol
             ' jj walks the pages across and ii the pages down. The page drawn at (jj, ii) is
@@ -91,17 +91,17 @@ Partial Module cPrintFolderExExcel97
                         '題名・ロゴ
                         Call cPrintAttr.DrawHeaderLogo(CP, PageNum, cPrintFolderEx.ColS(jj), cPrintFolderEx.RowH(ii), HFW, cPageAttribute.GetHeadH(PageNum), False, Index, tmpTotalSheetNum, PreTotalRow)
                         ' The header takes two rows. The content also moves one column right when
-                        ' tmH646566 is nonzero, the same rule as without a header.
+                        ' sLeft1 is nonzero, the same rule as without a header.
                         rowStart += 2
-                        If Not tmH646566 = 0 Then
+                        If Not sLeft1 = 0 Then
                             colStart += 1
                         End If
                     Else
-                        ' Without a header, one spacer row is kept only when CmtH is nonzero.
-                        If Not CmtH = 0 Then
+                        ' Without a header, one spacer row is kept only when sTop1 is nonzero.
+                        If Not sTop1 = 0 Then
                             rowStart += 1
                         End If
-                        If Not tmH646566 = 0 Then
+                        If Not sLeft1 = 0 Then
                             colStart += 1
                         End If
                     End If
@@ -259,11 +259,11 @@ Partial Module cPrintFolderExExcel97
                     End If
                 Next
                 ' After the left page of a two-wide spread, the right page starts after ColE(0),
-                ' one column further when tmH646566 is nonzero. The gap is 3 columns, or 1 for
+                ' one column further when sLeft1 is nonzero. The gap is 3 columns, or 1 for
                 ' Excel save with page roll.
                 If jj = 0 And tmYoko = 1 Then
                     '2005/02/13
-                    If Not tmH646566 = 0 Then
+                    If Not sLeft1 = 0 Then
                         colStart = cPrintFolderEx.ColE(jj) + 1
                     Else
                         colStart = cPrintFolderEx.ColE(jj)
