@@ -14,9 +14,9 @@ Partial Module cPrintFolderExExcel97
         Dim mFMW(1) As Integer 'コメントの列位置'
         Dim mFootH, mHeadH, mMamezuH, mAY As Single
         Dim j, SHdr, ReH, ReH0, i, k, t As Integer
-        Dim mPCH, mCommentMamezuW, mPCW As Single
+        Dim mCommentH, mCommentMaxW, mCommentMinW As Single
         Dim mDmargin, mLmargin As Integer
-        Dim mPgW, FM, FH, PCH, PAW, mCMW, PaperPPH, PaperPPV As Single
+        Dim mPgW, FM, FH, PCH, PAW, mPCH, PaperPPH, PaperPPV As Single
         Dim mRmargin, tmk, mTate0 As Integer
         Dim mTSH As Single = cPageAttribute.GetTCV(PageNum) '間隔のセパレート幅'
         Dim mTH, mPgH As Single
@@ -150,29 +150,29 @@ Partial Module cPrintFolderExExcel97
             TmH = 0
         End If
         ''コメント部分の幅と高さを求める'
-        mCommentMamezuW = cPageAttribute.GetCommentMaxW(PageNum)
+        mCommentMaxW = cPageAttribute.GetCommentMaxW(PageNum)
         If mflagComment Then
-            mPCH = cPageAttribute.GetCommentH(PageNum)
+            mCommentH = cPageAttribute.GetCommentH(PageNum)
         Else
-            mPCH = 0
+            mCommentH = 0
         End If
         If mFlagTitle = False And mflagComment = False Then
-            mCMW = 0
-            mPCW = 0
+            mPCH = 0
+            mCommentMinW = 0
         Else
-            mCMW = cPageAttribute.GetPCH(PageNum)
-            mPCW = cPageAttribute.GetCommentMinW(PageNum)
+            mPCH = cPageAttribute.GetPCH(PageNum)
+            mCommentMinW = cPageAttribute.GetCommentMinW(PageNum)
         End If
         '-----------------------------------------------------------------
         mMamezuH = (cPrintPreviewEx.paperH - ((mTateCnt - 1) * PaperPPV) - mUmargin - mDmargin - mHeadH - mFootH - mNoFoot) / mTateCnt
         mMamezuW = mMamezuH * cPageAttribute.GetnRatio(PageNum)
 
         ' Any TCW passed in is ignored here and replaced.
-        TCW = mPCW
+        TCW = mCommentMinW
 
         ' This is the picture width when width is the limit. It uses the minimum comment width, so
         ' the picture gets the most room.
-        mPL = (cPrintPreviewEx.paperW - mLmargin - mRmargin - (mYokoCnt * (TCW + mCMW)) - ((mYokoCnt - 1) * PaperPPH)) / mYokoCnt
+        mPL = (cPrintPreviewEx.paperW - mLmargin - mRmargin - (mYokoCnt * (TCW + mPCH)) - ((mYokoCnt - 1) * PaperPPH)) / mYokoCnt
         mAY = mPL / cPageAttribute.GetnRatio(PageNum)
 
         '---------------------------------【結局縦、横双方若い方のlayout-sizeを採用】-------------------------------------------------'
@@ -184,19 +184,19 @@ Partial Module cPrintFolderExExcel97
             cPrintPreviewEx.emPicH = mAY
         End If
 
-        If mPCW = 0 Then
+        If mCommentMinW = 0 Then
             TCW = 0
         Else
             ' After the picture size is fixed, the comment width is recalculated to take the width
             ' that is left over.
-            TCW = (cPrintPreviewEx.paperW - mLmargin - mRmargin - (mYokoCnt * (cPrintPreviewEx.emPicW + mCMW)) - ((mYokoCnt - 1) * PaperPPH)) / mYokoCnt
+            TCW = (cPrintPreviewEx.paperW - mLmargin - mRmargin - (mYokoCnt * (cPrintPreviewEx.emPicW + mPCH)) - ((mYokoCnt - 1) * PaperPPH)) / mYokoCnt
         End If
 
         If mTateCnt > 1 Then FrameH = (cPrintPreviewEx.paperH - mTateCnt * cPrintPreviewEx.emPicH - mHeadH - mFootH - mNoFoot - mUmargin - mDmargin) / (mTateCnt - 1)
 
-        If mYokoCnt > 1 Then AddH = (cPrintPreviewEx.paperW - mLmargin - mRmargin - (mYokoCnt * (cPrintPreviewEx.emPicW + mCMW + TCW))) / (mYokoCnt - 1)
+        If mYokoCnt > 1 Then AddH = (cPrintPreviewEx.paperW - mLmargin - mRmargin - (mYokoCnt * (cPrintPreviewEx.emPicW + mPCH + TCW))) / (mYokoCnt - 1)
 
-        '-----------------mCmW-------------------'
+        '-----------------mPCH-------------------'
         If mYokoCnt = 1 Then
             If mFlagTitle = False And mflagComment = False Then
                 mPgW = (cPrintPreviewEx.paperW - mLmargin - mRmargin - cPrintPreviewEx.emPicW) / 2
@@ -204,9 +204,9 @@ Partial Module cPrintFolderExExcel97
                 ' In a single column, a comment area wider than its maximum is capped. The surplus
                 ' is split into padding on both sides. Otherwise the comment takes all the spare
                 ' width and there is no padding.
-                If TCW > mCommentMamezuW Then
-                    mPgW = (cPrintPreviewEx.paperW - mLmargin - mRmargin - cPrintPreviewEx.emPicW - mCommentMamezuW - mCMW) / 2
-                    TCW = mCommentMamezuW
+                If TCW > mCommentMaxW Then
+                    mPgW = (cPrintPreviewEx.paperW - mLmargin - mRmargin - cPrintPreviewEx.emPicW - mCommentMaxW - mPCH) / 2
+                    TCW = mCommentMaxW
                 Else
                     mPgW = 0
                 End If
@@ -249,12 +249,12 @@ Partial Module cPrintFolderExExcel97
 
         Else
             ' The same halving is done for two columns, but only when there is no comment width.
-            If mYokoCnt = 2 And mPCW = 0 And AddH > PaperPPH * 2 Then
+            If mYokoCnt = 2 And mCommentMinW = 0 And AddH > PaperPPH * 2 Then
 
                 AX = AddH / 2
 
                 ''写真配置位置　mPgW　の計算方法'
-                mPgW = ((cPrintAttr.GetAlbumFolderPaperWidth(cPublicVar.m_FlagPaperSize, mFlagTY) - mLmargin - mRmargin - (mYokoCnt * (cPrintPreviewEx.emPicW + mCMW + TCW))) - ((mYokoCnt - 1) * AX)) / 2
+                mPgW = ((cPrintAttr.GetAlbumFolderPaperWidth(cPublicVar.m_FlagPaperSize, mFlagTY) - mLmargin - mRmargin - (mYokoCnt * (cPrintPreviewEx.emPicW + mPCH + TCW))) - ((mYokoCnt - 1) * AX)) / 2
 
             Else
                 AX = AddH
@@ -266,19 +266,19 @@ Partial Module cPrintFolderExExcel97
 
         End If
         '''''''''コメント部分のリサイズの取得'''
-        If (mCMW < 3) Then
-            If mCMW = 0 Then
+        If (mPCH < 3) Then
+            If mPCH = 0 Then
                 PCH = 0
 
-            ElseIf mCMW <= 1 Then
+            ElseIf mPCH <= 1 Then
                 PCH = 0.1
             Else
                 PCH = 0.2
             End If
             PCW = 0
         Else
-            PCH = mCMW / cPrintPreviewEx.ColPoint
-            PCW = mCMW
+            PCH = mPCH / cPrintPreviewEx.ColPoint
+            PCW = mPCH
         End If
 
         ' A gap under 3 is shrunk to a 0.1 or 0.2 column, and AX is set to 0 so HFW excludes it.
