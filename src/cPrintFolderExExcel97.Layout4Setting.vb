@@ -6,7 +6,7 @@ Imports System
 Partial Module cPrintFolderExExcel97
 
     ''' <summary>
-    ''' Lays out one bound-booklet page of two halves, side by side when nPageRun is 0 and stacked
+    ''' Lays out one bound-booklet page of two halves, side by side when FlagTY is 0 and stacked
     ''' otherwise. Works out margins, picture size and gaps, writes column widths and row heights
     ''' with margin, header and footer rows, then places picture frames, titles and comments.
     ''' Returns TCW as picture width, CmH as comment height, TmH as title height and HFW as header
@@ -20,7 +20,7 @@ Partial Module cPrintFolderExExcel97
         Dim nRPos(1) As Integer
         Dim nCPos(1) As Integer
         Dim nGyoukan As Single
-        Dim nDankan As Single
+        Dim HeadH As Single
         Dim nRetsukan As Single
         Dim ValueJ As Integer
         Dim PicTop As Single
@@ -28,7 +28,7 @@ Partial Module cPrintFolderExExcel97
         Dim PicBottom As Single
         Dim PicRight As Single
         Dim ColR As Single
-        Dim nPageRun As Integer
+        Dim FlagTY As Integer
         Dim nPageCol As Integer
         Dim BaseRowPos As Single
         Dim TitleH As Single
@@ -53,7 +53,7 @@ Partial Module cPrintFolderExExcel97
         Dim PCV As Single
         Dim PPH As Single
         Dim PPV As Single
-        Dim HFH As Single
+        Dim FootH As Single
         Dim LMarginW As Integer
         Dim RMarginW As Integer
         Dim MM_UMargine As Integer
@@ -82,23 +82,23 @@ Partial Module cPrintFolderExExcel97
         HPV = cPageAttribute.GetHPV(PageNum) '' mmを単位とする
         '' フッターのコマＹ方向の垂直位置
         FPV = cPageAttribute.GetFPV(PageNum) '' mmを単位とする
-        nPageRun = cPageAttribute.GetFlagTY(PageNum)
-        cPrintFolderEx.GetAlbumFolderPaperSizeEx(cPublicVar.m_FlagPaperSize, nPageRun, cPrintPreviewEx.paperW, cPrintPreviewEx.paperH, True)
+        FlagTY = cPageAttribute.GetFlagTY(PageNum)
+        cPrintFolderEx.GetAlbumFolderPaperSizeEx(cPublicVar.m_FlagPaperSize, FlagTY, cPrintPreviewEx.paperW, cPrintPreviewEx.paperH, True)
         cPrintAttr.SetExcelSavePaperH(cPrintPreviewEx.paperH, CP)
         '' 画像の枠セルを初期化
         mSetPicTCPos.SetColPicColTCFor袋とじ(PageNum, nRPos, nCPos)
         If FlagHead = True Then
-            nDankan = cPageAttribute.GetHeadH(PageNum) + HPV
+            HeadH = cPageAttribute.GetHeadH(PageNum) + HPV
         Else
-            nDankan = 0
+            HeadH = 0
         End If
         ' With no footer, a 1-high blank row (FooterBottomH) is reserved under the last block
         ' instead.
         If FlagFoot = True Then
-            HFH = cPageAttribute.GetFootH(PageNum) + FPV
+            FootH = cPageAttribute.GetFootH(PageNum) + FPV
             FooterBottomH = 0
         Else
-            HFH = 0
+            FootH = 0
             FooterBottomH = 1
         End If
         '' コマＹ方向の間隔
@@ -115,7 +115,7 @@ Partial Module cPrintFolderExExcel97
         If MM_UMargine < 7 Then MM_UMargine = 7
         If MM_DMargine < 7 Then MM_DMargine = 7
         If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Or cPublicVar.m_FlagPageRollExcelSave = False Then '-- 法規専用の Excel ではないとき
-            If nPageRun = 0 Then
+            If FlagTY = 0 Then
                 cPrintPreviewEx.tmL = LMarginW
                 cPrintPreviewEx.tmR = LMarginW
                 cPrintPreviewEx.tmU = MM_UMargine
@@ -129,7 +129,7 @@ Partial Module cPrintFolderExExcel97
                 cPrintFolderEx.mTate = 1 : cPrintFolderEx.mYoko = 0
             End If
         Else  ''法規専用の Excel であるとき
-            If nPageRun = 0 Then
+            If FlagTY = 0 Then
                 ' Page-roll output with side-by-side halves: the left margin takes the smaller of
                 ' the two side margins and the right margin is 0. The difference is added back as
                 ' the first column. Example: L = 20, R = 15 gives tmL = 15 and a first column 5
@@ -189,7 +189,7 @@ Partial Module cPrintFolderExExcel97
         ''画像のサイズ（水平・垂直位置）を設定
         PicMamezuH = ((cPrintPreviewEx.paperH - ((pageTate - 1) * PPV)) _
             - (pageTate * (TitleH + CommentH + PCV)) _
-            - MM_UMargine - MM_DMargine - nDankan - HFH - FooterBottomH) / pageTate
+            - MM_UMargine - MM_DMargine - HeadH - FootH - FooterBottomH) / pageTate
         Dim PicMamezuW1 As Single
         Dim PicMamezuW As Single
         Dim PicMamezuH1 As Single
@@ -216,7 +216,7 @@ Partial Module cPrintFolderExExcel97
             ' nGyoukan equals PPV when the picture is height-limited and is larger when it is
             ' width-limited. With one row it stays 0.
             nGyoukan = (cPrintPreviewEx.paperH - (pageTate * (cPrintPreviewEx.emPicH + TitleH + CommentH + PCV)) _
-                                  - nDankan - HFH - FooterBottomH - MM_UMargine - MM_DMargine) / (pageTate - 1)
+                                  - HeadH - FootH - FooterBottomH - MM_UMargine - MM_DMargine) / (pageTate - 1)
         End If
         '' 左右の画像間のギャップを設定
 
@@ -236,7 +236,7 @@ Partial Module cPrintFolderExExcel97
         If pageTate = 1 Then
             ' A single row is centred vertically: PicTop is added to the row above the pictures
             ' and to the row below them.
-            PicTop = (cPrintPreviewEx.paperH - TitleH - CommentH - PCV - MM_UMargine - MM_DMargine - nDankan - HFH - FooterBottomH - cPrintPreviewEx.emPicH) / 2
+            PicTop = (cPrintPreviewEx.paperH - TitleH - CommentH - PCV - MM_UMargine - MM_DMargine - HeadH - FootH - FooterBottomH - cPrintPreviewEx.emPicH) / 2
         Else
             PicTop = 0
         End If
@@ -250,7 +250,7 @@ Partial Module cPrintFolderExExcel97
             ' Example: nGyoukan = 40, PPV = 5 gives PicBottom = 20 and PicTop = 10.
             If pageTate = 2 And nGyoukan > (PPV * 2) Then
                 PicBottom = nGyoukan / 2
-                PicTop = (cPrintPreviewEx.paperH - (pageTate * (cPrintPreviewEx.emPicH + TitleH + CommentH + PCV)) - (PicBottom * (pageTate - 1)) - nDankan - HFH - FooterBottomH - MM_UMargine - MM_DMargine) / 2
+                PicTop = (cPrintPreviewEx.paperH - (pageTate * (cPrintPreviewEx.emPicH + TitleH + CommentH + PCV)) - (PicBottom * (pageTate - 1)) - HeadH - FootH - FooterBottomH - MM_UMargine - MM_DMargine) / 2
             Else
                 PicBottom = nGyoukan
             End If
@@ -271,7 +271,7 @@ Partial Module cPrintFolderExExcel97
             ' them and the rest becomes PicLeft padding on both sides.
             If pageYoko = 2 And nRetsukan > (PPH * 2) Then
                 PicRight = nRetsukan / 2
-                PicLeft = (cPrintAttr.GetAlbumFolderPaperWidth(cPublicVar.m_FlagPaperSize, nPageRun) - LMarginW - RMarginW - (pageYoko * cPrintPreviewEx.emPicW) - (PicRight * (pageYoko - 1))) / 2
+                PicLeft = (cPrintAttr.GetAlbumFolderPaperWidth(cPublicVar.m_FlagPaperSize, FlagTY) - LMarginW - RMarginW - (pageYoko * cPrintPreviewEx.emPicW) - (PicRight * (pageYoko - 1))) / 2
             Else
                 PicRight = nRetsukan
             End If
@@ -308,7 +308,7 @@ Partial Module cPrintFolderExExcel97
         Dim CaptionDanH As Single
         Dim XlsRep As AxReport.AxXlsReport
         XlsRep = cPrinterSetting.PrintPreviewForm.XlsReport1
-        Call SetVBReportExcel97FolderPaperSize(cPublicVar.m_FlagPaperSize, nPageRun)
+        Call SetVBReportExcel97FolderPaperSize(cPublicVar.m_FlagPaperSize, FlagTY)
         '' 余白用ダミーセルを定義
         XlsRep.Page.Attr.Margin(cPrintPreviewEx.tmL, cPrintPreviewEx.tmR, (cPrintPreviewEx.tmU - EXCELSAVEFOOTERWIDTH), (cPrintPreviewEx.tmD - EXCELSAVEFOOTERWIDTH))
         XlsRep.Option.CanvasScale = 1
@@ -316,7 +316,7 @@ Partial Module cPrintFolderExExcel97
         ''セルアドレス設定
         ColBasePos = 0 ''列開始位置
 
-        If nPageRun = 0 Then  ''横に貼る場合
+        If FlagTY = 0 Then  ''横に貼る場合
             If CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave And cPublicVar.m_FlagPageRollExcelSave = True Then
                 XlsRep.Pos(ColBasePos, 0, ColBasePos, 0).colWidth = Math.Abs(LMarginW - RMarginW) / cPrintPreviewEx.ColPoint
                 ColBasePos = ColBasePos + 1
@@ -372,7 +372,7 @@ Partial Module cPrintFolderExExcel97
 
         RowStartPos = 0
         RowBasePos = 0
-        If (CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave And cPublicVar.m_FlagPageRollExcelSave = True) AndAlso nPageRun = 1 Then
+        If (CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave And cPublicVar.m_FlagPageRollExcelSave = True) AndAlso FlagTY = 1 Then
             XlsRep.Pos(0, RowStartPos, 0, RowStartPos).rowHeight = Math.Abs(MM_UMargine - MM_DMargine) / 0.325
             SetUpperMarginAttrExcel97(0, RowStartPos, nPageCol - 1, RowStartPos, 0)
             RowStartPos = RowStartPos + 1
@@ -396,16 +396,16 @@ Partial Module cPrintFolderExExcel97
         ExcelSaveBaseRowPos = RowBasePos
 
         For j = 0 To cPrintFolderEx.mTate
-            ' The header takes two rows: the header itself (nDankan - HPV) and the spacing under
+            ' The header takes two rows: the header itself (HeadH - HPV) and the spacing under
             ' it (HPV, plus PicTop when centering). When PicTop is above 10 the spacing row height
             ' is truncated to a whole number.
             If FlagHead = True Then
                 If PicTop = 0 Then
-                    XlsRep.Pos(0, RowStartPos, 0, RowStartPos).rowHeight = (nDankan - HPV) / 0.325
+                    XlsRep.Pos(0, RowStartPos, 0, RowStartPos).rowHeight = (HeadH - HPV) / 0.325
                     XlsRep.Pos(0, RowStartPos + 1, 0, RowStartPos + 1).rowHeight = HPV / 0.325
                     RowStartPos2 = RowStartPos
                 Else
-                    XlsRep.Pos(0, RowStartPos, 0, RowStartPos).rowHeight = (nDankan - HPV) / 0.325
+                    XlsRep.Pos(0, RowStartPos, 0, RowStartPos).rowHeight = (HeadH - HPV) / 0.325
                     If PicTop > 10 Then
                         XlsRep.Pos(0, RowStartPos + 1, 0, RowStartPos + 1).rowHeight = Int((PicTop + HPV) / 0.325)
                     Else
@@ -605,14 +605,14 @@ Partial Module cPrintFolderExExcel97
                     ' Without vertical centering, the row above the footer takes the space left
                     ' under the last block, and never less than FPV. The trailing PicBottom is
                     ' added back because no gap follows the last block.
-                    BaseRowPos = cPrintPreviewEx.paperH - MM_UMargine - MM_DMargine - nDankan - (HFH - FooterBottomH - FPV) - (pageTate * (TitleH + cPrintPreviewEx.emPicH + CommentH + PCV + PicBottom)) + PicBottom
+                    BaseRowPos = cPrintPreviewEx.paperH - MM_UMargine - MM_DMargine - HeadH - (FootH - FooterBottomH - FPV) - (pageTate * (TitleH + cPrintPreviewEx.emPicH + CommentH + PCV + PicBottom)) + PicBottom
                     RemRPic2 = FPV
                     If FPV <= BaseRowPos Then
                         RemRPic2 = BaseRowPos
                     End If
 
                     XlsRep.Pos(0, RowStartPos2 + 1, 0, RowStartPos2 + 1).rowHeight = RemRPic2 / 0.325
-                    XlsRep.Pos(0, RowStartPos2 + 2, 0, RowStartPos2 + 2).rowHeight = (HFH - FooterBottomH - FPV) / 0.325
+                    XlsRep.Pos(0, RowStartPos2 + 2, 0, RowStartPos2 + 2).rowHeight = (FootH - FooterBottomH - FPV) / 0.325
                     RowStartPos = RowStartPos2 + 2
                 Else
                     If PicTop > 10 Then
@@ -620,7 +620,7 @@ Partial Module cPrintFolderExExcel97
                     Else
                         XlsRep.Pos(0, RowStartPos2 + 1, 0, RowStartPos2 + 1).rowHeight = (PicTop + FPV) / 0.325
                     End If
-                    XlsRep.Pos(0, RowStartPos2 + 2, 0, RowStartPos2 + 2).rowHeight = (HFH - FooterBottomH - FPV) / 0.325
+                    XlsRep.Pos(0, RowStartPos2 + 2, 0, RowStartPos2 + 2).rowHeight = (FootH - FooterBottomH - FPV) / 0.325
                     RowStartPos = RowStartPos2 + 2
                 End If
                 ' rowF(j) records the footer row of this half; the placement pass resumes from it
