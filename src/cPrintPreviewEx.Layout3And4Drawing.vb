@@ -110,7 +110,6 @@ Partial Module cPrintPreviewEx
             ' each column, and row-major order resets x to x1 for each row.
             x = x1
 
-            ' BugNo_0010122 add start
             If FlagTYArray = True Then
                 ' 版組縦
                 For YokoPrint = 0 To (tmpYokoNum - 1)
@@ -218,7 +217,6 @@ Partial Module cPrintPreviewEx
 
             Else
 
-                ' BugNo_0010122 add end
 
                 ' 版組縦
                 For TatePrint = 0 To (tmpTateNum - 1)
@@ -438,7 +436,6 @@ Partial Module cPrintPreviewEx
             y1 = y2
             x = x1
 
-            ' BugNo_0010122 add start
             If FlagTYArray = True Then
                 ' 版組縦
                 For YokoPrint = 0 To (tmpYokoNum - 1)
@@ -545,7 +542,6 @@ Partial Module cPrintPreviewEx
 
             Else
 
-                ' BugNo_0010122 add end
 
                 ' 版組縦
                 For TatePrint = 0 To (tmpTateNum - 1)
