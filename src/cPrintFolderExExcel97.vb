@@ -25,7 +25,7 @@ Partial Module cPrintFolderExExcel97
         Dim LineRight As Integer
         Dim LineBottom As Integer
         Dim LineLeft As Integer
-        Dim nouse2 As Single
+        Dim PaperHeight As Single
         Dim photowidth As Integer
         Dim ContentsIdx As Integer
 
@@ -45,7 +45,7 @@ Partial Module cPrintFolderExExcel97
         Dim tp As Integer
         Dim lp As Integer
         Dim rp As Integer
-        Dim Points As Single
+        Dim PaperWidth As Single
         Dim ptE As Integer
 
         shp = 1
@@ -59,7 +59,7 @@ Partial Module cPrintFolderExExcel97
         ' 判定　アルバムフォルダに設定されている用紙サイズ
         PaperOrientation = cPublicVar.FlagCoverPrintOrientation
         cPrintFolderEx.GetAlbumFolderPaperSizeEx(cPublicVar.m_FlagPaperSize, _
-                         PaperOrientation, Points, nouse2, True)
+                         PaperOrientation, PaperWidth, PaperHeight, True)
 
         ' 用紙サイズ・向きによる定型紙ID
         Select Case cPublicVar.m_FlagPaperSize
@@ -99,16 +99,16 @@ Partial Module cPrintFolderExExcel97
 
         ' 余白幅
         '2端に余白スペースを作り印刷領域を求める
-        f1 = (Points - wid - 5 - CDrawSp - lp - rp) / 2
+        f1 = (PaperWidth - wid - 5 - CDrawSp - lp - rp) / 2
         ' f1 is each side gap left after the label, the 5-wide spacer, the contents width and
-        ' both margins. With Points 210, wid 30 (index 2), CDrawSp 100 (index 5) and lp = rp =
+        ' both margins. With PaperWidth 210, wid 30 (index 2), CDrawSp 100 (index 5) and lp = rp =
         ' 10, f1 is (210-30-5-100-20)/2 = 27.5.
         If f1 < 1 Then
             'スペース作成でならなければ枠幅を小さくする
             ContentsIdx = cPublicVar.CoverContentsWidthIndex
             For LpY = ContentsIdx To 5 Step -1
                 CDrawSp = (LpY + 5) * 10
-                f1 = (Points - wid - 5 - CDrawSp - lp - rp) / 2
+                f1 = (PaperWidth - wid - 5 - CDrawSp - lp - rp) / 2
                 If f1 >= 1 Then
                     cPublicVar.CoverContentsWidthIndex = LpY
                     Exit For
@@ -180,11 +180,11 @@ Partial Module cPrintFolderExExcel97
 
             ' 行は行数、列は一列のミリ数で計算　要注意
             ' 行数の拡大率
-            f1 = (Points - wid - 5 - CDrawSp - lp - rp) / 2
+            f1 = (PaperWidth - wid - 5 - CDrawSp - lp - rp) / 2
             ' Fourteen equal rows share the height left after the top and bottom margins. For
-            ' example, nouse2 297 with tp = sp = 10 gives 277/14 ≈ 19.79, and the row height
+            ' example, PaperHeight 297 with tp = sp = 10 gives 277/14 ≈ 19.79, and the row height
             ' set is 19.79/0.325 ≈ 60.9.
-            f2 = (nouse2 - tp - sp) / HeightLine
+            f2 = (PaperHeight - tp - sp) / HeightLine
 
             LpY = 0
             LineBottom = 0
@@ -338,7 +338,7 @@ Partial Module cPrintFolderExExcel97
                                 ' x centres the logo between the margins: (210 - 10 - 10 -
                                 ' 30)/2 = 80. y = f2 - PicH places it against one row height
                                 ' from the anchor.
-                                .Pos(0, LpY, 0, LpY).Canvas.Draw(PicFN, (Points - lp - rp - PicW) / 2, _
+                                .Pos(0, LpY, 0, LpY).Canvas.Draw(PicFN, (PaperWidth - lp - rp - PicW) / 2, _
                                          f2 - PicH, PicW, PicH, False)
                                 ' PicFN is handed to DeleteCoverPicture once drawn, so it must
                                 ' not be used after this line.
