@@ -34,7 +34,7 @@ Partial Module cPrintFolderExExcel97
         Dim LpX As Integer
         Dim fcolor As Integer
         Dim LpY As Integer
-        Dim rm As Integer
+        Dim MarginB As Integer
         Dim FlagOutLine As Integer
         Dim CoverPaperSize As String
 
@@ -46,7 +46,7 @@ Partial Module cPrintFolderExExcel97
         Dim lp As Integer
         Dim rp As Integer
         Dim PaperWidth As Single
-        Dim ptE As Integer
+        Dim MarginL As Integer
 
         shp = 1
         FlagOutLine = 0
@@ -126,7 +126,7 @@ Partial Module cPrintFolderExExcel97
 
             ' Margins come from the folder settings except for an Excel save with page roll.
             ' There, portrait keeps the smaller of lp/rp and sets MarginR to 0, and landscape
-            ' keeps the smaller of tp/sp and sets rm to 0. The difference is added back as the
+            ' keeps the smaller of tp/sp and sets MarginB to 0. The difference is added back as the
             ' extra grid column or row below, so the printed area still sits where the other
             ' outputs place it.
             If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Or cPublicVar.m_FlagPageRollExcelSave = False Then
@@ -138,24 +138,24 @@ Partial Module cPrintFolderExExcel97
             Else
                 If PaperOrientation = 0 Then
                     If lp >= rp Then
-                        ptE = rp
+                        MarginL = rp
                     Else
-                        ptE = lp
+                        MarginL = lp
                     End If
                     MarginR = 0
                     MarginT = tp
-                    rm = sp
-                    .Page.Attr.Margin(ptE, MarginR, MarginT, rm)
+                    MarginB = sp
+                    .Page.Attr.Margin(MarginL, MarginR, MarginT, MarginB)
                 Else
                     If tp >= sp Then
                         MarginT = sp
                     Else
                         MarginT = tp
                     End If
-                    rm = 0
-                    ptE = lp
+                    MarginB = 0
+                    MarginL = lp
                     MarginR = rp
-                    .Page.Attr.Margin(ptE, MarginR, MarginT, rm)
+                    .Page.Attr.Margin(MarginL, MarginR, MarginT, MarginB)
                 End If
             End If
 
@@ -407,7 +407,7 @@ Partial Module cPrintFolderExExcel97
             ' 余白設定
             .Page.Next(True)
 
-            ' ptE, MarginR, MarginT and rm are set only in the roll-save branch above, and
+            ' MarginL, MarginR, MarginT and MarginB are set only in the roll-save branch above, and
             ' this is the same condition. The new page repeats them because its page settings
             ' are not carried over.
             If (CP = cPrinterSetting.vbReportOutPut.MM_ExcelSave And cPublicVar.m_FlagPageRollExcelSave = True) Then
@@ -415,10 +415,10 @@ Partial Module cPrintFolderExExcel97
                 .Page.Attr.PageOrder() = 1
                 If PaperOrientation = 0 Then
                     .Page.Attr.Size(2, , 9)
-                    .Page.Attr.Margin(ptE, MarginR, MarginT, rm)
+                    .Page.Attr.Margin(MarginL, MarginR, MarginT, MarginB)
                 Else
                     .Page.Attr.Size(0, , 9)
-                    .Page.Attr.Margin(ptE, MarginR, MarginT, rm)
+                    .Page.Attr.Margin(MarginL, MarginR, MarginT, MarginB)
                 End If
             End If
             .Option.OverFit = True
