@@ -60,7 +60,7 @@ Partial Module cPrintPreviewEx
         Dim YokoRowIns As Integer
         Dim YokoColIns As Integer
         Dim Rowcounter As Integer
-        Dim rprcn As Integer
+        Dim HeaderFooterCol As Integer
         Dim rowsComment1 As Integer
         Dim CommentFontSize As Single
         Dim CommentLineHeight As Single
@@ -525,9 +525,9 @@ Partial Module cPrintPreviewEx
                         ' Header and footer text go in column 1 when there is no left margin
                         ' column, otherwise in column 2.
                         If sCol1 = 0 Then
-                            rprcn = 1
+                            HeaderFooterCol = 1
                         Else
-                            rprcn = 2
+                            HeaderFooterCol = 2
                         End If
                         ' Rowcounter lands on each page's first row for the header and its last
                         ' row for the footer. Example: lngRowIns=50 gives header rows 1 and 51 and
@@ -550,7 +550,7 @@ Partial Module cPrintPreviewEx
                             If cPageAttribute.DoesPageHasRTF(iPNum + RowIns) Or flgComment Then
                                 If flgHeader Then
                                     If cPublicVar.RTFHeaderArray(iPNum + RowIns) <> String.Empty Then      'header
-                                        cExcelObjectDraw.ExcelRTFHeaderSetting(Rowcounter, rprcn, iPNum + RowIns, oSheet)
+                                        cExcelObjectDraw.ExcelRTFHeaderSetting(Rowcounter, HeaderFooterCol, iPNum + RowIns, oSheet)
                                     End If
                                 End If
 
@@ -733,7 +733,7 @@ Partial Module cPrintPreviewEx
 
                                 If flgFooter Then
                                     If cPublicVar.RTFFooterArray(iPNum + RowIns) <> String.Empty Then      'Footer1
-                                        cExcelObjectDraw.ExcelRTFFooterSetting(Rowcounter, rprcn, iPNum + RowIns, oSheet)
+                                        cExcelObjectDraw.ExcelRTFFooterSetting(Rowcounter, HeaderFooterCol, iPNum + RowIns, oSheet)
                                     End If
                                 End If
 
