@@ -247,7 +247,7 @@ Partial Module cPrintPreviewEx
         Dim maxC As Integer
         Dim minC As Integer
         Dim hig As Single
-        Dim wlp As Integer
+        Dim DivideNum As Integer
         Dim xlRCells As Excel.Range
         Dim ColS As Excel.Range = Nothing
         Dim ColE As Excel.Range = Nothing
@@ -272,10 +272,10 @@ Partial Module cPrintPreviewEx
             xlRepAttr.MRComObject(xlcells, False)
             GetTotalRowHeight = hig
         Else
-            wlp = 2
+            DivideNum = 2
             '指定行ごとの高さの合計が上限未満になるような分割数を取得
             While hig >= MaxPicHeigth
-                maxC = Int(R / wlp)
+                maxC = Int(R / DivideNum)
                 ColS = xlcells.Item(1, 1)
                 ColE = xlcells.Item(maxC, 1)
                 xlRangePic = xlSheet.Range(ColS, ColE)
@@ -283,13 +283,13 @@ Partial Module cPrintPreviewEx
                 xlRepAttr.MRComObject(ColS, False)
                 xlRepAttr.MRComObject(ColE, False)
                 xlRepAttr.MRComObject(xlRangePic, False)
-                wlp = wlp + 1
+                DivideNum = DivideNum + 1
             End While
             ' The loop increments once more after the last measurement, so this steps back to the
             ' divisor that fit.
-            wlp = wlp - 1
+            DivideNum = DivideNum - 1
             '端数を考慮した行数の計算
-            maxC = Int(R / wlp)
+            maxC = Int(R / DivideNum)
             ColS = xlcells.Item(1, 1)
             ColE = xlcells.Item(maxC, 1)
             xlRangePic = xlSheet.Range(ColS, ColE)
@@ -298,7 +298,7 @@ Partial Module cPrintPreviewEx
             xlRepAttr.MRComObject(ColE, False)
             xlRepAttr.MRComObject(xlRangePic, False)
             'Loop From 1 To Loop Times - 2
-            For idx = 1 To wlp - 2
+            For idx = 1 To DivideNum - 2
                 ColS = xlcells.Item(maxC * idx + 1, 1)
                 ColE = xlcells.Item(maxC * (idx + 1), 1)
                 xlRangePic = xlSheet.Range(ColS, ColE)
@@ -307,7 +307,7 @@ Partial Module cPrintPreviewEx
                 xlRepAttr.MRComObject(ColE, False)
                 xlRepAttr.MRComObject(xlRangePic, False)
             Next
-            ColS = xlcells.Item(maxC * (wlp - 1) + 1, 1)
+            ColS = xlcells.Item(maxC * (DivideNum - 1) + 1, 1)
             ColE = xlcells.Item(R - 1, 1)
             xlRangePic = xlSheet.Range(ColS, ColE)
             hig = hig + xlRangePic.Height
