@@ -12,7 +12,7 @@ Partial Module cPrintFolderExExcel97
         Dim px As Integer
         Dim i As Integer, j As Integer
         Dim k As Integer
-        Dim Kentaku As String
+        Dim PicName As String
         Dim PicHeight As Single, lLeft As Single, ltop As Single, lwidth As Single
         Dim FlagTY As Integer
         Dim TotalRow As Integer
@@ -129,8 +129,8 @@ Partial Module cPrintFolderExExcel97
                                     rowStart += 2
                                 End If
                                 'Picture
-                                Kentaku = cPublicVar.PicArray(k)
-                                If Not Kentaku = String.Empty Then
+                                PicName = cPublicVar.PicArray(k)
+                                If Not PicName = String.Empty Then
                                     ' The row passed is PreTotalRow + rowStart, so it counts from
                                     ' the top of the whole output, not this sheet. A frame with no
                                     ' picture path gets a blank cell instead.
@@ -181,8 +181,8 @@ Partial Module cPrintFolderExExcel97
                                     rowStart = rowStart + 2
                                 End If
                                 'Picture
-                                Kentaku = cPublicVar.PicArray(k)
-                                If Not Kentaku = String.Empty Then
+                                PicName = cPublicVar.PicArray(k)
+                                If Not PicName = String.Empty Then
                                     Call cPrintAttr.SetExcelSavePicInfo(Index, k, tmpTotalSheetNum, PreTotalRow + rowStart, colStart, cPrintPreviewEx.emPicW, cPrintPreviewEx.emPicH)
                                 Else
                                     Call cPrintAttr.DrawYohakuExcel97(colStart, rowStart, PageNum, k)
