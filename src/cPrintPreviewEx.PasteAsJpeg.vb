@@ -258,13 +258,13 @@ Partial Module cPrintPreviewEx
                         tmpCount = 0
 ' PasteSpecial is tried up to 10 times in all. After the tenth failure it falls through, and the
 ' count check below decides what happens.
-Ketenta:
+RetryPaste:
                         Try
                             xlSheetSelection.PasteSpecial(Format:="図 (JPEG)", Link:=False, DisplayAsIcon:=False)
                         Catch
                             tmpCount = tmpCount + 1
                             If tmpCount < 10 Then
-                                GoTo Ketenta
+                                GoTo RetryPaste
                             End If
                         End Try
                         xlBufPicture = xlSheetSelection.Pictures
