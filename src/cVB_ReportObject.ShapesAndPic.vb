@@ -411,8 +411,8 @@ Partial Module cVB_ReportObject
 
     Public Sub MetaFileSizeAdjust(ByRef pw As Single, ByRef ph As Single, ByRef ratioX As Single, ByRef ratioY As Single, ByRef FlagDPI As Boolean)
         Dim ScreenResolution, DesktopHandle, DC As Integer
-        Dim ratioDevX As Integer, ratioDevY As Integer
-        Dim TWIPSPERINCHX, TWIPSPERINCHY As Integer
+        Dim WidthMM As Integer, ScreenWidth As Integer
+        Dim ScreenHeight, HeightMM As Integer
         Dim FlagNormal As Boolean
 
         FlagNormal = IsDPINormal(ratioX, ratioY)
@@ -429,12 +429,11 @@ Partial Module cVB_ReportObject
         DesktopHandle = GetDesktopWindow()
 
         DC = GetDC(DesktopHandle)
-        ' Index 4 is HORZSIZE and index 6 is VERTSIZE, both physical sizes in millimetres,
-        ' whatever the variable names say.
-        ratioDevX = GetDeviceCaps(DC, 4)
-        TWIPSPERINCHY = GetDeviceCaps(DC, 6)
+        ' Index 4 is HORZSIZE and index 6 is VERTSIZE, both physical sizes in millimetres.
+        WidthMM = GetDeviceCaps(DC, 4)
+        HeightMM = GetDeviceCaps(DC, 6)
 
-        GetResolution(ratioDevY, TWIPSPERINCHX)
+        GetResolution(ScreenWidth, ScreenHeight)
         ' Every GetDC must be paired with ReleaseDC on the same window handle, or the device
         ' context is not given back.
         ReleaseDC(DesktopHandle, DC)
@@ -452,11 +451,11 @@ Partial Module cVB_ReportObject
             pw = pw * (1 / ratioX)
             ph = ph * (1 / ratioY)
         Else
-            ' Here / is floating-point division. ratioDevX is the width in millimetres from
-            ' GetDeviceCaps, and dividing it by 25.4 gives inches. For ratioDevY = 1920 and
-            ' ratioDevX = 508, that is 1920 / 20 = 96 per inch, and at 96 DPI ratioX = 1.0.
-            ratioX = ratioDevY / (ratioDevX / 25.4) / ScreenResolution
-            ratioY = TWIPSPERINCHX / (TWIPSPERINCHY / 25.4) / ScreenResolution
+            ' Here / is floating-point division. WidthMM is the width in millimetres from
+            ' GetDeviceCaps, and dividing it by 25.4 gives inches. For ScreenWidth = 1920 and
+            ' WidthMM = 508, that is 1920 / 20 = 96 per inch, and at 96 DPI ratioX = 1.0.
+            ratioX = ScreenWidth / (WidthMM / 25.4) / ScreenResolution
+            ratioY = ScreenHeight / (HeightMM / 25.4) / ScreenResolution
 
             pw = pw * ratioX
             ph = ph * ratioY
