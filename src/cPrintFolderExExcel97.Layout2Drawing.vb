@@ -37,18 +37,18 @@ Partial Module cPrintFolderExExcel97
         Dim sum As Integer
         Dim tmHeader As Boolean, tmTitle As Boolean, tmComment As Boolean, tmFooter As Boolean
         Dim tmWari As Boolean
-        Dim tmHeadH As Single
-        Dim tmFootH As Single
+        Dim sLeft1 As Single
+        Dim sTop1 As Single
         Dim SectionI As Integer
 
         Dim tmTotalKosu As Integer
-        Dim tmTotalSheet As Integer
+        Dim TotalCol As Integer
         Dim tmTotalRow As Integer
         Dim tmSheetRow As Integer
 
         Dim tmFlagTY As Integer
 
-        GetExcelVar(Index, SheetNo, tmSheetRow, tmTotalSheet, tmTotalRow, tmFootH, tmHeadH)
+        GetExcelVar(Index, SheetNo, tmSheetRow, TotalCol, tmTotalRow, sTop1, sLeft1)
 
         ExCopyPicScaling(emPicW, emPicH, CP)
         Dim tmPicMargin As Integer
@@ -99,7 +99,7 @@ Partial Module cPrintFolderExExcel97
         With cPrinterSetting.PrintPreviewForm.XlsReport1
 
             '頁の印刷
-            Call VBReportPageNumShowFor袋とじExcel97(cPrinterSetting.PrintPreviewForm.XlsReport1, CP, PageNum + PreTotalPageNum, GetFlagTY(PageNum), tmpTotalPageNum, tmTotalSheet, tmTotalRow)
+            Call VBReportPageNumShowFor袋とじExcel97(cPrinterSetting.PrintPreviewForm.XlsReport1, CP, PageNum + PreTotalPageNum, GetFlagTY(PageNum), tmpTotalPageNum, TotalCol, tmTotalRow)
 
             ' ExStartAddCol supplies the start row and ExStartAddRow the start column; the same
             ' pairing is used at the resets below and in the call to the reset routine, so change
@@ -121,11 +121,11 @@ Partial Module cPrintFolderExExcel97
 
                         'コメント・タイトルパーツ印刷開始行をＨｅａｄヘッダーの後にセット 
                         ExStartRow = ExStartRow + 2
-                        If tmHeadH <> 0 Then ExStartCol = ExStartCol + 1
+                        If sLeft1 <> 0 Then ExStartCol = ExStartCol + 1
                     Else
                         ' Without a header, a footer height still moves the start down one row.
-                        If tmFootH <> 0 Then ExStartRow = ExStartRow + 1
-                        If tmHeadH <> 0 Then ExStartCol = ExStartCol + 1
+                        If sTop1 <> 0 Then ExStartRow = ExStartRow + 1
+                        If sLeft1 <> 0 Then ExStartCol = ExStartCol + 1
                     End If
                     ' This keeps the section's top-left cell so that each column or row of
                     ' pictures can restart from it.
@@ -284,7 +284,7 @@ Partial Module cPrintFolderExExcel97
                 ' It moves 1 more column when there is a header height, then leaves a gap of 3
                 ' columns, or 1 for Excel save with page roll.
                 If m = 0 And tmYoko = 1 Then
-                    If tmHeadH <> 0 Then
+                    If sLeft1 <> 0 Then
                         ExStartCol = ColE(m) + 1
                     Else
                         ExStartCol = ColE(m)
@@ -331,8 +331,8 @@ Partial Module cPrintFolderExExcel97
         Dim tmComment As Boolean
         Dim tmFooter As Boolean
 
-        Dim tmHeadH As Single
-        Dim tmFootH As Single
+        Dim sLeft1 As Single
+        Dim sTop1 As Single
         Dim tmSheetRow As Integer
         Dim tmPastRowCol As Integer
         Dim tmTateNum As Integer
@@ -346,7 +346,7 @@ Partial Module cPrintFolderExExcel97
         tmTateNum = GetTateNum(PageNum)
         tmYokoNum = GetYokoNum(PageNum)
 
-        Call GetExcelVar(Index, SheetNo, tmSheetRow, tmFootH, tmHeadH)
+        Call GetExcelVar(Index, SheetNo, tmSheetRow, sTop1, sLeft1)
 
 
         Call SetColPicColTCFor袋とじ(PageNum, iPosX, iPosXT)
@@ -375,7 +375,7 @@ Partial Module cPrintFolderExExcel97
             For l = 0 To mYoko
                 For m = 0 To mTate
                     If tmHeader = True Then
-                        If tmHeadH = 0 Then
+                        If sLeft1 = 0 Then
                             eY = eY + 2
                             cPosY = cPosY + 0
                         Else
@@ -383,12 +383,12 @@ Partial Module cPrintFolderExExcel97
                             cPosY = cPosY + 1
                         End If
                     Else
-                        If tmFootH = 0 Then
+                        If sTop1 = 0 Then
                             eY = eY
                         Else
                             eY = eY + 1
                         End If
-                        If tmHeadH = 0 Then
+                        If sLeft1 = 0 Then
                             cPosY = cPosY
                         Else
                             cPosY = cPosY + 1
@@ -450,7 +450,7 @@ Partial Module cPrintFolderExExcel97
                 ' This moves right past ColE(0) for the right half, using the same 3-column or
                 ' 1-column gap as at layout.
                 If l = 0 And mYoko = 1 Then
-                    If tmHeadH <> 0 Then
+                    If sLeft1 <> 0 Then
                         cPosY = ColE(l) + 1
                     Else
                         cPosY = ColE(l)
