@@ -9,23 +9,23 @@ Partial Module cPrintFolderExExcel97
 
         '同じ行に3段配置の場合のレイアウト設定
         Dim W1, W2 As Single '作業用の写真の横幅、縦幅
-        Dim CW, TH, PCH, RH, CH As Single
+        Dim CW, TitleGap, PCH, RH, CH As Single
         Dim DummyW As Single
 
         Dim TateNum1 As Integer
         Dim FlagHeader, Title, Comment As Boolean
         Dim FlagFooter As Boolean
-        Dim HPV1, FPV1 As Integer
+        Dim HPV, FPV As Integer
         Dim UMargin, DMargin, RMargin, LMargin As Integer
         Dim Z As Single
         Dim RowCount2 As Integer
 
-        Dim HPV, FPV, PRV, PPH As Single
+        Dim HeadH, FootH, PRV, PPH As Single
         Dim PageColNum As Integer
         Dim i, j, r, s, t, tmp As Integer
         Dim tmpCol As Integer
         Dim X, Y, PY1, PY2 As Single
-        Dim TmpV, COH, W3, W4, RH2, CH2 As Single
+        Dim TitleH, COH, W3, W4, RH2, CH2 As Single
         Dim PicColNum(1), TitleColNum(1) As Integer
         Dim CntCol, CntRow, RowCount, RowCountE, RowLetter, tmpRow, MaxLineNum As Integer
         Dim spare As Single
@@ -43,10 +43,10 @@ Partial Module cPrintFolderExExcel97
         TateNum1 = cPageAttribute.GetTateNum(PageNum)
         PageColNum = cPageAttribute.GetYokoNum(PageNum)
 
-        HPV1 = cPageAttribute.GetHPV(PageNum)
-        FPV1 = cPageAttribute.GetFPV(PageNum)
+        HPV = cPageAttribute.GetHPV(PageNum)
+        FPV = cPageAttribute.GetFPV(PageNum)
         FlagTate = cPageAttribute.GetFlagTY(PageNum)
-        TH = cPageAttribute.GetPTV(PageNum)
+        TitleGap = cPageAttribute.GetPTV(PageNum)
 
         GetAlbumFolderPaperSizeEx(cPublicVar.m_FlagPaperSize, FlagTate, paperW, paperH, True)
 
@@ -55,18 +55,18 @@ Partial Module cPrintFolderExExcel97
         SetColPicColTCFor袋とじ(PageNum, PicColNum, TitleColNum)
 
         If FlagHeader Then
-            HPV = cPageAttribute.GetHeadH(PageNum) + HPV1
+            HeadH = cPageAttribute.GetHeadH(PageNum) + HPV
         Else
-            HPV = 0
+            HeadH = 0
         End If
 
         If FlagFooter Then
-            FPV = cPageAttribute.GetFootH(PageNum) + FPV1
+            FootH = cPageAttribute.GetFootH(PageNum) + FPV
             nDH = 0
         Else
-            FPV = 0
+            FootH = 0
             ' Without a footer a 1-unit bottom row is reserved instead. It is subtracted from the
-            ' height like FPV.
+            ' height like FootH.
             nDH = 1
         End If
 
@@ -135,12 +135,12 @@ Partial Module cPrintFolderExExcel97
 #End If
 
         If Title Then
-            TmpV = cPageAttribute.GetTitleH(PageNum) + TH
-            ' TmH is the title height alone. TmpV adds the gap TH, which is written as a row below
-            ' the title.
-            TmH = TmpV - TH
+            TitleH = cPageAttribute.GetTitleH(PageNum) + TitleGap
+            ' TmH is the title height alone. TitleH adds the gap TitleGap, which is written as a
+            ' row below the title.
+            TmH = TitleH - TitleGap
         Else
-            TmpV = 0
+            TitleH = 0
             TmH = 0
         End If
 
@@ -160,7 +160,7 @@ Partial Module cPrintFolderExExcel97
 
 
         '１段の写真の縦幅
-        W1 = (paperH - (TateNum1 - 1) * PRV - TateNum1 * TmpV - UMargin - DMargin - HPV - FPV - nDH) / _
+        W1 = (paperH - (TateNum1 - 1) * PRV - TateNum1 * TitleH - UMargin - DMargin - HeadH - FootH - nDH) / _
              TateNum1
         mS = W1 * cPageAttribute.GetnRatio(PageNum)    '写真の横幅
 
@@ -189,7 +189,7 @@ Partial Module cPrintFolderExExcel97
         End If
         ' Leftover height shared among the gaps between tiers. It stays 0 with one tier.
         If TateNum1 > 1 Then
-            RH = (paperH - TateNum1 * (emPicH + TmpV) - HPV - FPV - nDH - UMargin - DMargin) / (TateNum1 - 1)
+            RH = (paperH - TateNum1 * (emPicH + TitleH) - HeadH - FootH - nDH - UMargin - DMargin) / (TateNum1 - 1)
         End If
         If PageColNum > 1 Then
             CH = (paperW - LMargin - RMargin - PageColNum * (emPicW + PCH + TCW)) / (PageColNum - 1)
@@ -214,9 +214,9 @@ Partial Module cPrintFolderExExcel97
         End If
 
         If TateNum1 = 1 Then
-            ' Example: paperH 297, TmpV 10, UMargin and DMargin 7, nDH 1 and emPicH 200 give Y = 72 /
-            ' 2 = 36.
-            Y = (paperH - TmpV - UMargin - DMargin - HPV - FPV - nDH - emPicH) / 2
+            ' Example: paperH 297, TitleH 10, UMargin and DMargin 7, nDH 1 and emPicH 200 give
+            ' Y = 72 / 2 = 36.
+            Y = (paperH - TitleH - UMargin - DMargin - HeadH - FootH - nDH - emPicH) / 2
         Else
             Y = 0
         End If
@@ -229,7 +229,7 @@ Partial Module cPrintFolderExExcel97
             ' the rest is split above and below as Y.
             If TateNum1 = 2 And RH > PRV * 2 Then
                 RH2 = RH / 2
-                Y = (paperH - TateNum1 * (emPicH + TmpV) - RH2 * (TateNum1 - 1) - HPV - FPV - nDH - UMargin - DMargin) / 2
+                Y = (paperH - TateNum1 * (emPicH + TitleH) - RH2 * (TateNum1 - 1) - HeadH - FootH - nDH - UMargin - DMargin) / 2
             Else
                 RH2 = RH
             End If
@@ -416,17 +416,17 @@ Partial Module cPrintFolderExExcel97
 
                 If FlagHeader = True Then
                     If Y = 0 Then
-                        .Pos(0, CntRow, 0, CntRow).RowHeight = (HPV - HPV1) / 0.325
+                        .Pos(0, CntRow, 0, CntRow).RowHeight = (HeadH - HPV) / 0.325
                         ' The header gap row also carries the top centring offset Y.
-                        .Pos(0, CntRow + 1, 0, CntRow + 1).RowHeight = HPV1 / 0.325
+                        .Pos(0, CntRow + 1, 0, CntRow + 1).RowHeight = HPV / 0.325
                         RowCount2 = CntRow
                     Else
-                        .Pos(0, CntRow, 0, CntRow).RowHeight = (HPV - HPV1) / 0.325
+                        .Pos(0, CntRow, 0, CntRow).RowHeight = (HeadH - HPV) / 0.325
                         If Y > 10 Then '2005/03/14
                             .Pos(0, CntRow + 1, 0, CntRow + 1).RowHeight = _
-                                Int((Y + HPV1) / 0.325)
+                                Int((Y + HPV) / 0.325)
                         Else
-                            .Pos(0, CntRow + 1, 0, CntRow + 1).RowHeight = (Y + HPV1) / 0.325
+                            .Pos(0, CntRow + 1, 0, CntRow + 1).RowHeight = (Y + HPV) / 0.325
                         End If
                         RowCount2 = CntRow
                     End If
@@ -460,8 +460,8 @@ Partial Module cPrintFolderExExcel97
                 End If
                 For i = 0 To TateNum1 - 2
                     If Title = True Then
-                        .Pos(0, CntRow, 0, CntRow).RowHeight = (TmpV - TH) / 0.325
-                        .Pos(0, CntRow + 1, 0, CntRow + 1).RowHeight = TH / 0.325
+                        .Pos(0, CntRow, 0, CntRow).RowHeight = (TitleH - TitleGap) / 0.325
+                        .Pos(0, CntRow + 1, 0, CntRow + 1).RowHeight = TitleGap / 0.325
                         ' Whole comment-line rows that fit in the photo height. Example: emPicH
                         ' 128.5 and spare 15 give Int(128.5 / 4.875) = 26 rows, and the remainder
                         ' row below gets Int(395.38 - 390) = 5.
@@ -505,8 +505,8 @@ Partial Module cPrintFolderExExcel97
                     End If
                 Next
                 If Title Then
-                    .Pos(0, CntRow, 0, CntRow).RowHeight = (TmpV - TH) / 0.325
-                    .Pos(0, CntRow + 1, 0, CntRow + 1).RowHeight = TH / 0.325
+                    .Pos(0, CntRow, 0, CntRow).RowHeight = (TitleH - TitleGap) / 0.325
+                    .Pos(0, CntRow + 1, 0, CntRow + 1).RowHeight = TitleGap / 0.325
                     MaxLineNum = Int(emPicH / (spare * 0.325))
                     For r = 1 To MaxLineNum
                         '１行の高さ
@@ -555,24 +555,24 @@ Partial Module cPrintFolderExExcel97
                 If FlagFooter Then
                     If Y = 0 Then
                         '１段目の写真領域下
-                        PY1 = paperH - UMargin - DMargin - HPV - (FPV - nDH - FPV1) - _
-                              TateNum1 * (emPicH + TmpV + RH2) + RH2
-                        PY2 = FPV1
-                        If FPV1 <= PY1 Then PY2 = PY1
+                        PY1 = paperH - UMargin - DMargin - HeadH - (FootH - nDH - FPV) - _
+                              TateNum1 * (emPicH + TitleH + RH2) + RH2
+                        PY2 = FPV
+                        If FPV <= PY1 Then PY2 = PY1
                         .Pos(0, RowCount2 + 1, 0, RowCount2 + 1).RowHeight = PY2 / 0.325
 
                         ' Footer row of GetFootH height. nDH is 0 here because a footer exists.
-                        .Pos(0, RowCount2 + 2, 0, RowCount2 + 2).RowHeight = (FPV - nDH - FPV1) / 0.325
+                        .Pos(0, RowCount2 + 2, 0, RowCount2 + 2).RowHeight = (FootH - nDH - FPV) / 0.325
                         CntRow = RowCount2 + 2
                     Else
                         '２段目以降の写真の余白
                         If Y > 10 Then
-                            .Pos(0, RowCount2 + 1, 0, RowCount2 + 1).RowHeight = Int((Y + FPV1) / 0.325)
+                            .Pos(0, RowCount2 + 1, 0, RowCount2 + 1).RowHeight = Int((Y + FPV) / 0.325)
                         Else
-                            .Pos(0, RowCount2 + 1, 0, RowCount2 + 1).RowHeight = (Y + FPV1) / 0.325
+                            .Pos(0, RowCount2 + 1, 0, RowCount2 + 1).RowHeight = (Y + FPV) / 0.325
                         End If
                         '２段目以降の２段目写真領域下
-                        .Pos(0, RowCount2 + 2, 0, RowCount2 + 2).RowHeight = (FPV - nDH - FPV1) / 0.325
+                        .Pos(0, RowCount2 + 2, 0, RowCount2 + 2).RowHeight = (FootH - nDH - FPV) / 0.325
                         CntRow = RowCount2 + 2
                     End If
                     rowF(s) = CntRow
