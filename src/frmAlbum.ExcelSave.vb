@@ -16,11 +16,11 @@ Partial Public Class frmAlbum
     Sub DoExcelSave(ByVal tmpExcelPathName As String)
 
         Dim MM_PageEndNum, tmpStartNum, tmpEndNum As Integer
-        ' tmpAddedCount and tmpP4 receive the group paper sizes from GetGroupPaperSize before the
-        ' folded-form sizes are set. They are handed back to ResetGroupFolerPaperSize so each tab
-        ' gets its own size again.
-        Dim tmpAddedCount(cAlbumMultiShow.m_AlbumTabNum - 1) As Integer
-        Dim tmpP4(cAlbumMultiShow.m_AlbumTabNum - 1) As Integer
+        ' tmpFlagSelectedPaper and tmpFlagPaperSize receive the group paper sizes from
+        ' GetGroupPaperSize before the folded-form sizes are set. They are handed back to
+        ' ResetGroupFolerPaperSize so each tab gets its own size again.
+        Dim tmpFlagSelectedPaper(cAlbumMultiShow.m_AlbumTabNum - 1) As Integer
+        Dim tmpFlagPaperSize(cAlbumMultiShow.m_AlbumTabNum - 1) As Integer
 
         ' 保存したファイルパスを保存するための配列初期化
         If Not (cPrintPreviewEx.m_ExcelSavePicInfoArrayList Is Nothing) Then
@@ -198,7 +198,7 @@ Partial Public Class frmAlbum
                 cPrinterSetting.m_FlagPageFolder = False
                 cPrinterSetting.m_FlagPageRoll = True
 
-                Call cAlbum1.GetGroupPaperSize(tmpP4, tmpAddedCount)
+                Call cAlbum1.GetGroupPaperSize(tmpFlagPaperSize, tmpFlagSelectedPaper)
 
                 '袋とじフォーム用に用紙サイズを設定
                 Call cAlbum1.SetGroupFolderPaperSize()
@@ -213,14 +213,14 @@ Partial Public Class frmAlbum
                 End If
 
                 '袋とじフォーム用に保持していた用紙サイズをリセットする
-                Call cAlbum1.ResetGroupFolerPaperSize(tmpP4, tmpAddedCount)
+                Call cAlbum1.ResetGroupFolerPaperSize(tmpFlagPaperSize, tmpFlagSelectedPaper)
 
             ElseIf cPublicVar.m_FlagPageFolderExcelSave = True Then
 
                 cPrinterSetting.m_FlagPageFolder = True
                 cPrinterSetting.m_FlagPageRoll = False
 
-                Call cAlbum1.GetGroupPaperSize(tmpP4, tmpAddedCount)
+                Call cAlbum1.GetGroupPaperSize(tmpFlagPaperSize, tmpFlagSelectedPaper)
 
                 '袋とじフォーム用に用紙サイズを設定
                 Call cAlbum1.SetGroupFolderPaperSize()
@@ -235,7 +235,7 @@ Partial Public Class frmAlbum
                 End If
 
                 '袋とじフォーム用に保持していた用紙サイズをリセットする
-                Call cAlbum1.ResetGroupFolerPaperSize(tmpP4, tmpAddedCount)
+                Call cAlbum1.ResetGroupFolerPaperSize(tmpFlagPaperSize, tmpFlagSelectedPaper)
 
             End If
 
@@ -348,7 +348,7 @@ Partial Public Class frmAlbum
                         ' by the paper size swap for the folded form.
                         cPublicVar.m_GroupTabOutPut(tmpLoop2) = True
 
-                        Call cAlbum1.GetGroupPaperSize(tmpP4, tmpAddedCount)
+                        Call cAlbum1.GetGroupPaperSize(tmpFlagPaperSize, tmpFlagSelectedPaper)
 
                         '袋とじフォーム用に用紙サイズを設定
                         Call cAlbum1.SetGroupFolderPaperSize()
@@ -367,7 +367,7 @@ Partial Public Class frmAlbum
                         End If
 
                         '袋とじフォーム用に保持していた用紙サイズをリセットする
-                        Call cAlbum1.ResetGroupFolerPaperSize(tmpP4, tmpAddedCount)
+                        Call cAlbum1.ResetGroupFolerPaperSize(tmpFlagPaperSize, tmpFlagSelectedPaper)
                         cAlbum1.AlbumToolStripEnabled(True)
 
                         If cPublicVar.m_ExcelVersion = cPublicVar.EnumExcelVersion.mm_Excel2007 Then
@@ -403,7 +403,7 @@ Partial Public Class frmAlbum
                         tmpEndNum = cPrintPreviewEx.GetGroupPageNum(tmpLoop2, cPrinterSetting.vbReportOutPut.MM_ExcelSave)
                         cPublicVar.m_GroupTabOutPut(tmpLoop2) = True
 
-                        Call cAlbum1.GetGroupPaperSize(tmpP4, tmpAddedCount)
+                        Call cAlbum1.GetGroupPaperSize(tmpFlagPaperSize, tmpFlagSelectedPaper)
 
                         '袋とじフォーム用に用紙サイズを設定
                         Call cAlbum1.SetGroupFolderPaperSize()
@@ -422,7 +422,7 @@ Partial Public Class frmAlbum
                         End If
 
                         '袋とじフォーム用に保持していた用紙サイズをリセットする
-                        Call cAlbum1.ResetGroupFolerPaperSize(tmpP4, tmpAddedCount)
+                        Call cAlbum1.ResetGroupFolerPaperSize(tmpFlagPaperSize, tmpFlagSelectedPaper)
                         cAlbum1.AlbumToolStripEnabled(True)
 
                         If cPublicVar.m_ExcelVersion = cPublicVar.EnumExcelVersion.mm_Excel2007 Then
@@ -466,7 +466,7 @@ Partial Public Class frmAlbum
                 cPrinterSetting.m_FlagPageFolder = False
                 cPrinterSetting.m_FlagPageRoll = True
 
-                Call cAlbum1.GetGroupPaperSize(tmpP4, tmpAddedCount)
+                Call cAlbum1.GetGroupPaperSize(tmpFlagPaperSize, tmpFlagSelectedPaper)
 
                 '袋とじフォーム用に用紙サイズを設定
                 Call cAlbum1.SetGroupFolderPaperSize()
@@ -478,14 +478,14 @@ Partial Public Class frmAlbum
                 End If
 
                 '袋とじフォーム用に保持していた用紙サイズをリセットする
-                Call cAlbum1.ResetGroupFolerPaperSize(tmpP4, tmpAddedCount)
+                Call cAlbum1.ResetGroupFolerPaperSize(tmpFlagPaperSize, tmpFlagSelectedPaper)
 
             ElseIf cPublicVar.m_FlagPageFolderExcelSave = True Then
 
                 cPrinterSetting.m_FlagPageFolder = True
                 cPrinterSetting.m_FlagPageRoll = False
 
-                Call cAlbum1.GetGroupPaperSize(tmpP4, tmpAddedCount)
+                Call cAlbum1.GetGroupPaperSize(tmpFlagPaperSize, tmpFlagSelectedPaper)
 
                 '袋とじフォーム用に用紙サイズを設定
                 Call cAlbum1.SetGroupFolderPaperSize()
@@ -497,7 +497,7 @@ Partial Public Class frmAlbum
                 End If
 
                 '袋とじフォーム用に保持していた用紙サイズをリセットする
-                Call cAlbum1.ResetGroupFolerPaperSize(tmpP4, tmpAddedCount)
+                Call cAlbum1.ResetGroupFolerPaperSize(tmpFlagPaperSize, tmpFlagSelectedPaper)
 
             End If
 
