@@ -35,14 +35,14 @@ Partial Module cPrintPreviewEx
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim Pitch As Single
+        Dim sLeft1 As Single
         Dim wkTotalKosu As Integer
         Dim tmpPicL As Single
         Dim tmpPicT As Single
         Dim tmpPicW As Single
         Dim tmpPicH As Single
         Dim wkPicMargin As Integer
-        Dim Pitch1 As Single
+        Dim sTop1 As Single
         Dim str As String
         '見出し行がある場合
         Dim flagHead As Boolean
@@ -68,12 +68,12 @@ Partial Module cPrintPreviewEx
         Dim ColTC As Integer
         Dim tmpTitleL As Integer
         Dim tmpTitleT As Integer
-        Dim selectrow As Integer
+        Dim TotalRow As Integer
         Dim te, yo As Integer
         Dim RC As Integer
 
         '管理台帳情報の取得(一覧の空白行)
-        GetExcelVar(index, nNo, RC, selectrow, Pitch1, Pitch)
+        GetExcelVar(index, nNo, RC, TotalRow, sTop1, sLeft1)
 
         '写真倍率
         ExCopyPicScaling(emPicW, emPicH, CP)
@@ -128,18 +128,18 @@ Partial Module cPrintPreviewEx
                     End If
                     DrawHeaderOuterLine(CP, PageNum, IntWk0, 0, HFW, cPageAttribute.GetHeadH(PageNum), index, tmpTotalSheetNum, PreTotalRow)
                     ' The header uses rows 0-1, so the grid starts at row 2. Column starts at 1
-                    ' only when Pitch is nonzero.
+                    ' only when sLeft1 is nonzero.
                     row = 2
-                    If Pitch <> 0 Then
+                    If sLeft1 <> 0 Then
                         column = 1
                     End If
                 Else
-                    ' Without a header, the first row is left free only when Pitch1 is nonzero.
+                    ' Without a header, the first row is left free only when sTop1 is nonzero.
                     ' Otherwise the grid starts at row 0.
-                    If Pitch1 <> 0 Then
+                    If sTop1 <> 0 Then
                         row = 1
                     End If
-                    If Pitch <> 0 Then
+                    If sLeft1 <> 0 Then
                         column = 1
                     End If
                 End If
@@ -405,11 +405,11 @@ Partial Module cPrintPreviewEx
 
                 If flagFooter = True Then
                     If FooterArray(PageNum) <> String.Empty Then
-                        ' The footer row comes from selectrow, set by GetExcelVar, not from row.
+                        ' The footer row comes from TotalRow, set by GetExcelVar, not from row.
                         ' It stays at the same place however many rows the grid used.
-                        DrawFooterRTFText(IntWk0, selectrow - 1, PageNum, HFW, CP)
+                        DrawFooterRTFText(IntWk0, TotalRow - 1, PageNum, HFW, CP)
                     End If
-                    DrawFooterOuterLine(CP, PageNum, IntWk0, selectrow - 1, HFW, GetFootH(PageNum), index, tmpTotalSheetNum, PreTotalRow) 'キャプション外枠
+                    DrawFooterOuterLine(CP, PageNum, IntWk0, TotalRow - 1, HFW, GetFootH(PageNum), index, tmpTotalSheetNum, PreTotalRow) 'キャプション外枠
                 End If
 
             End With
@@ -440,14 +440,14 @@ Partial Module cPrintPreviewEx
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim Pitch As Single
+        Dim sLeft1 As Single
         Dim wkTotalKosu As Integer
         Dim tmpPicL As Single
         Dim tmpPicT As Single
         Dim tmpPicW As Single
         Dim tmpPicH As Single
         Dim wkPicMargin As Integer
-        Dim Pitch1 As Single
+        Dim sTop1 As Single
         Dim str As String
         '見出し行がある場合
         Dim flagHead As Boolean
@@ -473,12 +473,12 @@ Partial Module cPrintPreviewEx
         Dim ColTC As Integer
         Dim tmpTitleL As Integer
         Dim tmpTitleT As Integer
-        Dim selectrow As Integer
+        Dim TotalRow As Integer
         Dim te, yo As Integer
         Dim RC As Integer
 
         '管理台帳情報の取得(一覧の空白行)
-        GetExcelVar(index, nNo, RC, selectrow, Pitch1, Pitch)
+        GetExcelVar(index, nNo, RC, TotalRow, sTop1, sLeft1)
 
         '写真倍率
         ExCopyPicScaling(emPicW, emPicH, CP)
@@ -532,14 +532,14 @@ Partial Module cPrintPreviewEx
                     ' The header frame is drawn even when the header text is empty.
                     DrawHeaderOuterLine(CP, PageNum, IntWk0, 0, HFW, cPageAttribute.GetHeadH(PageNum), index, tmpTotalSheetNum, PreTotalRow)
                     row = 2
-                    If Pitch <> 0 Then
+                    If sLeft1 <> 0 Then
                         column = 1
                     End If
                 Else
-                    If Pitch1 <> 0 Then
+                    If sTop1 <> 0 Then
                         row = 1
                     End If
-                    If Pitch <> 0 Then
+                    If sLeft1 <> 0 Then
                         column = 1
                     End If
                 End If
@@ -749,11 +749,11 @@ Partial Module cPrintPreviewEx
 
                 If flagFooter = True Then
                     If FooterArray(PageNum) <> String.Empty Then
-                        ' The footer is placed from selectrow, independent of how many rows the
+                        ' The footer is placed from TotalRow, independent of how many rows the
                         ' grid used.
-                        DrawFooterRTFText(IntWk0, selectrow - 1, PageNum, HFW, CP)
+                        DrawFooterRTFText(IntWk0, TotalRow - 1, PageNum, HFW, CP)
                     End If
-                    DrawFooterOuterLine(CP, PageNum, IntWk0, selectrow - 1, HFW, GetFootH(PageNum), index, tmpTotalSheetNum, PreTotalRow) 'キャプション外枠
+                    DrawFooterOuterLine(CP, PageNum, IntWk0, TotalRow - 1, HFW, GetFootH(PageNum), index, tmpTotalSheetNum, PreTotalRow) 'キャプション外枠
                 End If
 
             End With
