@@ -38,14 +38,14 @@ Partial Module cPrintPreviewEx
         Dim tmpTotalKosu As Integer
         Dim TatePrint As Integer
         Dim YokoPrint As Integer
-        Dim CommentHeight As Single
-        Dim emTitleHeight As Integer
-        Dim emCommentHeight As Integer
-        Dim emHeaderRows As Integer
-        Dim emFooterRows As Integer
+        Dim sTop1 As Single
+        Dim tmpRows As Integer
+        Dim tmpCommentRows As Integer
+        Dim TotalCol As Integer
+        Dim TotalRow As Integer
 
         ' Excel貼付け用　情報取得
-        GetExcelVar(Index, nNo, emTitleHeight, emHeaderRows, emFooterRows, CommentHeight, LPCW, emCommentHeight)
+        GetExcelVar(Index, nNo, tmpRows, TotalCol, TotalRow, sTop1, LPCW, tmpCommentRows)
 
         ' Excelコピー画像の倍率
         Call ExCopyPicScaling(emPicW, emPicH, CP)
@@ -95,8 +95,8 @@ Partial Module cPrintPreviewEx
                     x1 = 1
                 End If
             Else
-                If CommentHeight <> 0 Then
-                    ' Without a header, cells start on row 1 only when CommentHeight is non-zero,
+                If sTop1 <> 0 Then
+                    ' Without a header, cells start on row 1 only when sTop1 is non-zero,
                     ' and on row 0 otherwise.
                     y2 = 1
                 End If
@@ -182,7 +182,7 @@ Partial Module cPrintPreviewEx
                         ' Keeps the picture's top-left so drawn objects can be redrawn there after
                         ' y2 has moved past the comment.
                         y3 = y2
-                        y2 = y2 + emTitleHeight + 2
+                        y2 = y2 + tmpRows + 2
 
                         ' コメント描画
                         If wFlagComment = True Then
@@ -197,7 +197,7 @@ Partial Module cPrintPreviewEx
 
                             ' The comment frame is drawn whether or not the comment has text.
                             Call DrawCommentOuterLine(CP, PageNum, ArrayNum, x, y2, TCW, CmH, emtmpRows(Index)(PageNum))
-                            y2 = y2 + emCommentHeight + 2
+                            y2 = y2 + tmpCommentRows + 2
                         End If
                         '描画オブジェクトの再描画
                         If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Then
@@ -274,7 +274,7 @@ Partial Module cPrintPreviewEx
                         y3 = y2
                         'ピクチャーの下に高さ指定のカラ行を入れてある場合、
                         ' ２行目以降にタイトル、コメントが表示できない
-                        y2 = y2 + emTitleHeight + 2
+                        y2 = y2 + tmpRows + 2
 
                         ' コメント描画
                         If wFlagComment = True Then
@@ -293,11 +293,11 @@ Partial Module cPrintPreviewEx
                         If wFlagTitle = True Then
                             ' Rolls y2 back to the top of the row so the next cell in the row
                             ' starts level with this one. This cell added 2 for the title and
-                            ' emTitleHeight + 2 for the picture. The comment block added nothing
+                            ' tmpRows + 2 for the picture. The comment block added nothing
                             ' to y2 in this ordering.
-                            y2 = y2 - (emTitleHeight + 2 + 2)
+                            y2 = y2 - (tmpRows + 2 + 2)
                         Else
-                            y2 = y2 - (emTitleHeight + 2)
+                            y2 = y2 - (tmpRows + 2)
                         End If
 
                         '描画オブジェクトの再描画
@@ -311,19 +311,19 @@ Partial Module cPrintPreviewEx
                     x = x1
                     If wFlagTitle = True Then
                         If wFlagComment = True Then
-                            ' Moves down one full cell row: 2 for the title, emTitleHeight + 2 for
-                            ' the picture and emCommentHeight + 2 for the comment. With
-                            ' emTitleHeight = 10 and emCommentHeight = 3 that is 3 + 10 + 2 + 4 =
+                            ' Moves down one full cell row: 2 for the title, tmpRows + 2 for
+                            ' the picture and tmpCommentRows + 2 for the comment. With
+                            ' tmpRows = 10 and tmpCommentRows = 3 that is 3 + 10 + 2 + 4 =
                             ' 19 rows.
-                            y2 = y2 + emCommentHeight + (emTitleHeight + 2 + 4)
+                            y2 = y2 + tmpCommentRows + (tmpRows + 2 + 4)
                         Else
-                            y2 = y2 + (emTitleHeight + 2 + 2)
+                            y2 = y2 + (tmpRows + 2 + 2)
                         End If
                     Else
                         If wFlagComment = True Then
-                            y2 = y2 + emCommentHeight + (emTitleHeight + 2 + 2)
+                            y2 = y2 + tmpCommentRows + (tmpRows + 2 + 2)
                         Else
-                            y2 = y2 + (emTitleHeight + 2)
+                            y2 = y2 + (tmpRows + 2)
                         End If
                     End If
 
@@ -332,12 +332,12 @@ Partial Module cPrintPreviewEx
             ' フッター表示
             If wFlagFooter = True Then
                 If FooterArray(PageNum) <> String.Empty Then
-                    ' The footer goes on the last row, emFooterRows - 1, in column IntWk0. The
+                    ' The footer goes on the last row, TotalRow - 1, in column IntWk0. The
                     ' header uses row 0 of the same column.
-                    Call DrawFooterRTFText(IntWk0, emFooterRows - 1, PageNum, HFW, CP)
+                    Call DrawFooterRTFText(IntWk0, TotalRow - 1, PageNum, HFW, CP)
                 End If
 
-                Call DrawFooterOuterLine(CP, PageNum, IntWk0, emFooterRows - 1, HFW, GetFootH(PageNum), Index, tmpTotalSheetNum, PreTotalRow)
+                Call DrawFooterOuterLine(CP, PageNum, IntWk0, TotalRow - 1, HFW, GetFootH(PageNum), Index, tmpTotalSheetNum, PreTotalRow)
             End If
         End With
     End Sub
@@ -371,14 +371,14 @@ Partial Module cPrintPreviewEx
         Dim tmpTotalKosu As Integer
         Dim TatePrint As Integer
         Dim YokoPrint As Integer
-        Dim CommentHeight As Single
-        Dim emTitleHeight As Integer
-        Dim emCommentHeight As Integer
-        Dim emHeaderRows As Integer
-        Dim emFooterRows As Integer
+        Dim sTop1 As Single
+        Dim tmpRows As Integer
+        Dim tmpCommentRows As Integer
+        Dim TotalCol As Integer
+        Dim TotalRow As Integer
 
         ' Excel貼付け用　情報取得
-        GetExcelVar(Index, nNo, emTitleHeight, emHeaderRows, emFooterRows, CommentHeight, LPCW, emCommentHeight)
+        GetExcelVar(Index, nNo, tmpRows, TotalCol, TotalRow, sTop1, LPCW, tmpCommentRows)
 
         ' Excelコピー画像の倍率
         Call ExCopyPicScaling(emPicW, emPicH, CP)
@@ -425,7 +425,7 @@ Partial Module cPrintPreviewEx
                     x1 = 1
                 End If
             Else
-                If CommentHeight <> 0 Then
+                If sTop1 <> 0 Then
                     y2 = 1
                 End If
                 'エクセルに貼付け時、左端に貼付けを行うための処理
@@ -485,7 +485,7 @@ Partial Module cPrintPreviewEx
                         y3 = y2
                         ' In this layout the picture comes first, followed by the title and then
                         ' the comment.
-                        y2 = y2 + emTitleHeight + 2
+                        y2 = y2 + tmpRows + 2
 
                         ' タイトルバーの描画
                         If wFlagTitle = True Then
@@ -509,7 +509,7 @@ Partial Module cPrintPreviewEx
 
                                 Call DrawCommentOuterLine(CP, PageNum, ArrayNum, x, y2, TCW, CmH, emtmpRows(Index)(PageNum))
 
-                                y2 = y2 + emCommentHeight + 2
+                                y2 = y2 + tmpCommentRows + 2
                             Else
                                 y2 = y2 + 2
                             End If
@@ -524,7 +524,7 @@ Partial Module cPrintPreviewEx
 
                                 Call DrawCommentOuterLine(CP, PageNum, ArrayNum, x, y2, TCW, CmH, emtmpRows(Index)(PageNum))
 
-                                y2 = y2 + emCommentHeight + 2
+                                y2 = y2 + tmpCommentRows + 2
                             End If
                         End If
 
@@ -587,7 +587,7 @@ Partial Module cPrintPreviewEx
                         y3 = y2
                         'ピクチャーの下に高さ指定のカラ行を入れてある場合、
                         ' ２行目以降にタイトル、コメントが表示できない
-                        y2 = y2 + emTitleHeight + 2
+                        y2 = y2 + tmpRows + 2
                         ' タイトルバーの描画
                         If wFlagTitle = True Then
                             If TitleArray(ArrayNum) <> String.Empty Then
@@ -625,17 +625,17 @@ Partial Module cPrintPreviewEx
 
                         If wFlagTitle = True Then
                             If wFlagComment = True Then
-                                ' Undoes only what this cell added: emTitleHeight + 2 for the
+                                ' Undoes only what this cell added: tmpRows + 2 for the
                                 ' picture plus the 2 added before the comment. The comment height
                                 ' itself was never added in this ordering.
-                                y2 = y2 - (emTitleHeight + 2 + 2)
+                                y2 = y2 - (tmpRows + 2 + 2)
                             Else
                                 ' With no comment, no extra 2 was added after the title, so only
                                 ' the picture advance is undone.
-                                y2 = y2 - (emTitleHeight + 2)
+                                y2 = y2 - (tmpRows + 2)
                             End If
                         Else
-                            y2 = y2 - (emTitleHeight + 2)
+                            y2 = y2 - (tmpRows + 2)
                         End If
 
                         '描画オブジェクトの再描画
@@ -649,16 +649,16 @@ Partial Module cPrintPreviewEx
                     If wFlagTitle = True Then
                         If wFlagComment = True Then
                             ' Same full-row height as the title-above layout: picture
-                            ' emTitleHeight + 2, title 2, comment emCommentHeight + 2.
-                            y2 = y2 + emCommentHeight + (emTitleHeight + 2 + 4)
+                            ' tmpRows + 2, title 2, comment tmpCommentRows + 2.
+                            y2 = y2 + tmpCommentRows + (tmpRows + 2 + 4)
                         Else
-                            y2 = y2 + (emTitleHeight + 2 + 2)
+                            y2 = y2 + (tmpRows + 2 + 2)
                         End If
                     Else
                         If wFlagComment = True Then
-                            y2 = y2 + emCommentHeight + (emTitleHeight + 2 + 2)
+                            y2 = y2 + tmpCommentRows + (tmpRows + 2 + 2)
                         Else
-                            y2 = y2 + (emTitleHeight + 2)
+                            y2 = y2 + (tmpRows + 2)
                         End If
                     End If
 
@@ -667,10 +667,10 @@ Partial Module cPrintPreviewEx
             ' フッター表示
             If wFlagFooter = True Then
                 If FooterArray(PageNum) <> String.Empty Then
-                    Call DrawFooterRTFText(IntWk0, emFooterRows - 1, PageNum, HFW, CP)
+                    Call DrawFooterRTFText(IntWk0, TotalRow - 1, PageNum, HFW, CP)
                 End If
 
-                Call DrawFooterOuterLine(CP, PageNum, IntWk0, emFooterRows - 1, HFW, GetFootH(PageNum), Index, tmpTotalSheetNum, PreTotalRow)
+                Call DrawFooterOuterLine(CP, PageNum, IntWk0, TotalRow - 1, HFW, GetFootH(PageNum), Index, tmpTotalSheetNum, PreTotalRow)
             End If
         End With
     End Sub
