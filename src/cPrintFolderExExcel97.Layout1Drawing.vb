@@ -21,19 +21,19 @@ Partial Module cPrintFolderExExcel97
 		'・備考      : なし
 		'-----------------------------------------------------------------------------------------------------------------------
 		Dim cSub As Integer, rSub As Integer, CopyPicColEnd As Integer
-		Dim PicW As Single, PicX As Single, PicY As Single, PicH As Single, TotalColSum As Integer, TotalTCSpaceRowNum As Integer
+		Dim PicW As Single, PicX As Single, PicY As Single, PicH As Single, TotalCol As Integer, TotalRow As Integer
 		Dim strImage As String
-		Dim CopyPicRowS As Integer, tmpCol As Integer, CommentMaxRowNum As Integer
+		Dim CopyPicRowS As Integer, tmpCol As Integer, tmpRows As Integer
 		Dim FlagHeader As Boolean, FlagComment As Boolean, FlagTitle As Boolean, FlagFooter As Boolean, FlagKeisen As Boolean
 		Dim TateNum As Integer, YokoNum As Integer, PicTotalKosu As Integer, FlagTY As Integer
 		Dim PicRowNum As Integer, PicMargin As Integer
 		'-----
 		Dim tmpPicRowNum As Integer
-		Dim strRowH As Single, strColW As Single
+		Dim sTop1 As Single, sLeft1 As Single
 		Dim PicColTC(1) As Integer, mColS1(1) As Integer, i_Tate As Integer, i_Yoko As Integer, PageLine As Integer
 		Dim ScoreStartRow As Integer, ScoreStartCol As Integer, StartRow As Integer, StartCol As Integer
 		'-----
-		Call cPrintPreviewEx.GetExcelVar(Index, SheetNo, CommentMaxRowNum, TotalColSum, TotalTCSpaceRowNum, strRowH, strColW)
+		Call cPrintPreviewEx.GetExcelVar(Index, SheetNo, tmpRows, TotalCol, TotalRow, sTop1, sLeft1)
 		Call cPrintAttr.ExCopyPicScaling(cPrintPreviewEx.emPicW, cPrintPreviewEx.emPicH, CP)
 		If cPageAttribute.GetPicStyle1(PageNum) <> 0 Then
 			PicMargin = cPrintAttr.PicMarginSetting(CP, cPrintPreviewEx.emPicW)
@@ -68,7 +68,7 @@ Partial Module cPrintFolderExExcel97
 			StartCol = 0 : StartRow = 1
 		End If
 		With cPrinterSetting.PrintPreviewForm.XlsReport1
-			Call VBReportPageNumShowFor袋とじExcel97(cPrinterSetting.PrintPreviewForm.XlsReport1, CP, PageNum + PreTotalPageNum, cPageAttribute.GetFlagTY(PageNum), tmpTotalPageNum, TotalColSum, TotalTCSpaceRowNum)
+			Call VBReportPageNumShowFor袋とじExcel97(cPrinterSetting.PrintPreviewForm.XlsReport1, CP, PageNum + PreTotalPageNum, cPageAttribute.GetFlagTY(PageNum), tmpTotalPageNum, TotalCol, TotalRow)
 			ScoreStartRow = StartRow
 			ScoreStartCol = StartCol
 			For rSub = 0 To tmYoko
@@ -80,10 +80,10 @@ Partial Module cPrintFolderExExcel97
 						If cPublicVar.HeaderArray(PageNum + rSub + cSub) <> String.Empty Then Call cPrintPreviewExExcel97.DrawHeaderRTFTextExcel97(cPrintFolderEx.ColS(rSub), cPrintFolderEx.RowH(cSub), PageNum + rSub + cSub, HFW, CP)
 						Call cPrintAttr.DrawHeaderLogo(CP, PageNum, cPrintFolderEx.ColS(rSub), cPrintFolderEx.RowH(cSub), HFW, cPageAttribute.GetHeadH(PageNum), False, Index, tmpTotalSheetNum, PreTotalRow)
 						ScoreStartRow = ScoreStartRow + 2
-						If strColW <> 0 Then ScoreStartCol = ScoreStartCol + 1
+						If sLeft1 <> 0 Then ScoreStartCol = ScoreStartCol + 1
 					Else
-						If strRowH <> 0 Then ScoreStartRow = ScoreStartRow + 1
-						If strColW <> 0 Then ScoreStartCol = ScoreStartCol + 1
+						If sTop1 <> 0 Then ScoreStartRow = ScoreStartRow + 1
+						If sLeft1 <> 0 Then ScoreStartCol = ScoreStartCol + 1
 					End If
 					' Saves the top-left of the picture block, so each new line of pictures
 					' restarts from it.
@@ -125,12 +125,12 @@ Partial Module cPrintFolderExExcel97
 											Call cPrintAttr.DrawLineExcel97(PageNum, PageLine, ScoreStartCol + mColS1(rSub), ScoreStartRow, CmH, TCW)
 										End If
 										Call cPrintAttr.DrawCommentOuterLineExcel97(CP, PageNum, PageLine, ScoreStartCol + mColS1(rSub), ScoreStartRow, TCW, CmH, cPrintPreviewEx.emtmpRows(Index)(SheetNo))
-										' Rows per picture: CommentMaxRowNum + 4 with title and
+										' Rows per picture: tmpRows + 4 with title and
 										' comment, + 3 with title only, + 2 otherwise. With
-										' CommentMaxRowNum 5 that is 9, 8 or 7.
-										ScoreStartRow = ScoreStartRow + CommentMaxRowNum + 2
+										' tmpRows 5 that is 9, 8 or 7.
+										ScoreStartRow = ScoreStartRow + tmpRows + 2
 									Else
-										ScoreStartRow = ScoreStartRow + CommentMaxRowNum + 3
+										ScoreStartRow = ScoreStartRow + tmpRows + 3
 									End If
 								ElseIf FlagComment Then
 									ScoreStartCol = ScoreStartCol + 2
@@ -140,9 +140,9 @@ Partial Module cPrintFolderExExcel97
 										Call cPrintAttr.DrawLineExcel97(PageNum, PageLine, ScoreStartCol + mColS1(rSub), ScoreStartRow, CmH, TCW)
 									End If
 									Call cPrintAttr.DrawCommentOuterLineExcel97(CP, PageNum, PageLine, ScoreStartCol + mColS1(rSub), ScoreStartRow, TCW, CmH, cPrintPreviewEx.emtmpRows(Index)(SheetNo))
-									ScoreStartRow = ScoreStartRow + CommentMaxRowNum + 2
+									ScoreStartRow = ScoreStartRow + tmpRows + 2
 								Else
-									ScoreStartRow = ScoreStartRow + CommentMaxRowNum + 2
+									ScoreStartRow = ScoreStartRow + tmpRows + 2
 								End If
 							Next
 							' The next column of pictures starts 2 columns right of where the last
@@ -203,12 +203,12 @@ Partial Module cPrintFolderExExcel97
 							ScoreStartCol = tmpCol
 							If FlagTitle Then
 								If FlagComment Then
-									ScoreStartRow = ScoreStartRow + CommentMaxRowNum + 4
+									ScoreStartRow = ScoreStartRow + tmpRows + 4
 								Else
-									ScoreStartRow = ScoreStartRow + CommentMaxRowNum + 3
+									ScoreStartRow = ScoreStartRow + tmpRows + 3
 								End If
 							Else
-								ScoreStartRow = ScoreStartRow + CommentMaxRowNum + 2
+								ScoreStartRow = ScoreStartRow + tmpRows + 2
 							End If
 						Next
 					End If
@@ -233,10 +233,10 @@ Partial Module cPrintFolderExExcel97
 					End If
 				Next
 				' After the left half, the cursor jumps past ColE(0), with one more column when
-				' strColW is nonzero. It then adds 3 when printing, or 1 when saving to Excel with
+				' sLeft1 is nonzero. It then adds 3 when printing, or 1 when saving to Excel with
 				' page roll.
 				If rSub = 0 And tmYoko = 1 Then
-					If strColW <> 0 Then ScoreStartCol = cPrintFolderEx.ColE(rSub) + 1 Else ScoreStartCol = cPrintFolderEx.ColE(rSub)
+					If sLeft1 <> 0 Then ScoreStartCol = cPrintFolderEx.ColE(rSub) + 1 Else ScoreStartCol = cPrintFolderEx.ColE(rSub)
 					If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Or Not cPublicVar.m_FlagPageRollExcelSave Then ScoreStartCol = ScoreStartCol + 3 Else ScoreStartCol = ScoreStartCol + 1
 				End If
 			Next
@@ -267,8 +267,8 @@ Partial Module cPrintFolderExExcel97
 		'-----------------------------------------------------------------------------------------------------------------------
 		Dim cSub As Integer, rSub As Integer, CopyPicColEnd As Integer, CopyPicRowS As Integer
 		Dim ScoreStartCol As Integer, ScoreStartRow As Integer, PicColTC(1) As Integer, mColS1(1) As Integer
-		Dim strColW As Single, strRowH As Single
-		Dim CopyPicRowLastTC As Integer, CommentMaxRowNum As Integer
+		Dim sLeft1 As Single, sTop1 As Single
+		Dim CopyPicRowLastTC As Integer, tmpRows As Integer
 		Dim FlagHeader As Boolean, FlagComment As Boolean, FlagTitle As Boolean, FlagFooter As Boolean
 		Dim TateNum As Integer, YokoNum As Integer
 		FlagHeader = cPageAttribute.GetFlagHeader(PageNum)
@@ -277,7 +277,7 @@ Partial Module cPrintFolderExExcel97
 		FlagFooter = cPageAttribute.GetFlagFooter(PageNum)
 		TateNum = cPageAttribute.GetTateNum(PageNum)
 		YokoNum = cPageAttribute.GetYokoNum(PageNum)
-		Call cPrintPreviewEx.GetExcelVar(Index, SheetNo, CommentMaxRowNum, strRowH, strColW)
+		Call cPrintPreviewEx.GetExcelVar(Index, SheetNo, tmpRows, sTop1, sLeft1)
 		'================================================
 		Call mSetPicTCPos.SetColPicColTCFor袋とじ(PageNum, PicColTC, mColS1)
 		With cPrinterSetting.PrintPreviewForm.XlsReport1
@@ -296,7 +296,7 @@ Partial Module cPrintFolderExExcel97
 			For rSub = 0 To cPrintFolderEx.mYoko
 				For cSub = 0 To cPrintFolderEx.mTate
 					If FlagHeader = True Then
-						If strColW = 0 Then
+						If sLeft1 = 0 Then
 							ScoreStartRow = ScoreStartRow + 2 : ScoreStartCol = ScoreStartCol + 2
 						Else
 							' The start column is 2 further right than in the drawing walk. That
@@ -305,9 +305,9 @@ Partial Module cPrintFolderExExcel97
 							ScoreStartRow = ScoreStartRow + 2 : ScoreStartCol = ScoreStartCol + 3
 						End If
 					Else
-						' The row stays unchanged when strRowH is 0, as in the drawing walk.
-						If strRowH = 0 Then ScoreStartRow = ScoreStartRow Else ScoreStartRow = ScoreStartRow + 1
-						If strColW = 0 Then ScoreStartCol = ScoreStartCol + 2 Else ScoreStartCol = ScoreStartCol + 3
+						' The row stays unchanged when sTop1 is 0, as in the drawing walk.
+						If sTop1 = 0 Then ScoreStartRow = ScoreStartRow Else ScoreStartRow = ScoreStartRow + 1
+						If sLeft1 = 0 Then ScoreStartCol = ScoreStartCol + 2 Else ScoreStartCol = ScoreStartCol + 3
 					End If
 					CopyPicRowS = ScoreStartRow
 					' Outer loop over YokoNum moves across columns, and the inner loop over
@@ -323,29 +323,29 @@ Partial Module cPrintFolderExExcel97
 									If rSub = 1 Or cSub = 1 Then
 										' Clears the picture column from the title row, two rows
 										' up, through the bottom of the comment box.
-										.Pos(ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow - 2, ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow + CommentMaxRowNum).Clear()
-										.Pos(ScoreStartCol + mColS1(rSub), ScoreStartRow, ScoreStartCol + mColS1(rSub), ScoreStartRow + CommentMaxRowNum).Clear()
+										.Pos(ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow - 2, ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow + tmpRows).Clear()
+										.Pos(ScoreStartCol + mColS1(rSub), ScoreStartRow, ScoreStartCol + mColS1(rSub), ScoreStartRow + tmpRows).Clear()
 									End If
-									ScoreStartRow = ScoreStartRow + CommentMaxRowNum + 2
+									ScoreStartRow = ScoreStartRow + tmpRows + 2
 								Else
 									If rSub = 1 Or cSub = 1 Then
 										' With a title and no comment, the cleared span is one row
-										' taller, to match the CommentMaxRowNum + 3 row step.
-										.Pos(ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow, ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow + CommentMaxRowNum + 1).Clear()
+										' taller, to match the tmpRows + 3 row step.
+										.Pos(ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow, ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow + tmpRows + 1).Clear()
 									End If
-									ScoreStartRow = ScoreStartRow + CommentMaxRowNum + 3
+									ScoreStartRow = ScoreStartRow + tmpRows + 3
 								End If
 							ElseIf FlagComment Then
 								If rSub = 1 Or cSub = 1 Then
-									.Pos(ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow, ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow + CommentMaxRowNum).Clear()
-									.Pos(ScoreStartCol + mColS1(rSub), ScoreStartRow, ScoreStartCol + mColS1(rSub), ScoreStartRow + CommentMaxRowNum).Clear()
+									.Pos(ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow, ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow + tmpRows).Clear()
+									.Pos(ScoreStartCol + mColS1(rSub), ScoreStartRow, ScoreStartCol + mColS1(rSub), ScoreStartRow + tmpRows).Clear()
 								End If
-								ScoreStartRow = ScoreStartRow + CommentMaxRowNum + 2
+								ScoreStartRow = ScoreStartRow + tmpRows + 2
 							Else
 								If rSub = 1 Or cSub = 1 Then
-									.Pos(ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow, ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow + CommentMaxRowNum).Clear()
+									.Pos(ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow, ScoreStartCol + PicColTC(rSub) - 2, ScoreStartRow + tmpRows).Clear()
 								End If
-								ScoreStartRow = ScoreStartRow + CommentMaxRowNum + 2
+								ScoreStartRow = ScoreStartRow + tmpRows + 2
 							End If
 						Next
 						' Same per-picture column step as the drawing walk: 4 with a title or
@@ -368,7 +368,7 @@ Partial Module cPrintFolderExExcel97
 					End If
 				Next
 				If rSub = 0 And cPrintFolderEx.mYoko = 1 Then
-					If strColW <> 0 Then ScoreStartCol = cPrintFolderEx.ColE(rSub) + 1 Else ScoreStartCol = cPrintFolderEx.ColE(rSub)
+					If sLeft1 <> 0 Then ScoreStartCol = cPrintFolderEx.ColE(rSub) + 1 Else ScoreStartCol = cPrintFolderEx.ColE(rSub)
 					If CP <> cPrinterSetting.vbReportOutPut.MM_ExcelSave Or Not cPublicVar.m_FlagPageRollExcelSave Then ScoreStartCol = ScoreStartCol + 3 Else ScoreStartCol = ScoreStartCol + 1
 				End If
 			Next
