@@ -291,13 +291,13 @@ Partial Module cPrintFolderExExcel97
         Dim PicCol(1) As Integer, TCCol(1) As Integer
         Dim ii As Integer, j As Integer, k As Integer, jj As Integer
         Dim rowEnd As Integer, colEnd As Integer
-        Dim CmtHCM As Single, tmHCM As Single
-        Dim RowH As Integer
+        Dim sTop1 As Single, sLeft1 As Single
+        Dim tmpCommentRows As Integer
         Dim RowEx As Integer
 
         Dim FlagHead As Boolean, FlagTitle As Boolean, FlagCmt As Boolean, FlagFOOT As Boolean
         Dim kmTate As Integer, kmYoko As Integer
-        Dim tmtatememo As Integer
+        Dim tmpRows As Integer
 
         FlagHead = cPageAttribute.GetFlagHeader(PageNum)
         FlagTitle = cPageAttribute.GetFlagTitle(PageNum)
@@ -305,9 +305,9 @@ Partial Module cPrintFolderExExcel97
         FlagFOOT = cPageAttribute.GetFlagFooter(PageNum)
         kmTate = cPageAttribute.GetTateNum(PageNum)
         kmYoko = cPageAttribute.GetYokoNum(PageNum)
-        ' This call takes six arguments, unlike the one in the drawing routine. Below, tmtatememo
-        ' is the picture height in rows and RowH the comment height.
-        cPrintPreviewEx.GetExcelVar(Index, SheetNo, tmtatememo, CmtHCM, tmHCM, RowH)
+        ' This call takes six arguments, unlike the one in the drawing routine. Below, tmpRows
+        ' is the picture height in rows and tmpCommentRows the comment height.
+        cPrintPreviewEx.GetExcelVar(Index, SheetNo, tmpRows, sTop1, sLeft1, tmpCommentRows)
         Call mSetPicTCPos.SetColPicColTCFor袋とじ(PageNum, PicCol, TCCol)
         With cPrinterSetting.PrintPreviewForm.XlsReport1
             For j = 0 To cPrintFolderEx.mTate
@@ -330,7 +330,7 @@ Partial Module cPrintFolderExExcel97
             For j = 0 To cPrintFolderEx.mYoko
                 For k = 0 To cPrintFolderEx.mTate
                     If FlagHead Then
-                        If tmHCM = 0.0F Then
+                        If sLeft1 = 0.0F Then
                             rowEnd = rowEnd + 2
                             colEnd = colEnd
                         Else
@@ -338,12 +338,12 @@ Partial Module cPrintFolderExExcel97
                             colEnd = colEnd + 1
                         End If
                     Else
-                        If CmtHCM = 0.0F Then
+                        If sTop1 = 0.0F Then
                             rowEnd = rowEnd
                         Else
                             rowEnd = rowEnd + 1
                         End If
-                        If tmHCM = 0.0F Then
+                        If sLeft1 = 0.0F Then
                             colEnd = colEnd
                         Else
                             colEnd = colEnd + 1
@@ -357,30 +357,30 @@ Partial Module cPrintFolderExExcel97
                                 If j = 1 Or k = 1 Then
                                     ' The row steps here must stay equal to those of the drawing
                                     ' routine, or other cells lose their formatting.
-                                    .Pos(colEnd, rowEnd + 2, colEnd, rowEnd + tmtatememo + 2).Clear()
+                                    .Pos(colEnd, rowEnd + 2, colEnd, rowEnd + tmpRows + 2).Clear()
                                     .Pos(colEnd, rowEnd, colEnd, rowEnd).Clear()
                                 End If
                                 If FlagCmt Then
-                                    rowEnd = rowEnd + tmtatememo + 4
+                                    rowEnd = rowEnd + tmpRows + 4
                                     If j = 1 Or k = 1 Then
-                                        .Pos(colEnd, rowEnd, colEnd, rowEnd + RowH).Clear()
+                                        .Pos(colEnd, rowEnd, colEnd, rowEnd + tmpCommentRows).Clear()
                                     End If
-                                    rowEnd = rowEnd + RowH + 2
+                                    rowEnd = rowEnd + tmpCommentRows + 2
                                 Else
-                                    rowEnd = rowEnd + tmtatememo + 4
+                                    rowEnd = rowEnd + tmpRows + 4
                                 End If
                             Else
                                 If j = 1 Or k = 1 Then
-                                    .Pos(colEnd, rowEnd, colEnd, rowEnd + tmtatememo).Clear()
+                                    .Pos(colEnd, rowEnd, colEnd, rowEnd + tmpRows).Clear()
                                 End If
                                 If FlagCmt Then
-                                    rowEnd = rowEnd + tmtatememo + 2
+                                    rowEnd = rowEnd + tmpRows + 2
                                     If j = 1 Or k = 1 Then
-                                        .Pos(colEnd, rowEnd, colEnd, rowEnd + RowH).Clear()
+                                        .Pos(colEnd, rowEnd, colEnd, rowEnd + tmpCommentRows).Clear()
                                     End If
-                                    rowEnd = rowEnd + RowH + 2
+                                    rowEnd = rowEnd + tmpCommentRows + 2
                                 Else
-                                    rowEnd = rowEnd + tmtatememo + 2
+                                    rowEnd = rowEnd + tmpRows + 2
                                 End If
                             End If
                         Next
@@ -403,7 +403,7 @@ Partial Module cPrintFolderExExcel97
                 Next
                 If j = 0 And cPrintFolderEx.mYoko = 1 Then
                     '2005/02/13
-                    If Not tmHCM = 0 Then
+                    If Not sLeft1 = 0 Then
                         colEnd = cPrintFolderEx.ColE(j) + 1
                     Else
                         colEnd = cPrintFolderEx.ColE(j)
