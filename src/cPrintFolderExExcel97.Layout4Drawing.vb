@@ -11,13 +11,13 @@ Partial Module cPrintFolderExExcel97
         Dim tmPicNo, WC2, WR2, MenNo, Men1, Men2 As Integer
         Dim tmPath As String
         Dim FlagFooter, FlagComment, FlagKeisen, FlagHeader, FlagTitle As Boolean
-        Dim spTotalPic, spTotalPi, tmCommentH, spTateNum, spYokoNum, TotalCol, TotalRow As Integer
-        Dim sngCH, sngCW As Single
+        Dim spTotalPic, spTotalPi, tmpCommentRows, spTateNum, spYokoNum, TotalCol, TotalRow As Integer
+        Dim sTop1, sLeft1 As Single
         Dim tmADW As Integer
-        Dim spTH As Integer
+        Dim tmpRows As Integer
         Dim PicH As Single
 
-        Call cPrintPreviewEx.GetExcelVar(Index, SheetNo, spTH, TotalCol, TotalRow, sngCH, sngCW, tmCommentH)
+        Call cPrintPreviewEx.GetExcelVar(Index, SheetNo, tmpRows, TotalCol, TotalRow, sTop1, sLeft1, tmpCommentRows)
         Call cPrintAttr.ExCopyPicScaling(cPrintPreviewEx.emPicW, cPrintPreviewEx.emPicH, CP)
         If cPageAttribute.GetPicStyle1(PageNum) <> 0 Then
             tmADW = cPrintAttr.PicMarginSetting(CP, cPrintPreviewEx.emPicW)
@@ -69,16 +69,16 @@ Partial Module cPrintFolderExExcel97
                         Call cPrintAttr.DrawHeaderLogo(CP, PageNum, cPrintFolderEx.ColS(spj), cPrintFolderEx.RowH(spi), HFW, cPageAttribute.GetHeadH(PageNum), False, Index, tmpTotalSheetNum, PreTotalRow)
 
                         ' A header takes two rows. Without a header, one row is skipped only when
-                        ' sngCH is non-zero. A column is skipped only when sngCW is non-zero.
+                        ' sTop1 is non-zero. A column is skipped only when sLeft1 is non-zero.
                         Men1 = Men1 + 2
-                        If sngCW <> 0 Then
+                        If sLeft1 <> 0 Then
                             tmPicNo = tmPicNo + 1
                         End If
                     Else
-                        If sngCH <> 0 Then
+                        If sTop1 <> 0 Then
                             Men1 = Men1 + 1
                         End If
-                        If sngCW <> 0 Then
+                        If sLeft1 <> 0 Then
                             tmPicNo = tmPicNo + 1
                         End If
                     End If
@@ -112,7 +112,7 @@ Partial Module cPrintFolderExExcel97
                                 ColP = tmPicNo
                                 RowP = Men1
 
-                                Men1 = Men1 + spTH + 2
+                                Men1 = Men1 + tmpRows + 2
 
                                 If FlagTitle Then
                                     If cPublicVar.TitleArray(tmSC) <> String.Empty Then
@@ -126,7 +126,7 @@ Partial Module cPrintFolderExExcel97
                                             Call cPrintAttr.DrawLineExcel97(PageNum, tmSC, tmPicNo, Men1, CmH, TCW)
                                         End If
                                         Call cPrintAttr.DrawCommentOuterLineExcel97(CP, PageNum, tmSC, tmPicNo, Men1, TCW, CmH, cPrintPreviewEx.emtmpRows(Index)(SheetNo))
-                                        Men1 = Men1 + tmCommentH + 2
+                                        Men1 = Men1 + tmpCommentRows + 2
                                     Else
                                         Men1 = Men1 + 2
                                     End If
@@ -138,7 +138,7 @@ Partial Module cPrintFolderExExcel97
                                             Call cPrintAttr.DrawLineExcel97(PageNum, tmSC, tmPicNo, Men1, CmH, TCW)
                                         End If
                                         Call cPrintAttr.DrawCommentOuterLineExcel97(CP, PageNum, tmSC, tmPicNo, Men1, TCW, CmH, cPrintPreviewEx.emtmpRows(Index)(SheetNo))
-                                        Men1 = Men1 + tmCommentH + 2
+                                        Men1 = Men1 + tmpCommentRows + 2
                                     End If
                                 End If
 
@@ -168,7 +168,7 @@ Partial Module cPrintFolderExExcel97
                                 ColP = tmPicNo
                                 RowP = Men1
 
-                                Men1 = Men1 + spTH + 2
+                                Men1 = Men1 + tmpRows + 2
 
                                 If FlagTitle Then
                                     If cPublicVar.TitleArray(tmSC) <> String.Empty Then
@@ -200,13 +200,13 @@ Partial Module cPrintFolderExExcel97
                                         ' Each picture in a row must leave Men1 where it started,
                                         ' so the next picture two columns right shares the row.
                                         ' The amount taken back equals what this picture added:
-                                        ' spTH + 4 with title and comment, spTH + 2 otherwise.
-                                        Men1 = Men1 - (spTH + 4)
+                                        ' tmpRows + 4 with title and comment, tmpRows + 2 otherwise.
+                                        Men1 = Men1 - (tmpRows + 4)
                                     Else
-                                        Men1 = Men1 - (spTH + 2)
+                                        Men1 = Men1 - (tmpRows + 2)
                                     End If
                                 Else
-                                    Men1 = Men1 - (spTH + 2)
+                                    Men1 = Men1 - (tmpRows + 2)
                                 End If
                             Next ll
                             tmPicNo = WC2
@@ -214,17 +214,17 @@ Partial Module cPrintFolderExExcel97
                                 If FlagComment Then
                                     ' The row heights here must equal the per-picture advance in
                                     ' the column-first branch. For example, title and comment give
-                                    ' spTH + 2 + 2 + tmCommentH + 2 = tmCommentH + spTH + 6.
-                                    ' Change both branches together.
-                                    Men1 = Men1 + tmCommentH + (spTH + 6)
+                                    ' tmpRows + 2 + 2 + tmpCommentRows + 2 =
+                                    ' tmpCommentRows + tmpRows + 6. Change both branches together.
+                                    Men1 = Men1 + tmpCommentRows + (tmpRows + 6)
                                 Else
-                                    Men1 = Men1 + (spTH + 4)
+                                    Men1 = Men1 + (tmpRows + 4)
                                 End If
                             Else
                                 If FlagComment Then
-                                    Men1 = Men1 + tmCommentH + (spTH + 4)
+                                    Men1 = Men1 + tmpCommentRows + (tmpRows + 4)
                                 Else
-                                    Men1 = Men1 + (spTH + 2)
+                                    Men1 = Men1 + (tmpRows + 2)
                                 End If
                             End If
                         Next kk
@@ -251,10 +251,10 @@ Partial Module cPrintFolderExExcel97
                     End If
                 Next spi
 
-                ' The next column of halves starts after ColE(0), one further when sngCW is
+                ' The next column of halves starts after ColE(0), one further when sLeft1 is
                 ' non-zero. Then it moves 3 more columns, or 1 for an Excel save with page roll.
                 If spj = 0 And tmYoko = 1 Then
-                    If (sngCW) Then
+                    If (sLeft1) Then
                         tmPicNo = cPrintFolderEx.ColE(spj) + 1
                     Else
                         tmPicNo = cPrintFolderEx.ColE(spj)
@@ -286,10 +286,10 @@ Partial Module cPrintFolderExExcel97
         Dim spi, spj As Integer
         Dim ColH(1), rowH(1) As Integer
         Dim kk, ll, ii, jj As Integer
-        Dim sngCH, sngCW As Single
-        Dim WR1, men1 As Integer
+        Dim sTop1, sLeft1 As Single
+        Dim WR1, tmpCommentRows As Integer
         Dim FlagFooter, FlagComment, FlagHeader, FlagTitle As Boolean
-        Dim spTH, spTateNum, spYokoNum As Integer
+        Dim tmpRows, spTateNum, spYokoNum As Integer
 
         FlagHeader = cPageAttribute.GetFlagHeader(PageNum)
         FlagTitle = cPageAttribute.GetFlagTitle(PageNum)
@@ -297,9 +297,9 @@ Partial Module cPrintFolderExExcel97
         FlagFooter = cPageAttribute.GetFlagFooter(PageNum)
         spTateNum = cPageAttribute.GetTateNum(PageNum)
         spYokoNum = cPageAttribute.GetYokoNum(PageNum)
-        ' This call has fewer arguments than the one in the layout. Here men1 receives the comment
-        ' row span used in the clears below; it is not a running row.
-        Call cPrintPreviewEx.GetExcelVar(Index, SheetNo, spTH, sngCH, sngCW, men1)
+        ' This call has fewer arguments than the one in the layout. Here tmpCommentRows receives the
+        ' comment row span used in the clears below; it is not a running row.
+        Call cPrintPreviewEx.GetExcelVar(Index, SheetNo, tmpRows, sTop1, sLeft1, tmpCommentRows)
         Call mSetPicTCPos.SetColPicColTCFor袋とじ(PageNum, ColH, rowH)
 
         With cPrinterSetting.PrintPreviewForm.XlsReport1
@@ -325,7 +325,7 @@ Partial Module cPrintFolderExExcel97
                 For ll = 0 To cPrintFolderEx.mTate
 
                     If FlagHeader Then
-                        If sngCW = 0 Then
+                        If sLeft1 = 0 Then
                             spi = spi + 2
                             spj = spj
                         Else
@@ -333,12 +333,12 @@ Partial Module cPrintFolderExExcel97
                             spj = spj + 1
                         End If
                     Else
-                        If sngCH = 0 Then
+                        If sTop1 = 0 Then
                             spi = spi
                         Else
                             spi = spi + 1
                         End If
-                        If sngCW = 0 Then
+                        If sLeft1 = 0 Then
                             spj = spj
                         Else
                             spj = spj + 1
@@ -349,12 +349,12 @@ Partial Module cPrintFolderExExcel97
                     For ii = 0 To spYokoNum - 1
                         For jj = 0 To spTateNum - 1
                             If kk = 1 Or ll = 1 Then
-                                .get_Pos(spj, spi, spj, spi + spTH).Clear()
+                                .get_Pos(spj, spi, spj, spi + tmpRows).Clear()
                             End If
 
                             If FlagTitle Then
 
-                                spi = spi + spTH + 2
+                                spi = spi + tmpRows + 2
                                 If kk = 1 Or ll = 1 Then
                                     .get_Pos(spj, spi, spj, spi).Clear()
                                 End If
@@ -362,21 +362,21 @@ Partial Module cPrintFolderExExcel97
                                 If FlagComment Then
                                     spi = spi + 2
                                     If kk = 1 Or ll = 1 Then
-                                        .get_Pos(spj, spi, spj, spi + men1).Clear()
+                                        .get_Pos(spj, spi, spj, spi + tmpCommentRows).Clear()
                                     End If
-                                    spi = spi + men1 + 2
+                                    spi = spi + tmpCommentRows + 2
 
                                 Else
                                     spi = spi + 2
                                 End If
                             ElseIf FlagComment Then
-                                spi = spi + spTH + 2
+                                spi = spi + tmpRows + 2
                                 If kk = 1 Or ll = 1 Then
-                                    .get_Pos(spj, spi, spj, spi + men1).Clear()
+                                    .get_Pos(spj, spi, spj, spi + tmpCommentRows).Clear()
                                 End If
-                                spi = spi + men1 + 2
+                                spi = spi + tmpCommentRows + 2
                             Else
-                                spi = spi + spTH + 2
+                                spi = spi + tmpRows + 2
                             End If
                         Next jj
                         spj = spj + 2
@@ -398,7 +398,7 @@ Partial Module cPrintFolderExExcel97
                 Next ll
 
                 If kk = 0 And cPrintFolderEx.mYoko = 1 Then
-                    If (sngCW) Then
+                    If (sLeft1) Then
                         spj = cPrintFolderEx.ColE(kk) + 1
                     Else
                         spj = cPrintFolderEx.ColE(kk)
