@@ -589,7 +589,7 @@ Partial Public Class frmAlbum
                             ' cDrawPicture.m_ReturnDialog, and No runs the loop again from the
                             ' version read.
                             If IsMeasureOrLeadObjectExists() = True Then
-                                cAPIFunctions.MessageBeep(&H30)
+                                cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
                                 frmExcelSaveAlarm.ShowDialog()
                                 Application.DoEvents()
                                 If cDrawPicture.m_ReturnDialog = DialogResult.No Then

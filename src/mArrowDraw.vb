@@ -162,7 +162,7 @@ Module mArrowDraw
                 End If
                 ' A solid pen of width 1 gives a closed outline exactly in tmpColor. A styled or
                 ' wider pen could leave gaps, and the border fill would leak through them.
-                PenColor = cAPIFunctions.CreatePen(0, 1, tmpColor) 'PS_SOLID
+                PenColor = cAPIFunctions.CreatePen(DRGDefine.PS_SOLID, 1, tmpColor) 'PS_SOLID
                 hOldPen = cAPIFunctions.SelectObject(pHDC, PenColor)
                 Call cAPIFunctions.MoveToEx(pHDC, CInt(X2), CInt(Y2), arrowPoint)
                 Call cAPIFunctions.LineTo(pHDC, CInt(arrowSrcX), CInt(arrowSrcY))
@@ -295,7 +295,7 @@ Module mArrowDraw
                 Else
                     tmpColor = emLineColor
                 End If
-                PenColor = cAPIFunctions.CreatePen(0, 1, tmpColor) 'PS_SOLID
+                PenColor = cAPIFunctions.CreatePen(DRGDefine.PS_SOLID, 1, tmpColor) 'PS_SOLID
                 hOldPen = cAPIFunctions.SelectObject(pHDC, PenColor)
                 Call cAPIFunctions.MoveToEx(pHDC, CInt(X1), CInt(Y1), arrowPoint)
                 Call cAPIFunctions.LineTo(pHDC, CInt(arrowSrcX), CInt(arrowSrcY))

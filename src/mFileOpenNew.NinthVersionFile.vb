@@ -59,7 +59,7 @@ Partial Module mFileOpenNew
             ' A failed file read reports DataReadFault. A failure while parsing the lines reports
             ' AnyReason instead.
             m_intErrorNo = ErrorFaultNO.DataReadFault
-            Call cAPIFunctions.MessageBeep(48)
+            Call cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             frmErrorDialog.ShowDialog()
             Application.DoEvents()
 
@@ -411,7 +411,7 @@ Partial Module mFileOpenNew
             cAlbumLayout.m_FlagDraw = False
             frmAlbum.Cursor = Cursors.Default
             m_intErrorNo = ErrorFaultNO.AnyReason
-            Call cAPIFunctions.MessageBeep(48)
+            Call cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             frmErrorDialog.ShowDialog()
             Application.DoEvents()
 

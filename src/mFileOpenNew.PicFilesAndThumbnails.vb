@@ -591,7 +591,7 @@ Partial Module mFileOpenNew
 
         TotalKosu = cPageAttribute.GetTotalKosu(m_TotalpageNum)
 
-        CompressionMode = 4
+        CompressionMode = HALFTONE
         At1 = New cPublicVar.BITMAPINFO
         Try
             At1.Initialize()

@@ -68,7 +68,7 @@ Module mFileOpenOlder
             frmAlbum.Cursor = Cursors.Default
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.DataReadFault
             'ビープ音を発する
-            cAPIFunctions.MessageBeep(48)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             'エラーダイアログを表示する
             frmErrorDialog.ShowDialog()
             ' Lets queued window messages run after the dialog closes and before control returns
@@ -489,7 +489,7 @@ Module mFileOpenOlder
             frmAlbum.Cursor = Cursors.Default
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.AnyReason
             'ビープ音を発する
-            cAPIFunctions.MessageBeep(48)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             'エラーダイアログを表示する
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
@@ -557,7 +557,7 @@ Module mFileOpenOlder
             frmAlbum.Cursor = Cursors.Default
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.DataReadFault
             'ビープ音を発する
-            cAPIFunctions.MessageBeep(48)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             'エラーダイアログを表示する
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
@@ -857,7 +857,7 @@ Module mFileOpenOlder
             frmAlbum.Cursor = Cursors.Default
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.AnyReason
             'ビープ音を発する
-            cAPIFunctions.MessageBeep(48)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             'エラーダイアログを表示する
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
@@ -923,7 +923,7 @@ Module mFileOpenOlder
             frmAlbum.Cursor = Cursors.Default
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.DataReadFault
             'ビープ音を発する
-            cAPIFunctions.MessageBeep(48)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             'エラーダイアログを表示する
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
@@ -1216,7 +1216,7 @@ Module mFileOpenOlder
             frmAlbum.Cursor = Cursors.Default
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.AnyReason
             'ビープ音を発する
-            cAPIFunctions.MessageBeep(48)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             'エラーダイアログを表示する
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
@@ -1280,7 +1280,7 @@ Module mFileOpenOlder
             frmAlbum.Cursor = Cursors.Default
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.DataReadFault
             'ビープ音を発する
-            cAPIFunctions.MessageBeep(48)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             'エラーダイアログを表示する
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
@@ -1600,7 +1600,7 @@ Module mFileOpenOlder
             frmAlbum.Cursor = Cursors.Default
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.AnyReason
             'ビープ音を発する
-            cAPIFunctions.MessageBeep(48)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             'エラーダイアログを表示する
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()

@@ -386,7 +386,7 @@ Module mFileOpenOldest
             ' This catches, for example, a file that ends before a section's count is reached, or
             ' a slot count outside the Short range.
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.DataReadFault
-            cAPIFunctions.MessageBeep(&H30)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
             Return 0
@@ -666,7 +666,7 @@ Module mFileOpenOldest
             frmAlbum.Cursor = Cursors.Default
 
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.AnyReason
-            cAPIFunctions.MessageBeep(&H30)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
             Return 0
@@ -849,7 +849,7 @@ Module mFileOpenOldest
             frmAlbum.Cursor = Cursors.Default
 
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.DataReadFault
-            cAPIFunctions.MessageBeep(&H30)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
             Return 0
@@ -1047,7 +1047,7 @@ Module mFileOpenOldest
             frmAlbum.Cursor = Cursors.Default
 
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.AnyReason
-            cAPIFunctions.MessageBeep(&H30)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
             Return 0
@@ -1201,7 +1201,7 @@ Module mFileOpenOldest
             frmAlbum.Cursor = Cursors.Default
 
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.DataReadFault
-            cAPIFunctions.MessageBeep(&H30)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
             Return 0
@@ -1392,7 +1392,7 @@ Module mFileOpenOldest
             frmAlbum.Cursor = Cursors.Default
 
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.AnyReason
-            cAPIFunctions.MessageBeep(&H30)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
             Return 0
@@ -1521,7 +1521,7 @@ Module mFileOpenOldest
             cAlbumLayout.m_FlagDraw = False
             frmAlbum.Cursor = Cursors.Default
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.DataReadFault
-            cAPIFunctions.MessageBeep(&H30)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
             Return 0
@@ -1718,7 +1718,7 @@ Module mFileOpenOldest
             frmAlbum.Cursor = Cursors.Default
 
             m_intErrorNo = mFileOpenNew.ErrorFaultNO.AnyReason
-            cAPIFunctions.MessageBeep(&H30)
+            cAPIFunctions.MessageBeep(cAPIFunctions.MB_ICONEXCLAMATION)
             frmErrorDialog.ShowDialog()
             System.Windows.Forms.Application.DoEvents()
             Return 0

@@ -216,7 +216,7 @@ Module mLeadDraw
 		Call cAPIFunctions.SetTextColor(pHDC, emFontColor)
 		
 		'バックカラーの設定（背景透過）
-		Call cAPIFunctions.SetBkMode(pHDC, 1)
+		Call cAPIFunctions.SetBkMode(pHDC, cAPIFunctions.TRANSPARENT)
 		
 		'マッピングモードの設定
 		Call cAPIFunctions.SetMapMode(pHDC, DRGDefine.MM_TEXT)
@@ -307,7 +307,7 @@ Module mLeadDraw
         Call cAPIFunctions.SetRect(textRect, 0, 0, 10, 10)
         ' Format 1024 is DT_CALCRECT, which measures without drawing. Callers halve the width of
         ' "あ" to get one half-width column.
-        result = cAPIFunctions.DrawTextExLong(pHDC, "あ", textLength, textRect, 1024, 0)
+        result = cAPIFunctions.DrawTextExLong(pHDC, "あ", textLength, textRect, cAPIFunctions.DT_CALCRECT, 0)
         charSize.Width = textRect.intRight - textRect.intLeft
         charSize.Height = textRect.intBottom - textRect.intTop
 

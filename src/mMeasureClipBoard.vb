@@ -888,8 +888,8 @@ Module mMeasureClipBoard
         sf = New StringFormat
         strStyle = Drawing.FontStyle.Regular
 
-        arrowwidth = cAPIFunctions.GetSystemMetrics(45)
-        arrowHeight = cAPIFunctions.GetSystemMetrics(46)
+        arrowwidth = cAPIFunctions.GetSystemMetrics(cAPIFunctions.SM_CXEDGE)
+        arrowHeight = cAPIFunctions.GetSystemMetrics(cAPIFunctions.SM_CYEDGE)
 
         Dim PC1x, PC1y, PC2x, PC2y As Single
         Dim lineWeight As Single

@@ -402,10 +402,10 @@ JumpText:
         cAPIFunctions.SetTextColor(pHDC, FontColor)
 
         'テキストの背景モードを設定
-        cAPIFunctions.SetBkMode(pHDC, 1)
+        cAPIFunctions.SetBkMode(pHDC, cAPIFunctions.TRANSPARENT)
 
         'マッピングモードをセット 最重要
-        cAPIFunctions.SetMapMode(pHDC, 1)
+        cAPIFunctions.SetMapMode(pHDC, cAPIFunctions.MM_TEXT)
         'フォント作成
         hFont = cAPIFunctions.CreateFont( _
                 CInt(fHeight), _
