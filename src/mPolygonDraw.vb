@@ -235,7 +235,7 @@ Module mPolygonDraw
 	Private Sub DrawPolygonArrowHead(ByVal g As Graphics, ByVal cObject As cPolygon, ByVal Xorg As Single, ByVal Yorg As Single, ByVal tmpPageScale As Single, ByVal emPenStyle As cPenStyle, ByVal emLineWeight As Single)
 		' Each end is reduced to a pair of page points, (X1,Y1) and (X2,Y2), and drawn by a
 		' separate GDIPlusDrawArrowHead call.
-		Dim FlagUWERIGHT As Boolean
+		Dim FlagVerify As Boolean
 		Dim tmpIndex1 As Integer
 		Dim X1 As Single
         Dim Y1 As Single
@@ -245,7 +245,7 @@ Module mPolygonDraw
 		Dim it As mArrowObject.ArrowHead
 		Dim LineColor As Color
 		'矢印を描画するのは輪郭のみのためFALSEにする
-		FlagUWERIGHT = False
+		FlagVerify = False
 		
         Dim PX As Single, PY As Single
 
@@ -318,7 +318,7 @@ Module mPolygonDraw
             it.tmEndArrowHeadSize = .EndArrowHeadSize
         End With
         Call GDIPlusDrawArrowHead(g, it, emLineWeight, LineColor, emPenStyle, tmpPageScale, X1, Y1, X2, Y2, _
-                                    FlagUWERIGHT)
+                                    FlagVerify)
 
         Dim tmp2 As Vector2f
         If cObject.PolyLineType = EnumPolyLineType.mm_LineTypePolyLine Then
@@ -382,7 +382,7 @@ Module mPolygonDraw
             it.tmEndArrowHeadSize = .EndArrowHeadSize
         End With
         Call GDIPlusDrawArrowHead(g, it, emLineWeight, LineColor, emPenStyle, tmpPageScale, X1, Y1, X2, Y2, _
-                                    FlagUWERIGHT)
+                                    FlagVerify)
 
     End Sub
 	
