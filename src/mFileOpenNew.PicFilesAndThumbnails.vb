@@ -578,8 +578,8 @@ Partial Module mFileOpenNew
         Dim At1 As cPublicVar.BITMAPINFO
         Dim HandArea1 As Integer
         Dim ArrayBuffer As Integer
-        Dim PrebBuf As Integer
-        Dim PrebBrush As Integer
+        Dim PrevBuf As Integer
+        Dim PrevBrush As Integer
         Dim retInteger As Integer
         Dim retBlt As Integer
         Dim CompressionMode As Integer
@@ -613,7 +613,7 @@ Partial Module mFileOpenNew
             If retInteger = 0 Then
                 If TmpHandle <> 0 Then
                     MemDC1 = CreateCompatibleDC(Ctl1Handle)
-                    PrebBuf = SelectObject(MemDC1, TmpHandle)
+                    PrevBuf = SelectObject(MemDC1, TmpHandle)
 
                     'ビットマップ
                     Call GetBitmapObject(TmpHandle, Marshal.SizeOf(GetType(cPublicVar.BitmapEx)), bmpEx)
@@ -633,9 +633,9 @@ Partial Module mFileOpenNew
                         ' The whole thumbnail is filled with RGB(224, 224, 224) first. Any area
                         ' not covered by the scaled picture keeps this color.
                         MamezuAreaBrushHandle = CreateSolidBrush(RGB(224, 224, 224))
-                        PrebBrush = SelectObject(TmpMemDC, MamezuAreaBrushHandle)
+                        PrevBrush = SelectObject(TmpMemDC, MamezuAreaBrushHandle)
                         Call FillRect(TmpMemDC, ImgRect, MamezuAreaBrushHandle)
-                        Call SelectObject(TmpMemDC, PrebBrush)
+                        Call SelectObject(TmpMemDC, PrevBrush)
                         Call DeleteObject(MamezuAreaBrushHandle)
 
                         ' Mode 4 is HALFTONE. GDI requires the brush origin to be reset after
@@ -651,7 +651,7 @@ Partial Module mFileOpenNew
                         Call DeleteDC(TmpMemDC)
                     End If
 
-                    Call SelectObject(MemDC1, PrebBuf)
+                    Call SelectObject(MemDC1, PrevBuf)
                     Call DeleteDC(MemDC1)
                     Call DeleteObject(TmpHandle)
 
