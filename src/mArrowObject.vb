@@ -644,7 +644,7 @@ Module mArrowObject
     ''' </summary>
     Private Sub MeasuredSingleArrowMove(ByVal Index As Integer, ByVal pHDC As Integer, ByVal pX As Double, ByVal pY As Double, _
     ByVal Xorg As Double, ByVal Yorg As Double, ByVal tmpPageScale As Double)
-        Dim PointSmell As Point
+        Dim PrevPoint As Point
         Dim neighborArrowLine As cLine = Nothing
 
         Dim ArrowLineL4 As cLine = Nothing
@@ -725,7 +725,7 @@ Module mArrowObject
             ' The old pen is selected back before DeleteObject, because a pen still selected into
             ' a DC must not be deleted.
             hPenOld = cAPIFunctions.SelectObject(pHDC, hPen)
-            cAPIFunctions.MoveToEx(pHDC, CInt(pOldX), CInt(pOldY), PointSmell)
+            cAPIFunctions.MoveToEx(pHDC, CInt(pOldX), CInt(pOldY), PrevPoint)
             cAPIFunctions.LineTo(pHDC, CInt(pNewX), CInt(pNewY))
             cAPIFunctions.SelectObject(pHDC, hPenOld)
             cAPIFunctions.DeleteObject(hPen)
@@ -754,7 +754,7 @@ Module mArrowObject
             Dim hPen As Int32, hPenOld As Int32
             hPen = cAPIFunctions.CreatePen(2, 1, cAlbum2.FromColor(System.Drawing.Color.Black))
             hPenOld = cAPIFunctions.SelectObject(pHDC, hPen)
-            cAPIFunctions.MoveToEx(pHDC, CInt(pOldX), CInt(pOldY), PointSmell)
+            cAPIFunctions.MoveToEx(pHDC, CInt(pOldX), CInt(pOldY), PrevPoint)
             cAPIFunctions.LineTo(pHDC, CInt(pNewX), CInt(pNewY))
 
             cAPIFunctions.SelectObject(pHDC, hPenOld)
