@@ -168,12 +168,12 @@ Module mLeadDraw
         Dim maxRowInt As Integer
 
         'ビュー上の回転した座標を求める
-        Dim Rotate_Renamed As Double
-		Rotate_Renamed = VerifyLeadAngle(objClass.Angle, objClass.FlagLineShow)
+        Dim LeadAngle As Double
+		LeadAngle = VerifyLeadAngle(objClass.Angle, objClass.FlagLineShow)
 
 		' CreateFont escapement is in tenths of a degree, and the radian angle is negated for it.
 		' For example, π/6 gives -300, which becomes 3300 below.
-		fAngle = CInt((-1 * Rotate_Renamed * 180 / Math.PI) * 10)
+		fAngle = CInt((-1 * LeadAngle * 180 / Math.PI) * 10)
 		
 		'文字列を取得
 		strText = objClass.strText
@@ -256,7 +256,7 @@ Module mLeadDraw
                 lpViewY = lpTextPointF.Y + (CSng(maxRowInt) * (pRow - 1) * lpViewBaseSize.Height) - pY
                 '****************************************************************
 
-                Call mArrowObject.RotateXY(lpViewX, lpViewY, Rotate_Renamed, lpBaseX, lpBaseY)
+                Call mArrowObject.RotateXY(lpViewX, lpViewY, LeadAngle, lpBaseX, lpBaseY)
 				' Rotated about (pX, pY), then moved back to page coordinates.
 				lpViewX = lpBaseX + pX
 				lpViewY = lpBaseY + pY

@@ -116,13 +116,13 @@ Module mLeadObject
 
         Dim lpTextRectF As System.Drawing.RectangleF
         Dim pX1, pY1, pX2, pY2 As Single
-        Dim Rotate_Renamed As Double
+        Dim LeadAngle As Double
         Dim pX3, pY3 As Single
         Dim RET As Single
         Dim RETY As Single
 
         'ビュー上の回転した座標を求める
-        Rotate_Renamed = VerifyLeadAngle(objClass.Angle, objClass.FlagLineShow)
+        LeadAngle = VerifyLeadAngle(objClass.Angle, objClass.FlagLineShow)
 
         lpTextRectF = objClass.GetTextRectF(tmpPageScale)
         ' Adds 1 unit above and below, so the height grows by 2 while the width is unchanged.
@@ -137,19 +137,19 @@ Module mLeadObject
         pY3 = Yorg + (objClass.PY2 * tmpPageScale)
 
         '１点目を求める
-        Call mArrowObject.RotateXY(pX1 - pX3, pY1 - pY3, Rotate_Renamed, RET, RETY)
+        Call mArrowObject.RotateXY(pX1 - pX3, pY1 - pY3, LeadAngle, RET, RETY)
         lpPointF(0).X = RET + pX3
         lpPointF(0).Y = RETY + pY3
 
-        Call mArrowObject.RotateXY(pX2 - pX3, pY1 - pY3, Rotate_Renamed, RET, RETY)
+        Call mArrowObject.RotateXY(pX2 - pX3, pY1 - pY3, LeadAngle, RET, RETY)
         lpPointF(1).X = RET + pX3
         lpPointF(1).Y = RETY + pY3
 
-        Call mArrowObject.RotateXY(pX2 - pX3, pY2 - pY3, Rotate_Renamed, RET, RETY)
+        Call mArrowObject.RotateXY(pX2 - pX3, pY2 - pY3, LeadAngle, RET, RETY)
         lpPointF(2).X = RET + pX3
         lpPointF(2).Y = RETY + pY3
 
-        Call mArrowObject.RotateXY(pX1 - pX3, pY2 - pY3, Rotate_Renamed, RET, RETY)
+        Call mArrowObject.RotateXY(pX1 - pX3, pY2 - pY3, LeadAngle, RET, RETY)
         lpPointF(3).X = RET + pX3
         lpPointF(3).Y = RETY + pY3
 
@@ -217,14 +217,14 @@ Module mLeadObject
         If objClass Is Nothing Then Exit Sub
 
         Dim lpTextRectF As System.Drawing.RectangleF
-        Dim Rotate_Renamed As Double
+        Dim LeadAngle As Double
         Dim pX1, pY1, pX2, pY2 As Single
         Dim pX4, pY4 As Single
         Dim RET As Single
         Dim RETY As Single
 
         'ビュー上の回転した座標を求める
-        Rotate_Renamed = VerifyLeadAngle(objClass.Angle, objClass.FlagLineShow)
+        LeadAngle = VerifyLeadAngle(objClass.Angle, objClass.FlagLineShow)
 
         lpTextRectF = GetVirtualTextRectF(objClass, tmpPageScale, pX, pY)
         lpTextRectF.Inflate(0, 1)
@@ -238,19 +238,19 @@ Module mLeadObject
         '記憶域に登録
         pX4 = pX
         pY4 = pY
-        Call mArrowObject.RotateXY(pX1 - pX4, pY1 - pY4, Rotate_Renamed, RET, RETY)
+        Call mArrowObject.RotateXY(pX1 - pX4, pY1 - pY4, LeadAngle, RET, RETY)
         lpPointF(0).X = RET + pX
         lpPointF(0).Y = RETY + pY
 
-        Call mArrowObject.RotateXY(pX2 - pX4, pY1 - pY4, Rotate_Renamed, RET, RETY)
+        Call mArrowObject.RotateXY(pX2 - pX4, pY1 - pY4, LeadAngle, RET, RETY)
         lpPointF(1).X = RET + pX
         lpPointF(1).Y = RETY + pY
 
-        Call mArrowObject.RotateXY(pX2 - pX4, pY2 - pY4, Rotate_Renamed, RET, RETY)
+        Call mArrowObject.RotateXY(pX2 - pX4, pY2 - pY4, LeadAngle, RET, RETY)
         lpPointF(2).X = RET + pX
         lpPointF(2).Y = RETY + pY
 
-        Call mArrowObject.RotateXY(pX1 - pX4, pY2 - pY4, Rotate_Renamed, RET, RETY)
+        Call mArrowObject.RotateXY(pX1 - pX4, pY2 - pY4, LeadAngle, RET, RETY)
         lpPointF(3).X = RET + pX
         lpPointF(3).Y = RETY + pY
 
@@ -320,13 +320,13 @@ Module mLeadObject
 
         Dim lpTextRectF, lpTextRectF2 As System.Drawing.RectangleF
         Dim pX1, pY1, pX2, pY2 As Single
-        Dim Rotate_Renamed As Double
+        Dim LeadAngle As Double
         Dim pX3, pY3 As Single
         Dim RET As Single
         Dim RETY As Single
 
         'ビュー上の回転した座標を求める
-        Rotate_Renamed = VerifyLeadAngle(objClass.Angle, objClass.FlagLineShow)
+        LeadAngle = VerifyLeadAngle(objClass.Angle, objClass.FlagLineShow)
 
         lpTextRectF = objClass.GetTextRectF(1)
         ' Inflates 1 unit on every side at scale 1, before the 85 percent narrowing. For example,
@@ -346,19 +346,19 @@ Module mLeadObject
         pY3 = Yorg + (objClass.PY2 * tmpPageScaleY)
 
         '１点目を求める
-        Call mArrowObject.RotateXY(pX1 - pX3, pY1 - pY3, Rotate_Renamed, RET, RETY)
+        Call mArrowObject.RotateXY(pX1 - pX3, pY1 - pY3, LeadAngle, RET, RETY)
         lpPointF(0).X = RET + pX3
         lpPointF(0).Y = RETY + pY3
 
-        Call mArrowObject.RotateXY(pX2 - pX3, pY1 - pY3, Rotate_Renamed, RET, RETY)
+        Call mArrowObject.RotateXY(pX2 - pX3, pY1 - pY3, LeadAngle, RET, RETY)
         lpPointF(1).X = RET + pX3
         lpPointF(1).Y = RETY + pY3
 
-        Call mArrowObject.RotateXY(pX2 - pX3, pY2 - pY3, Rotate_Renamed, RET, RETY)
+        Call mArrowObject.RotateXY(pX2 - pX3, pY2 - pY3, LeadAngle, RET, RETY)
         lpPointF(2).X = RET + pX3
         lpPointF(2).Y = RETY + pY3
 
-        Call mArrowObject.RotateXY(pX1 - pX3, pY2 - pY3, Rotate_Renamed, RET, RETY)
+        Call mArrowObject.RotateXY(pX1 - pX3, pY2 - pY3, LeadAngle, RET, RETY)
         lpPointF(3).X = RET + pX3
         lpPointF(3).Y = RETY + pY3
 
