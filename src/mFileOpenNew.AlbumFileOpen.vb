@@ -8,7 +8,7 @@ Partial Module mFileOpenNew
         ' Returns 1 on success. It returns 0 when the file cannot be opened, a loader is cancelled
         ' or any exception occurs, and 2 for a wrong file type, title or unsupported version.
         Dim Title As String = String.Empty
-        Dim foo As System.Drawing.Graphics
+        Dim ScreenGraphics As System.Drawing.Graphics
         Dim strKAKUTYOSI As String
         Dim strAlbumExt As String, strAlbumDataExt As String
         Dim CurrentIndex As Integer
@@ -44,9 +44,9 @@ Partial Module mFileOpenNew
         m_SavedDPI = 0
         ' The screen DPI is read from a temporary Graphics object, which is disposed at once.
         ' m_SavedDPI is cleared so the loader can fill it from the file.
-        foo = frmAlbum.CreateGraphics
-        m_PresentDPI = foo.DpiX
-        foo.Dispose()
+        ScreenGraphics = frmAlbum.CreateGraphics
+        m_PresentDPI = ScreenGraphics.DpiX
+        ScreenGraphics.Dispose()
         frmAlbum.ChangeIndex = 0
 
         ' Clears the selected name and change index for each of the m_AlbumTabNum groups, so
