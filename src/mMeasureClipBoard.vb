@@ -897,7 +897,7 @@ Module mMeasureClipBoard
         Dim penStyle As mObjectCommon.cPenStyle
 
         Dim ss As String
-        Dim GorS As mYokoTextBoxObject.EnumOrientation
+        Dim TextOrientation As mYokoTextBoxObject.EnumOrientation
 
 
         With objClass
@@ -905,7 +905,7 @@ Module mMeasureClipBoard
             strName = GetFontNameArray(.RectFontName)
             strSize = .RectFontSize
             strColor = mObjectDraw.retColor(.RectFontColorIndex)
-            GorS = .Orientation
+            TextOrientation = .Orientation
 
             ' Applies the same margin shift as the other objects, with the box given by PL, pt, pW
             ' and pH.
@@ -977,7 +977,7 @@ Module mMeasureClipBoard
 
         Dim f As Font = Nothing
         sb = New SolidBrush(cAlbum2.ToColor(strColor))
-        Select Case GorS
+        Select Case TextOrientation
             Case mYokoTextBoxObject.EnumOrientation.mm_Horizontal
                 f = New Font(strName, strSize, strStyle)
                 g.DrawString(ss, f, sb, nR, sf)
