@@ -794,7 +794,7 @@ Partial Public Class frmExcelSave
         yline = OptSeparate.Top + OptSeparate.Height + 2
         xEnd = CheckMargin.Left - XHissen
         YEnd = CheckMargin.Top + (CheckMargin.Height / 2)
-        e.Graphics.DrawLine(Pen1, xEnd, yline, CSng(xEnd), YEnd)
+        e.Graphics.DrawLine(Pen1, xEnd, yline, xEnd, YEnd)
 
         yline = CheckMargin.Top + (CheckMargin.Height / 2)
         Xline = CheckMargin.Left - 5
