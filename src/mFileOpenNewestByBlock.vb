@@ -113,12 +113,12 @@ Module mFileOpenNewestByBlock
    ''' </summary>
    Public Function OpenVersionTwelfthFile(ByVal VerName As String, ByVal tmpAlbumPath As String, ByVal tmpAlbumFolderPath As String, ByVal CP As Boolean) As Integer
       Dim tmpFolderPath As String = tmpAlbumFolderPath
-      Dim kana As String
+      Dim strKAKUTYOSI As String
 
 
       Dim RetCode As Integer
       '■■■2006.7.25フォルダの読み込み時に飾り枠フォルダが読み込まれてしまう不具合に対応
-      kana = cAlbum1.GetKAKUTYOSI(tmpAlbumPath)    '■■■2008.4.22, 2008.4.27修正
+      strKAKUTYOSI = cAlbum1.GetKAKUTYOSI(tmpAlbumPath)    '■■■2008.4.22, 2008.4.27修正
       Dim GroupKosu As Integer
       Dim strGroupName As String = String.Empty
       Dim SATUEIBIFLag As Boolean
