@@ -1,9 +1,7 @@
 Public Class frmNetworkAvailableNoticeShow
 
     Private Sub PicIcon_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles PicIcon.Paint
-        Dim g As Graphics
-        g = e.Graphics
-        cAlbum1.DrawExclamationIcon(g)
+        cAlbum1.DrawExclamationIcon(e.Graphics)
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click

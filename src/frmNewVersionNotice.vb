@@ -17,9 +17,7 @@ Public Class frmNewVersionNotice
     End Sub
 
     Private Sub PicIcon_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles PicIcon.Paint
-        Dim g As Graphics
-        g = e.Graphics
-        cAlbum1.DrawExclamationIcon(g)
+        cAlbum1.DrawExclamationIcon(e.Graphics)
     End Sub
 
     Private Sub btnLater_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLater.Click
