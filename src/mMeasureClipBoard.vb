@@ -239,9 +239,7 @@ Module mMeasureClipBoard
             ' The circle's diameter equals the head length, so LL is the radius around the end
             ' point.
             LL = GetEndArrowHeadLength(tmpArrowHead, emLineWeight, Zoom) / 2
-            Dim classrectF As RectangleF
-            classrectF = New RectangleF(X2 - LL, Y2 - LL, 2 * LL, 2 * LL)
-            g.FillEllipse(Cb, classrectF)
+            g.FillEllipse(Cb, New RectangleF(X2 - LL, Y2 - LL, 2 * LL, 2 * LL))
 
         End If
         Cp.Dispose()
@@ -301,9 +299,7 @@ Module mMeasureClipBoard
             g.FillPolygon(Cb, tPoint)
         ElseIf tmpArrowHead.tmBeginArrowHeadStyle = EnumArrowHeadStyle.mm_Circle Then
             D = GetBeginArrowHeadLength(tmpArrowHead, emLineWeight, 1) / 2
-            Dim classrectF As RectangleF
-            classrectF = New RectangleF(X1 - D, Y1 - D, 2 * D, 2 * D)
-            g.FillEllipse(Cb, classrectF)
+            g.FillEllipse(Cb, New RectangleF(X1 - D, Y1 - D, 2 * D, 2 * D))
         End If
         cp.Dispose()
         Cb.Dispose()
