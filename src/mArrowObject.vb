@@ -212,7 +212,7 @@ Module mArrowObject
         ElseIf Y1 > Y2 Then
             Theta = 0
         Else
-            Theta = 3.1415926532
+            Theta = cPublicVar.pai
         End If
         RotateXY(XX1, YY1, Theta, XX2, YY2)
         ArrowHeadX = XX2
@@ -265,7 +265,7 @@ Module mArrowObject
         ElseIf Y2 > Y1 Then
             Theta = 0
         Else
-            Theta = 3.1415926532
+            Theta = cPublicVar.pai
         End If
         RotateXY(XX1, YY1, Theta, XX2, YY2)
         ArrowHeadX = XX2
@@ -296,7 +296,7 @@ Module mArrowObject
         ElseIf Y2 > Y1 Then
             Theta = 0
         Else
-            Theta = 3.1415926532
+            Theta = cPublicVar.pai
         End If
         ' (±5, 0) turned by Theta is perpendicular to the line, so the hit area is a band 10
         ' pixels wide along the whole line. Line weight and page scale play no part.
@@ -539,7 +539,7 @@ Module mArrowObject
         ElseIf Y2 > Y1 Then
             Angle = 0
         Else
-            Angle = 3.1415926532
+            Angle = cPublicVar.pai
         End If
 
         ' The circle is split into π/8 (22.5°) sectors, so DirectionCode runs 0 to 16, with 0 and
@@ -578,7 +578,7 @@ Module mArrowObject
         ElseIf Y2 > Y1 Then
             Angle = 0
         Else
-            Angle = 3.1415926532
+            Angle = cPublicVar.pai
         End If
 
         Delta = 0.39269908165
@@ -1080,7 +1080,7 @@ Module mArrowObject
         ElseIf Y2 > Y1 Then
             Theta = 0
         Else
-            Theta = 3.1415926532
+            Theta = cPublicVar.pai
         End If
 
         ' π/12 (15°) steps. K runs 0 to 24, rounded half to even by CInt.

@@ -213,7 +213,7 @@ Module mMeasureClipBoard
             Ye2 = Y2 + Ye2
 
             LL = CSng(Sqrt((Xe1 - X2) * (Xe1 - X2) + (Ye1 - Y2) * (Ye1 - Y2)))
-            LL = CSng(LL * Cos(3.1415926532 / 6))
+            LL = CSng(LL * Cos(cPublicVar.pai / 6))
 
             d = CSng(Sqrt((X2 - X1) * (X2 - X1) + (Y2 - Y1) * (Y2 - Y1)))
             Dim classX, classY As Single
