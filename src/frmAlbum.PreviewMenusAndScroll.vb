@@ -428,12 +428,12 @@ Partial Public Class frmAlbum
 		If mFileOpenNew.m_FlagAlbumSaveOrOpenBusy Then Exit Sub
 		On Error Resume Next
 		ChangeIndex = ChangeIndex + 1
-		If ChangeIndex >= 6 Then
+		If ChangeIndex >= cPublicVar.m_MaxChangeIndex Then
 			拡大ToolStripButton1.Enabled = False
 		End If
 		' A step past 6 is undone and nothing is redrawn, so 6 stays the maximum. Step 5 goes to 6
 		' and redraws, while 6 goes to 7 and back to 6.
-		If ChangeIndex > 6 Then
+		If ChangeIndex > cPublicVar.m_MaxChangeIndex Then
 			ChangeIndex = ChangeIndex - 1
 			Exit Sub
 		End If
@@ -456,7 +456,7 @@ Partial Public Class frmAlbum
 		If ChangeIndex <= 0 Then
 			縮小ToolStripButton1.Enabled = False
 		End If
-		If ChangeIndex < 6 Then
+		If ChangeIndex < cPublicVar.m_MaxChangeIndex Then
 			拡大ToolStripButton1.Enabled = True
 		End If
 		ToolStrip1.Refresh()
