@@ -1,6 +1,6 @@
 Imports IxvoRia
 
-' Opening an album (job 2) turns each title, comment and name that was stored as RTF (text that
+' Opening an album turns each title, comment and name that was stored as RTF (text that
 ' Shift-JIS can't hold) back into plain text through a RichTextBoxEx.
 Public Class ControlsTests
 

@@ -4,7 +4,7 @@ Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
 Imports NPOI.XSSF.UserModel
 
-' Job 8 (save the album as Excel) through the toolbar button: frmExcelSave → the save dialog → the
+' Saving the album as Excel through the toolbar button: frmExcelSave → the save dialog → the
 ' page layout written by VB-Report (stand-in) → pictures and ruled lines added through the Excel
 ' stand-in → "Excelへ保存しました". App Paths\excel.exe decides the engine (GetExcelVersion).
 Public Class ExcelJobTests

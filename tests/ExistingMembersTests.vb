@@ -1,7 +1,7 @@
 Imports IxvoRia
 
 ' Rules of members written into existing modules that printing rests on: the total-page "n" in the
-' page-number format (jobs 5, 7, 8) and the full-width test that lays out the text of leaders.
+' page-number format and the full-width test that lays out the text of leaders.
 Public Class ExistingMembersTests
 
     <Fact>

@@ -1,6 +1,6 @@
 Imports IxvoRia
 
-' The layout table behind every page of an album (job 2): with no RayoutSettings.ini, or a damaged
+' The layout table behind every page of an album: with no RayoutSettings.ini, or a damaged
 ' one, it is written out from My.Resources.RayoutSettings and read back, and then every style,
 ' sheet and paper gives a page its pictures. Sheets 0 to 5 hold 1, 2, 3, 4, 6 and 8 pictures.
 Public Class LayoutSettingsTests

@@ -1,6 +1,6 @@
 Imports IxvoRia
 
-' Jobs 5, 6, 7 and 22: print preview, the preview window, printing and aborting from the progress bar,
+' Print preview, the preview window, printing and aborting from the progress bar,
 ' with the album open as the program opens it and the program's dialogs answered as a user would
 ' (Answers, by form name, through ProgramFixture.Answer). The printer stand-in keeps each job as
 ' $HOME/printer/<n>.ps and a line "<n>.ps TAB printer TAB title TAB options" in jobs.txt.

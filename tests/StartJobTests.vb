@@ -2,8 +2,8 @@ Imports System.ComponentModel
 Imports System.Reflection
 Imports IxvoRia
 
-' Jobs 2-4 (opening an album from the dialog, by drag & drop, from the command line), 9-12 (help,
-' version, home page, exit), 21 (start-up notices) and 23 (crash handler), through the main window.
+' Opening an album (from the dialog, by drag & drop, from the command line), help, version, home
+' page, exit, the start-up notices and the crash handler, through the main window.
 Public Class StartJobTests
 
     Private Shared Sub Raise(ByVal c As Object, ByVal method As String, ByVal e As EventArgs)

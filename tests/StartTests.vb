@@ -1,6 +1,6 @@
 Imports IxvoRia
 
-' Jobs 1 and 4: the program starts to its empty window, and an album given to it opens at its
+' The program starts to its empty window, and an album given to it opens at its
 ' first page with the pictures, titles and comments of that page.
 Public Class StartTests
 

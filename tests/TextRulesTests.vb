@@ -1,6 +1,6 @@
 Imports IxvoRia
 
-' Rules on album text that opening an album (job 2) rests on: a title or comment is kept as plain
+' Rules on album text that opening an album rests on: a title or comment is kept as plain
 ' text only when it encodes in Shift-JIS without the rejected codes; otherwise it is kept as RTF.
 Public Class TextRulesTests
 

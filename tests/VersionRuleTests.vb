@@ -1,6 +1,6 @@
 Imports IxvoRia
 
-' The version rule behind every branch of opening an album (job 2: the ProVer2.11.69 gate and the
+' The version rule behind every branch of opening an album (the ProVer2.11.69 gate and the
 ' loader ranges) and of reading the layout settings: both ends included, "Ver" before "ProVer".
 Public Class VersionRuleTests
 

@@ -1,7 +1,7 @@
 Imports System.Reflection
 Imports IxvoRia
 
-' Jobs 13-20: turning pages, page layouts, zoom, scrolling, group tabs, the page-view strip, the
+' Turning pages, page layouts, zoom, scrolling, group tabs, the page-view strip, the
 ' window size and the tag menu, driven through frmAlbum's own handlers on albums made from the
 ' test album.
 Public Class ViewJobTests
@@ -121,7 +121,7 @@ Public Class ViewJobTests
         Return cPublicVar.m_PageNumL & "/" & cPublicVar.m_TotalpageNum & " " & f.ExTitle(0).Text
     End Function
 
-    ' Job 13: |< < > >|, PgDn/End/Home/Ctrl+→ and the wheel over a page turn the page and redraw it;
+    ' |< < > >|, PgDn/End/Home/Ctrl+→ and the wheel over a page turn the page and redraw it;
     ' nothing moves past the first or the last page.
     <Fact>
     Public Sub TurnPages_ButtonsKeysAndWheel()
@@ -155,7 +155,7 @@ Public Class ViewJobTests
         Assert.Equal(5, cPublicVar.m_PageNumL)
     End Sub
 
-    ' Job 13: page number + Enter (clamped to the pages), the slide bar with its live preview, its
+    ' Page number + Enter (clamped to the pages), the slide bar with its live preview, its
     ' end buttons and the page-view thumbnails.
     <Fact>
     Public Sub TurnPages_PageNumberSlideBarAndPageView()
@@ -191,7 +191,7 @@ Public Class ViewJobTests
         Assert.Equal("3/5 タイトル5", Shown(f))
     End Sub
 
-    ' Job 13: in the two-page layout a click on a page's margin or on a binding strip turns back
+    ' In the two-page layout a click on a page's margin or on a binding strip turns back
     ' (left) or forward (right); a click on the picture area does not.
     <Fact>
     Public Sub TurnPages_MarginAndBindingStripInTwoPages()
@@ -210,7 +210,7 @@ Public Class ViewJobTests
         Assert.Equal(1, cPublicVar.m_PageNumL)
     End Sub
 
-    ' Job 14: 2頁 shows pages side by side from page 1, 見開き shows spreads from the cover position
+    ' 2頁 shows pages side by side from page 1, 見開き shows spreads from the cover position
     ' (page 0, an even page count) and 1頁 goes back, all pictures kept.
     <Fact>
     Public Sub PageLayout_OnePageTwoPagesAndSpreads()
@@ -237,7 +237,7 @@ Public Class ViewJobTests
         Assert.Equal(Enumerable.Range(1, 10).Select(Function(k) "p" & k & ".jpg"), cPublicVar.PicArray.Skip(1))
     End Sub
 
-    ' Job 14: in 2頁 with layout style 4 (photo, gap, title, comment) the right page lays out its
+    ' In 2頁 with layout style 4 (photo, gap, title, comment) the right page lays out its
     ' photos and titles as the left page does.
     <Fact>
     Public Sub PageLayout_TwoPagesInStyle4LayOutBothPagesAlike()
@@ -271,7 +271,7 @@ Public Class ViewJobTests
         Assert.False(f.PagePanel(1).Visible Or f.txtRightPageNum.Visible)
     End Sub
 
-    ' Job 15: 拡大/縮小 step the zoom 0..6 (the buttons disable at the ends), Ctrl+wheel does the
+    ' 拡大/縮小 step the zoom 0..6 (the buttons disable at the ends), Ctrl+wheel does the
     ' same, 全体表示 goes back to the whole page.
     <Fact>
     Public Sub Zoom_ButtonsCtrlWheelAndWholePage()
@@ -319,7 +319,7 @@ Public Class ViewJobTests
         Assert.True(f.縮小ToolStripButton1.Enabled)
     End Sub
 
-    ' Job 15: a picture too wide for its frame fills the frame's width at every zoom step, not only
+    ' A picture too wide for its frame fills the frame's width at every zoom step, not only
     ' on the whole page.
     <Fact>
     Public Sub Zoom_WidePictureFillsTheFrameWidth()
@@ -335,7 +335,7 @@ Public Class ViewJobTests
         Assert.Equal(0.0F, cPublicVar.ExPichBitmap(0).pL)
     End Sub
 
-    ' Job 16: on a zoomed page the scroll bars and Shift+wheel move the page, its strip and its number.
+    ' On a zoomed page the scroll bars and Shift+wheel move the page, its strip and its number.
     <Fact>
     Public Sub Scroll_ZoomedPage()
         Dim f = OpenBig(2)
@@ -354,7 +354,7 @@ Public Class ViewJobTests
         Assert.Equal(1, cPublicVar.m_PageNumL)
     End Sub
 
-    ' Job 17: another group's tab shows that group's pages; coming back shows the first group at
+    ' Another group's tab shows that group's pages; coming back shows the first group at
     ' the page it was left on.
     <Fact>
     Public Sub GroupTab_ShowsThatGroupAndKeepsThePage()
@@ -373,7 +373,7 @@ Public Class ViewJobTests
         Assert.Same(f.TabControl2.TabPages(0), f.PageBackPanel.Parent)
     End Sub
 
-    ' Job 18: the page-view button folds the strip to its slide bar and back; the row selector
+    ' The page-view button folds the strip to its slide bar and back; the row selector
     ' switches between 5 and 3 thumbnails. The first album shown turns the strip on with its
     ' row selector.
     <Fact>
@@ -407,7 +407,7 @@ Public Class ViewJobTests
         Assert.Equal({False, True, True}, f.PicPageView.Take(3).Select(Function(v) v.Visible))
     End Sub
 
-    ' Job 19: a new window size lays the page out again to fit; closing keeps the window's place
+    ' A new window size lays the page out again to fit; closing keeps the window's place
     ' and size in the settings.
     <Fact>
     Public Sub Window_ResizeLaysOutAgainAndClosingKeepsTheBounds()
@@ -442,7 +442,7 @@ Public Class ViewJobTests
         Assert.True(f.PicTag(0).Visible)
     End Sub
 
-    ' Job 20: the tag's context menu makes every tag small or standard and redraws them.
+    ' The tag's context menu makes every tag small or standard and redraws them.
     <Fact>
     Public Sub TagMenu_MakesAllTagsSmallOrStandard()
         Dim f = OpenBig(2, 1, True)
