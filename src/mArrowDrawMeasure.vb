@@ -83,8 +83,8 @@ Module mArrowDrawMeasure
             mMeasure = mMeasureObject.colMeasure(Index).Item(MeasureObjNum.ToString)
             mArrow = mArrowObject.colArrow(Index).Item(ArrowObjNum.ToString)
         Else
-            mMeasure = cAlbumObjectDraw.m_colMeasure(Index).Item(((PicNum - 1) * 1000 + MeasureObjNum).ToString)
-            mArrow = cAlbumObjectDraw.m_colArrow(Index).Item(((PicNum - 1) * 1000 + ArrowObjNum).ToString)
+            mMeasure = cAlbumObjectDraw.m_colMeasure(Index).Item(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + MeasureObjNum).ToString)
+            mArrow = cAlbumObjectDraw.m_colArrow(Index).Item(((PicNum - 1) * cAlbumObjectArray.ObjectNumPerPic + ArrowObjNum).ToString)
         End If
         If mMeasure Is Nothing OrElse mArrow Is Nothing Then Exit Sub
         If mMeasure.FlagDrawMeasure = False Then Exit Sub
