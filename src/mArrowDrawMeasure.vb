@@ -140,7 +140,7 @@ Module mArrowDrawMeasure
                                                         cAPIFunctions.OUT_DEFAULT_PRECIS, cAPIFunctions.CLIP_DEFAULT_PRECIS, cAPIFunctions.DEFAULT_QUALITY, 0, FontName)
         Dim oldFont As Integer = cAPIFunctions.SelectObject(pHDC, hFont)
         cAPIFunctions.SetTextColor(pHDC, FontColor)
-        cAPIFunctions.SetBkMode(pHDC, 1)
+        cAPIFunctions.SetBkMode(pHDC, cAPIFunctions.TRANSPARENT)
         Dim p As Point = TurnPoint(TextPos.X, TextPos.Y, X1, Y1, angle)
         cPictureShow.TextOut(pHDC, p.X, p.Y, info.strMeasure, info.strMeasure.Length)
         cAPIFunctions.SelectObject(pHDC, oldFont)

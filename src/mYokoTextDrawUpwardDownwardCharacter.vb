@@ -24,7 +24,7 @@ Module mYokoTextDrawUpwardDownwardCharacter
                                                         cAPIFunctions.OUT_DEFAULT_PRECIS, cAPIFunctions.CLIP_DEFAULT_PRECIS, cAPIFunctions.DEFAULT_QUALITY, 0, FontFaceName)
         Dim oldFont As Integer = cAPIFunctions.SelectObject(pHDC, hFont)
         cAPIFunctions.SetTextColor(pHDC, FontColor)
-        cAPIFunctions.SetBkMode(pHDC, 1)
+        cAPIFunctions.SetBkMode(pHDC, cAPIFunctions.TRANSPARENT)
 
         Dim lines() As String = strText.Split(New String() {vbCrLf}, StringSplitOptions.None)
         Dim boxW As Integer = lpRect.intRight - lpRect.intLeft
