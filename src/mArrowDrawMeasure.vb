@@ -95,7 +95,7 @@ Module mArrowDrawMeasure
         Dim FontName As String = mFontName.GetFontNameArray(mArrow.RectFontName)
         Dim FontHeight As Single = mArrow.RectFontSize * tmpPageScale * cPublicVar.CPointToPixelY
         If FontHeight < 2 * cPublicVar.CPointToPixelY Then FontHeight = 2 * cPublicVar.CPointToPixelY
-        Dim FontWeight As Integer = If(mArrow.RectFontBold, 700, 400)
+        Dim FontWeight As Integer = If(mArrow.RectFontBold, DRGDefine.FW_BOLD, DRGDefine.FW_NORMAL)
         Dim FontColor As Integer = mObjectDraw.retColor(mArrow.RectFontColorIndex)
         Dim BackColor As Integer = mObjectDraw.retColor(mArrow.BackColorIndex)
 
