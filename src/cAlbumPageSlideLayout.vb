@@ -86,7 +86,7 @@ Module cAlbumPageSlideLayout
                 Yoko = cPublicVar.mUserYoko
         End Select
         ' 幅 / 高さ（横置きは逆）
-        Dim Ratio As Single = If(cPageAttribute.GetFlagTY(PageNum) = 0, Yoko / Tate, Tate / Yoko)
+        Dim Ratio As Single = If(cPageAttribute.GetFlagTY(PageNum) = cPublicVar.emFlagPage.Tate, Yoko / Tate, Tate / Yoko)
         Dim W As Single = AreaH * Ratio
         Dim H As Single = AreaH
         If W > AreaW Then

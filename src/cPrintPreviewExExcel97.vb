@@ -18,7 +18,7 @@ Module cPrintPreviewExExcel97
     ''' </summary>
     Public Sub SetVBReportPaperSizeExcel97(ByVal tmpFlagPaperSize As Integer, ByVal tmFlagTY As Integer)
         Dim Orientation As Report.ENUM_ORIENTATION = Report.ENUM_ORIENTATION.PORTRAIT
-        If tmFlagTY = 0 Then Orientation = Report.ENUM_ORIENTATION.LANDSCAPE
+        If tmFlagTY = cPublicVar.emFlagPage.Tate Then Orientation = Report.ENUM_ORIENTATION.LANDSCAPE
         With cPrinterSetting.PrintPreviewForm.XlsReport1
             Select Case tmpFlagPaperSize
                 Case cPublicVar.PaperSize.PaperA4
