@@ -581,8 +581,7 @@ Namespace XlsxReportLib
                     s.ShapeType = d.ShapeType
                 Case RptKind.Text
                     Dim t As New XSSFRichTextString(d.Text)
-                    Dim f As XSSFFont = DirectCast(Font(d.FontName, d.FontPoint, d.Bold, d.Underline, d.TextColor), XSSFFont)
-                    t.ApplyFont(f)
+                    t.ApplyFont(Font(d.FontName, d.FontPoint, d.Bold, d.Underline, d.TextColor))
                     s.SetText(t)
                     s.WordWrap = d.Wrap
                     s.VerticalAlignment = If(d.VAlign = 1, VerticalAlignment.Top, If(d.VAlign = 2, VerticalAlignment.Center, VerticalAlignment.Bottom))
