@@ -1,8 +1,8 @@
 Imports IxvoRia
 
-' Rules of members written into existing modules that printing rests on: the total-page "n" in the
-' page-number format and the full-width test that lays out the text of leaders.
-Public Class ExistingMembersTests
+' Rules that printing rests on: the total-page "n" in the page-number format and the full-width
+' test that lays out the text of leaders.
+Public Class PrintTextRulesTests
 
     <Fact>
     Public Sub PageNumberFormat_NBecomesTheLastPageNumberCountedFromTheStartNumber()
