@@ -250,7 +250,7 @@ Module cAlbumObjectDraw
         Dim X2 As Single = Xorg + obj.PX2 * tmpPageScale
         Dim Y2 As Single = Yorg + obj.PY2 * tmpPageScale
         Dim r As Single = mBracketsObject.GetR(X1, Y1, X2, Y2)
-        If obj.BackColorIndex <> -1 Then
+        If obj.BackColorIndex <> mObjectCommon.PMColor.mm_TRANSPARENT Then
             Using br As SolidBrush = mObjectCommon.GetAlphaBlendSolidBrush(obj.FlagAlphaBlend, mObjectDraw.retColor(obj.BackColorIndex), obj.AlphaBlendPercent)
                 g.FillRectangle(br, X1, Y1, X2 - X1, Y2 - Y1)
             End Using

@@ -124,7 +124,7 @@ Module mArrowDrawMeasure
 
         Dim pts() As Point = {TurnPoint(r.Left, r.Top, X1, Y1, angle), TurnPoint(r.Right, r.Top, X1, Y1, angle), _
                               TurnPoint(r.Right, r.Bottom, X1, Y1, angle), TurnPoint(r.Left, r.Bottom, X1, Y1, angle)}
-        If BackColor <> -1 Then
+        If BackColor <> mObjectCommon.PMColor.mm_TRANSPARENT Then
             Dim hPen As Integer = mObjectCommon.SetPenStyle(mObjectCommon.cPenStyle.mm_PS_NULL, 1, BackColor)
             Dim hBrush As Integer = cAPIFunctions.CreateSolidBrush(BackColor)
             Dim oldPen As Integer = cAPIFunctions.SelectObject(pHDC, hPen)
