@@ -96,7 +96,7 @@ Public Class ReportTests
         cPublicVar.CoverItemIndex(1) = 1
         Dim path As String = IO.Path.Combine(dir, "表紙.xls")
         With cPrinterSetting.PrintPreviewForm.XlsReport1
-            .Start.Create(CType(2000, Report.ENUM_VERSION))
+            .Start.Create(Report.ENUM_VERSION.VERSION_2000)
             .Page.Begin("sheet1", "1")
             cPrintAttr.PrintCoverDrawExcel97()
             .Page.End()
