@@ -18,7 +18,7 @@ Public Class ReportTests
         If cPrinterSetting.PrintPreviewForm Is Nothing Then cPrinterSetting.PrintPreviewForm = New frmPreview
         mFontName.SetFontNameArray()
         cPrintAttr.SetExcelColPointAndRowFactorAndColfactor()
-        cPublicVar.m_FlagPaperSize = 0
+        cPublicVar.m_FlagPaperSize = cPublicVar.PaperSize.PaperA4
         cPublicVar.FlagCoverPrintOrientation = 0
         cPrinterSetting.m_FlagPageRoll = False
         For i As Integer = 0 To 9
