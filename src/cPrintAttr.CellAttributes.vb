@@ -128,8 +128,8 @@ Partial Module cPrintAttr
     ' Style1 が Off なら描かない、On なら四方、ほかはブロックの下辺だけ
     Private Sub DrawBlockOuterLine(ByVal CellCol As Integer, ByVal CellRow As Integer, ByVal BlockW As Single, ByVal BlockH As Single, _
                                    ByVal Style1 As Integer, ByVal Style2 As Integer, ByVal ColorIndex As Integer)
-        Dim Ｗ As Integer = CInt((Int(BlockW / cPrintPreviewEx.ColPoint) * cPrintPreviewEx.ColFactor + (-0.003785141 * BlockW + 0.070303366)) * CMillToTwipX)
-        Dim Ｈ As Integer = CInt(BlockH / 0.325 * cPrintPreviewEx.RowFactor * CMillToTwipX)
+        Dim Ｗ As Integer = CInt((Int(BlockW / cPrintPreviewEx.ColPoint) * cPrintPreviewEx.ColFactor + (cPrintPreviewEx.Adash * BlockW + cPrintPreviewEx.Bdash)) * CMillToTwipX)
+        Dim Ｈ As Integer = CInt(BlockH / cPrintPreviewEx.RowPoint * cPrintPreviewEx.RowFactor * CMillToTwipX)
         Dim RGBColor As Integer = GetAlbumRGBColor(ColorIndex)
         Dim LineStyle As Integer
         Dim Weight As Integer
@@ -191,8 +191,8 @@ Partial Module cPrintAttr
             cPrintPreviewEx.m_ExcelSaveFooterLogoInfoArrayList.Add(mExcelSaveFooterLogoInfo)
             Exit Sub
         End If
-        Ｗ = Int(FooterW / cPrintPreviewEx.ColPoint) * cPrintPreviewEx.ColFactor + (-0.003785141 * FooterW + 0.070303366)
-        Ｈ = (FooterH / 0.325 * cPrintPreviewEx.RowFactor)
+        Ｗ = Int(FooterW / cPrintPreviewEx.ColPoint) * cPrintPreviewEx.ColFactor + (cPrintPreviewEx.Adash * FooterW + cPrintPreviewEx.Bdash)
+        Ｈ = (FooterH / cPrintPreviewEx.RowPoint * cPrintPreviewEx.RowFactor)
 
         'オリジナル画像のサイズ（ミリ）から、ロゴの高さに合わせた幅を求める
         Call GetBitmapObject(cPrintPreviewEx.FooterLogoPicture.Handle, System.Runtime.InteropServices.Marshal.SizeOf(GetType(cPublicVar.BitmapEx)), bm)
