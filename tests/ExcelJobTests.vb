@@ -122,13 +122,12 @@ Public Class ExcelJobTests
     <Fact>
     Public Sub FoldedSaveOfLayout2_WritesEachCommentRightOfItsPicture()
         Dim alm = MakeTestAlbum()
-        Dim sjis = Text.Encoding.GetEncoding("shift_jis")
-        Dim alb = IO.Path.Combine(IO.Path.GetDirectoryName(alm), "01テスト.alb")
-        Dim lines = IO.File.ReadAllLines(alb, sjis)
-        lines(Array.IndexOf(lines, "画面設定") + 1) = "True"      ' FlagTYArray: down the columns first
-        Dim info = Array.IndexOf(lines, "レイアウト情報設定")
-        lines(info + 1) = "1" : lines(info + 4) = "1"              ' both pages: layout style 2
-        IO.File.WriteAllText(alb, String.Join(vbCrLf, lines) & vbCrLf, sjis)
+        EditAlbumFile(IO.Path.Combine(IO.Path.GetDirectoryName(alm), "01テスト.alb"),
+                      Sub(lines)
+                          lines(Array.IndexOf(lines, "画面設定") + 1) = "True"      ' FlagTYArray: down the columns first
+                          Dim info = Array.IndexOf(lines, "レイアウト情報設定")
+                          lines(info + 1) = "1" : lines(info + 4) = "1"              ' both pages: layout style 2
+                      End Sub)
         OpenAlbum(alm)
         Dialogs.Clear()
 

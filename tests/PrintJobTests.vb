@@ -193,10 +193,13 @@ Public Class PrintJobTests
     <Fact>
     Public Sub AbortAtThePdfNoticeKeepsTheAlbumsPageCount()
         Dim alm = ViewJobTests.MakeBigAlbum(2)
-        Dim alb = IO.Path.Combine(IO.Path.GetDirectoryName(alm), "01テスト.alb")
-        Dim sjis = Text.Encoding.GetEncoding("shift_jis")
         Dim blank = {"p3.jpg", "p4.jpg", "タイトル3", "タイトル4", "コメント3", "コメント4"}
-        IO.File.WriteAllText(alb, String.Join(vbCrLf, IO.File.ReadAllLines(alb, sjis).Select(Function(l) If(blank.Contains(l), "", l))) & vbCrLf, sjis)
+        EditAlbumFile(IO.Path.Combine(IO.Path.GetDirectoryName(alm), "01テスト.alb"),
+                      Sub(lines)
+                          For i = 0 To lines.Length - 1
+                              If blank.Contains(lines(i)) Then lines(i) = ""
+                          Next
+                      End Sub)
         OpenAlbum(alm)
         Assert.Equal(2, cPublicVar.m_TotalpageNum)
         Dim printer = cPrinterSetting.PrinterDeviceName
@@ -290,11 +293,8 @@ Public Class PrintJobTests
     <Fact>
     Public Sub PreviewPrintToThePdfWriterSendsEveryPageOfALaterGroupThatTurns()
         Dim alm = ViewJobTests.MakeBigAlbum(2, Groups:=2)
-        Dim sjis = Text.Encoding.GetEncoding("shift_jis")
-        Dim alb = IO.Path.Combine(IO.Path.GetDirectoryName(alm), "02グループ2", "02グループ2.alb")
-        Dim lines = IO.File.ReadAllLines(alb, sjis)
-        lines(Array.IndexOf(lines, "レイアウト情報設定") + 9) = "1"   ' page 2's paper: landscape
-        IO.File.WriteAllText(alb, String.Join(vbCrLf, lines) & vbCrLf, sjis)
+        EditAlbumFile(IO.Path.Combine(IO.Path.GetDirectoryName(alm), "02グループ2", "02グループ2.alb"),
+                      Sub(lines) lines(Array.IndexOf(lines, "レイアウト情報設定") + 9) = "1")   ' page 2's paper: landscape
         OpenAlbum(alm)
         Dim printer = cPrinterSetting.PrinterDeviceName
         Try

@@ -56,6 +56,14 @@ Public Module ProgramFixture
         End Using
     End Sub
 
+    ' Rewrites an album file (.alm or .alb: Shift_JIS lines, CRLF) after edit has changed its lines.
+    Public Sub EditAlbumFile(ByVal path As String, ByVal edit As Action(Of String()))
+        Dim sjis = Text.Encoding.GetEncoding("shift_jis")
+        Dim lines = IO.File.ReadAllLines(path, sjis)
+        edit(lines)
+        IO.File.WriteAllText(path, String.Join(vbCrLf, lines) & vbCrLf, sjis)
+    End Sub
+
     ' Answers Mono's file dialog of type T: types the path into it and presses its open/save button.
     ' False when d is not such a dialog.
     Public Function FillFileDialog(Of T As FileDialog)(ByVal d As Form, ByVal path As String) As Boolean

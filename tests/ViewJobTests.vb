@@ -51,9 +51,7 @@ Public Class ViewJobTests
             i = j
         End While
         Dim colors = {Color.Red, Color.Blue, Color.Green, Color.Orange, Color.Purple, Color.Cyan, Color.Brown, Color.Pink}
-        Dim lines = IO.File.ReadAllLines(alm, sjis)
-        If Groups > 1 Then lines(3) = CStr(Groups)
-        IO.File.WriteAllText(alm, String.Join(vbCrLf, lines) & vbCrLf, sjis)
+        EditAlbumFile(alm, Sub(lines) If Groups > 1 Then lines(3) = CStr(Groups))
         IO.File.Delete(alb)
         For g = 1 To Groups
             Dim gname = If(g = 1, "01テスト", "02グループ2")
@@ -242,14 +240,13 @@ Public Class ViewJobTests
     <Fact>
     Public Sub PageLayout_TwoPagesInStyle4LayOutBothPagesAlike()
         Dim alm = MakeBigAlbum(3)
-        Dim alb = IO.Path.Combine(IO.Path.GetDirectoryName(alm), "01テスト.alb")
-        Dim sjis = Text.Encoding.GetEncoding("shift_jis")
-        Dim lines = IO.File.ReadAllLines(alb, sjis)
-        Dim k = Array.IndexOf(lines, "レイアウト情報設定") + 1
-        For p = 0 To 3
-            lines(k + p * 3) = "3"
-        Next
-        IO.File.WriteAllText(alb, String.Join(vbCrLf, lines) & vbCrLf, sjis)
+        EditAlbumFile(IO.Path.Combine(IO.Path.GetDirectoryName(alm), "01テスト.alb"),
+                      Sub(lines)
+                          Dim k = Array.IndexOf(lines, "レイアウト情報設定") + 1
+                          For p = 0 To 3
+                              lines(k + p * 3) = "3"
+                          Next
+                      End Sub)
         Dim f = ProgramFixture.Main
         Dialogs.Clear()
         OpenAlbum(alm)
@@ -431,12 +428,9 @@ Public Class ViewJobTests
     <Fact>
     Public Sub Tag_ShownWhenNotInTheIndex()
         Dim alm = MakeBigAlbum(2, 1, True)
-        Dim alb = IO.Path.Combine(IO.Path.GetDirectoryName(alm), "01テスト.alb")
-        Dim sjis = Text.Encoding.GetEncoding("shift_jis")
-        Dim lines = IO.File.ReadAllLines(alb, sjis)
         ' picture 1's tag: number, has tag info, listed in the index (→ False), tag shown
-        lines(Array.IndexOf(lines, "付箋設定") + 3) = "False"
-        IO.File.WriteAllText(alb, String.Join(vbCrLf, lines) & vbCrLf, sjis)
+        EditAlbumFile(IO.Path.Combine(IO.Path.GetDirectoryName(alm), "01テスト.alb"),
+                      Sub(lines) lines(Array.IndexOf(lines, "付箋設定") + 3) = "False")
         Dim f = ProgramFixture.Main
         OpenAlbum(alm)
         Assert.True(f.PicTag(0).Visible)
