@@ -569,7 +569,7 @@ Partial Module cAlbum1
         For i = 1 To GetUbound(cPublicVar.RTFCommentArray, 0)
 
             If CommentArray(i) <> String.Empty Then
-                If CommentArray(i).Length >= 2 Then
+                If CommentArray(i).Length >= 1 Then
                     ' Comments already starting with LF are left alone, so repeated calls add at
                     ' most one line feed.
                     If CommentArray(i).Substring(0, 1) <> vbLf Then

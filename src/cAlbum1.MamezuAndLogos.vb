@@ -99,14 +99,18 @@ Partial Module cAlbum1
 	Public Function GetFormattedNengouForReNameFile(ByVal year As Integer) As String
 		Dim strNengou As String
 		Dim intWork As Integer
-		If year >= 1989 Then
+		If year > 2019 Then
+			strNengou = "R"
+			intWork = year - 2018
+		ElseIf year >= 1989 Then
 			strNengou = "H"
 			intWork = year - 1988
 		Else
 			strNengou = "S"
 			intWork = year - 1925
 		End If
-		' The year is padded to two digits, so 1995 gives "H07" and 1988 gives "S63".
+		' The year is padded to two digits, so 2020 gives "R02", 1995 "H07" and 1988 "S63". Without
+		' a month, 2019 stays "H31".
 		Return strNengou + intWork.ToString("00")
 	End Function
 

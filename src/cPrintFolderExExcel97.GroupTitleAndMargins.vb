@@ -295,7 +295,7 @@ Partial Module cPrintFolderExExcel97
         If m_GroupTitleFormatSetting.GroupTitleFontBoldIndex = 0 Then
             VBReportStr.Pos(tmpNoCol, tmpCenter - tmpTitleRow, tmpNoCol + 4, tmpCenter + tmpTitleRow).Attr.FontStyle = 0
         Else
-            VBReportStr.Pos(tmpNoCol, tmpCenter - tmpTitleRow, tmpNoCol + 4, tmpCenter + tmpTitleRow).Attr.FontStyle = 0
+            VBReportStr.Pos(tmpNoCol, tmpCenter - tmpTitleRow, tmpNoCol + 4, tmpCenter + tmpTitleRow).Attr.FontStyle = 1
         End If
         If m_GroupTitleFormatSetting.GroupTitleUnderLineIndex = 0 Then
             VBReportStr.Pos(tmpNoCol, tmpCenter - tmpTitleRow, tmpNoCol + 4, tmpCenter + tmpTitleRow).Attr.FontULine = 1

@@ -173,12 +173,12 @@ Module mObjectDraw
 					End If
 				End If
 				If IncludeArrowHandlePos() Then
-					' InRect, Trim and PolyLine on the balloon clear the arrow position. Other
-					' balloon handles leave it unchanged.
+					' InRect, Trim and PolyLine on the balloon drag arrows as a whole. Other
+					' balloon handles leave the arrow position unchanged.
 					If mLineBalloonObject.LineBalloonHandlePos = mLineBalloonObject.BalloonHandlePos.mm_InRect Or _
 					   mLineBalloonObject.LineBalloonHandlePos = mLineBalloonObject.BalloonHandlePos.mm_Trim Or _
 					   mLineBalloonObject.LineBalloonHandlePos = mLineBalloonObject.BalloonHandlePos.mm_PolyLine Then
-						mArrowObject.ArrowHandlePos = mArrowObject.EnumArrowHandlePos.mm_None
+						mArrowObject.ArrowHandlePos = mArrowObject.EnumArrowHandlePos.mm_InArrow
 					End If
 				End If
 				If mObjectCommon.SelectedObjectClassIncludeClass(mObjectCommon.EnumObjectSelect.mm_Lead) Then

@@ -15,7 +15,7 @@ Public Class ExcelJobTests
     ' Saves the open album under path with the Excel stand-in registered (2007 engine) or not
     ' (Excel 97 engine). The watchdog presses OK in frmExcelSave (without opening the file
     ' afterwards, 付箋を保存する as saveTag) and types path into the save dialog. Returns the workbook written.
-    Private Function SaveAsExcel(ByVal excel2007 As Boolean, ByVal path As String, Optional ByVal saveTag As Boolean = False, Optional ByVal folded As Boolean = False) As IWorkbook
+    Private Function SaveAsExcel(ByVal excel2007 As Boolean, ByVal path As String, Optional ByVal saveTag As Boolean = False, Optional ByVal folded As Boolean = False, Optional ByVal cover As Boolean = False) As IWorkbook
         Registry.CurrentUser.DeleteSubKeyTree(AppPaths, False)
         If excel2007 Then
             Using k = Registry.CurrentUser.CreateSubKey(AppPaths)
@@ -30,6 +30,7 @@ Public Class ExcelJobTests
                          options.CheckSaveTag.Checked = saveTag
                          options.chkSaveStyleChange.Checked = folded   ' 袋とじ形式 is the style list's first entry
                          If folded Then options.ComboSaveStyle.SelectedIndex = 0
+                         options.chkSaveCover.Checked = cover   ' 表紙・グループタイトルも保存する
                          options.btnOK.PerformClick()
                          Return True
                      End If
@@ -139,6 +140,22 @@ Public Class ExcelJobTests
         Dim commentCols = sheet.Cast(Of IRow)().SelectMany(Function(r) r.Cells).Where(Function(cl) cl.ToString().StartsWith("コメント")).Select(Function(cl) cl.ColumnIndex).ToList()
         Assert.Equal(2, commentCols.Count)
         Assert.All(commentCols, Sub(col) Assert.True(col > pictureCol))
+    End Sub
+
+    ' The folded .xls save with the cover and group title pages: the group title, bold in the group
+    ' title format (its default), is written in a bold font, as the .xlsx engine writes it.
+    <Fact>
+    Public Sub FoldedXlsGroupTitlePage_WritesTheTitleBold()
+        Dim alm = MakeTestAlbum()
+        OpenAlbum(alm)
+        Dialogs.Clear()
+
+        Dim book = SaveAsExcel(False, IO.Path.Combine(IO.Path.GetDirectoryName(alm), "保存.xls"), folded:=True, cover:=True)
+
+        Assert.Contains("Excelへ保存しました", Assert.Single(Dialogs))
+        Dim sheet = book.GetSheet("テスト(鑑)")
+        Dim title = sheet.Cast(Of IRow)().SelectMany(Function(r) r.Cells).First(Function(cl) cl.ToString().Trim() = "テスト")
+        Assert.True(title.CellStyle.GetFont(book).IsBold)
     End Sub
 
     ' Titles shown as the picture number in a ring, without text before the number: each ring reaches
